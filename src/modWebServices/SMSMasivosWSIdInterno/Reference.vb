@@ -256,4 +256,10 @@ Namespace modWebServices.SMSMasivosWSIdInterno
         End Property
     End Class
     
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.4084.0")>  _
+    Public Delegate Sub EnviarSMSIdInternoCompletedEventHandler(ByVal sender As Object, ByVal e As EnviarSMSIdInternoCompletedEventArgs)
+
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.4084.0")>  _
+    Public Delegate Sub RecibirSMSIdInternoCompletedEventHandler(ByVal sender As Object, ByVal e As RecibirSMSIdInternoCompletedEventArgs)
+
 End Namespace

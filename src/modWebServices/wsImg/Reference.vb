@@ -601,4 +601,22 @@ Namespace modWebServices.wsImg
             End Get
         End Property
     End Class
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.4084.0")>  _
+    Public Delegate Sub subirArchivoCompletedEventHandler(ByVal sender As Object, ByVal e As subirArchivoCompletedEventArgs)
+
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.4084.0")>  _
+    Public Delegate Sub obtenerArchivoCompletedEventHandler(ByVal sender As Object, ByVal e As obtenerArchivoCompletedEventArgs)
+
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.4084.0")>  _
+    Public Delegate Sub subirImagenCompletedEventHandler(ByVal sender As Object, ByVal e As subirImagenCompletedEventArgs)
+
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.4084.0")>  _
+    Public Delegate Sub obtenerImagenCompletedEventHandler(ByVal sender As Object, ByVal e As obtenerImagenCompletedEventArgs)
+
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.4084.0")>  _
+    Public Delegate Sub obtenerImagenRealCompletedEventHandler(ByVal sender As Object, ByVal e As obtenerImagenRealCompletedEventArgs)
+
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.4084.0")>  _
+    Public Delegate Sub eliminarArchivoCompletedEventHandler(ByVal sender As Object, ByVal e As eliminarArchivoCompletedEventArgs)
+
 End Namespace

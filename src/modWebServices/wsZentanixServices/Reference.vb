@@ -150,6 +150,9 @@ Namespace modWebServices.wsZentanixServices
         End Property
     End Class
 
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.4084.0")>  _
+    Public Delegate Sub getDateTimeCompletedEventHandler(ByVal sender As Object, ByVal e As getDateTimeCompletedEventArgs)
+
 End Namespace
 
 Namespace modWebServices.wsZentanixSMS
@@ -527,5 +530,17 @@ Namespace modWebServices.wsZentanixSMS
             End Get
         End Property
     End Class
+
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.4084.0")>  _
+    Public Delegate Sub EnviarSMSCompletedEventHandler(ByVal sender As Object, ByVal e As EnviarSMSCompletedEventArgs)
+
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.4084.0")>  _
+    Public Delegate Sub EnviarSMSSigecCompletedEventHandler(ByVal sender As Object, ByVal e As EnviarSMSSigecCompletedEventArgs)
+
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.4084.0")>  _
+    Public Delegate Sub EnviarSMSSigecAnteriorCompletedEventHandler(ByVal sender As Object, ByVal e As EnviarSMSSigecAnteriorCompletedEventArgs)
+
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.8.4084.0")>  _
+    Public Delegate Sub ConsultarSMSEnvCompletedEventHandler(ByVal sender As Object, ByVal e As ConsultarSMSEnvCompletedEventArgs)
 
 End Namespace
