@@ -21,7 +21,11 @@ Public Module Db
                 settings(s.Name) = Convert.ChangeType(s.Value.ValueXml.InnerText, settings.Properties(s.Name).PropertyType)
             Next
         Next
+        If Environment.GetEnvironmentVariable("ERP_DB") <> "" Then settings("db") = Environment.GetEnvironmentVariable("ERP_DB")
     End Sub
+
+    ''' <summary>Where the stand-ins of stubs/ answer (stubs/run.sh).</summary>
+    Public ReadOnly Property Stubs As String = "http://127.0.0.1:" & If(Environment.GetEnvironmentVariable("STUBS_PORT"), "18080")
 
     ''' <summary>Runs SQL on the session's connection and returns the first value.</summary>
     Public Function Valor(sql As String, ParamArray valores() As Object) As Object
