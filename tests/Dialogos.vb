@@ -1,0 +1,26 @@
+Imports System.Windows.Forms
+
+''' <summary>
+''' Answers the modal boxes that a call opens (MessageBox, dialogs): a timer on the test's thread
+''' ticks inside their message loop and closes each one with the given answer.
+''' </summary>
+Public Module Dialogos
+    ''' <summary>Runs the call, answering every box it opens; returns the titles of the boxes.</summary>
+    Public Function Responder(llamada As Action, Optional respuesta As DialogResult = DialogResult.OK) As List(Of String)
+        Dim titulos As New List(Of String)
+        Dim abiertos = Application.OpenForms.Cast(Of Form).ToList()
+        Using reloj As New Timer With {.Interval = 200}
+            AddHandler reloj.Tick,
+                Sub()
+                    For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal AndAlso Not abiertos.Contains(x)).ToList()
+                        titulos.Add(f.Text)
+                        f.DialogResult = respuesta
+                        f.Close()
+                    Next
+                End Sub
+            reloj.Start()
+            llamada()
+        End Using
+        Return titulos
+    End Function
+End Module

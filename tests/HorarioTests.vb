@@ -1,0 +1,33 @@
+Imports System.Net
+Imports modWebServices
+
+<Collection("db")>
+Public Class HorarioTests
+
+    Private Sub MoverReloj(minutos As Integer)
+        Using wc As New WebClient
+            wc.UploadString(Db.Stubs & "/hora/desfase?minutos=" & minutos, "")
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ServerClockADayOffReturnsFalse()
+        Dim resultado As Boolean
+        Try
+            MoverReloj(0)
+            Assert.Empty(Dialogos.Responder(Sub() resultado = ClsHorario.ValidarHorarioServidor()))
+            Assert.True(resultado)
+
+            MoverReloj(24 * 60)
+            Assert.Equal({"Atencion"}, Dialogos.Responder(Sub() resultado = ClsHorario.ValidarHorarioServidor()))
+            Assert.False(resultado)
+
+            MoverReloj(3)
+            Assert.Equal({"Atencion"}, Dialogos.Responder(Sub() resultado = ClsHorario.ValidarHorarioServidor()))
+            Assert.True(resultado)
+        Finally
+            MoverReloj(0)
+        End Try
+    End Sub
+
+End Class
