@@ -20,3 +20,39 @@ CREATE TABLE adicional (
     valor TEXT NOT NULL,
     PRIMARY KEY (tabla, registro_id, clave)
 );
+
+-- Route sheets: the deliveries of one trip, each to a branch of a client.
+CREATE TABLE hoja_ruta (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    nro INT NOT NULL DEFAULT 0,
+    fechahora DATETIME NOT NULL DEFAULT '1900-01-01'
+);
+
+CREATE TABLE hoja_ruta_comprobante (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    hoja_ruta_id INT NOT NULL,
+    cliente_sucursal_id INT NOT NULL
+);
+
+CREATE TABLE cliente (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    entidad_id INT NOT NULL DEFAULT 0
+);
+
+-- A branch (delivery address) of a client, with its place on the map.
+CREATE TABLE cliente_sucursal (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    cliente_id INT NOT NULL DEFAULT 0,
+    nombre VARCHAR(150) NOT NULL DEFAULT '',
+    direccion VARCHAR(250) NOT NULL DEFAULT '',
+    latitud DOUBLE NOT NULL DEFAULT 0,
+    longitud DOUBLE NOT NULL DEFAULT 0
+);
+
+-- The phones of a person (entidad).
+CREATE TABLE telefono (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    entidad_id INT NOT NULL,
+    cod_area VARCHAR(10) NOT NULL DEFAULT '',
+    numero VARCHAR(30) NOT NULL DEFAULT ''
+);

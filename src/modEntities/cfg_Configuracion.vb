@@ -197,6 +197,18 @@ Namespace modEntities
             End Get
         End Property
 
+        Public Shared ReadOnly Property Param_URL_API_ALRERO As String
+            Get
+                Return parametro.GetValor("URL_API_ALRERO", "", "URL de la API del servicio de recorridos ALRERO.", ClsEnumerados.Acceso.ADMINISTRADOR, "ALRERO")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property Param_TOKEN_API_ALRERO As String
+            Get
+                Return parametro.GetValor("TOKEN_API_ALRERO", "", "Token (Bearer) de la API del servicio de recorridos ALRERO.", ClsEnumerados.Acceso.ADMINISTRADOR, "ALRERO")
+            End Get
+        End Property
+
         Public Shared ReadOnly Property Param_USA_WEBSERVICE_FOTOS As Boolean
             Get
                 Return (parametro.GetValor("USA_WEBSERVICE_FOTOS", "0", "1=Las fotos se guardan en el servicio web de fotos.", ClsEnumerados.Acceso.SYS_ADMIN, "IMAGENES") = "1")

@@ -1,0 +1,31 @@
+Imports MySql.Data.MySqlClient
+
+Namespace modEntities
+    ''' <summary>A client of the company; its person (entidad) holds its phones.</summary>
+    Public Class cliente
+        Inherits ClsAdicionales
+        Public Property entidad_id As Integer
+
+        ''' <summary>The first phone of the client's person, area code and number together, or "".</summary>
+        Public ReadOnly Property v_FirstTelefono As String
+            Get
+                Using cmd As New MySqlCommand("SELECT CONCAT(cod_area, numero) FROM telefono WHERE entidad_id = @entidad_id ORDER BY id LIMIT 1",
+                                              ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
+                    cmd.Parameters.AddWithValue("@entidad_id", entidad_id)
+                    Return CStr(If(cmd.ExecuteScalar(), ""))
+                End Using
+            End Get
+        End Property
+
+        ''' <summary>The client of that id, or Nothing.</summary>
+        Public Shared Function FillById(id As Integer, conn As MySqlConnection, trn As MySqlTransaction) As cliente
+            Using cmd As New MySqlCommand("SELECT id, entidad_id FROM cliente WHERE id = @id", conn, trn)
+                cmd.Parameters.AddWithValue("@id", id)
+                Using dr = cmd.ExecuteReader()
+                    If Not dr.Read() Then Return Nothing
+                    Return New cliente With {.id = dr.GetInt32("id"), .entidad_id = dr.GetInt32("entidad_id")}
+                End Using
+            End Using
+        End Function
+    End Class
+End Namespace
