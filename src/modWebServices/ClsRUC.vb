@@ -18,7 +18,7 @@ Public Class ClsRUC
         ruc = strRuc
         lstDataPersona = New List(Of datos_persona)
         AddHandler Web.DocumentCompleted, AddressOf event_DocumentCompleted
-        Web.Navigate("https://py.tributalo.com")
+        Web.Navigate(My.Settings.modWebServices_ClsRUC_Url)
 
         ' Pumps window messages until the browser reports Complete, so the DocumentCompleted
         ' handlers run while this call blocks the caller.
@@ -44,7 +44,7 @@ Public Class ClsRUC
         Me.txtApellido = txtApellido
         lstDataPersona = New List(Of datos_persona)
         AddHandler Web.DocumentCompleted, AddressOf event_DocumentCompleted
-        Web.Navigate("https://py.tributalo.com")
+        Web.Navigate(My.Settings.modWebServices_ClsRUC_Url)
 
         While 1
             If Web.ReadyState = WebBrowserReadyState.Complete Then
@@ -104,6 +104,7 @@ Public Class ClsRUC
 
         For Each x As HtmlElement In lst
             Dim data As New datos_persona
+            existe = False
             Dim td As HtmlElementCollection = x.GetElementsByTagName("td")
             If td IsNot Nothing Then
                 For Each td_elemento As HtmlElement In td
@@ -127,7 +128,7 @@ Public Class ClsRUC
         Next
 
         ' Only the first matching row is shown and used, even when the table has several.
-        If existe Then
+        If lstDataPersona.Any() Then
             If lstDataPersona IsNot Nothing Then
                 If lstDataPersona.Any() Then
                     Dim vmsg As String = ""
@@ -142,7 +143,8 @@ Public Class ClsRUC
                     ClsEstilo.AplicarEstilo(msgObj, ClsVariablesSesion.Instancia)
 
                     Dim result = msgObj.ShowDialog()
-                    If result = DialogResult.Yes Then
+                    ' After ConsultarDatos the boxes are the ones the caller set, if any.
+                    If result = DialogResult.Yes AndAlso txtNombre IsNot Nothing AndAlso txtApellido IsNot Nothing Then
                         txtNombre.Text = lstDataPersona.First().vNombre
                         txtApellido.Text = lstDataPersona.First().vApellido
                     End If
