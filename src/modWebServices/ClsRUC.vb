@@ -17,6 +17,9 @@ Public Class ClsRUC
 
         ruc = strRuc
         lstDataPersona = New List(Of datos_persona)
+        ' The handlers of an earlier lookup go first, so a reused instance shows one dialog.
+        RemoveHandler Web.DocumentCompleted, AddressOf event_DocumentCompleted
+        RemoveHandler Web.DocumentCompleted, AddressOf Web_Resultado
         AddHandler Web.DocumentCompleted, AddressOf event_DocumentCompleted
         Web.Navigate(My.Settings.modWebServices_ClsRUC_Url)
 
@@ -43,6 +46,9 @@ Public Class ClsRUC
         Me.txtNombre = txtNombre
         Me.txtApellido = txtApellido
         lstDataPersona = New List(Of datos_persona)
+        ' The handlers of an earlier lookup go first, so a reused instance shows one dialog.
+        RemoveHandler Web.DocumentCompleted, AddressOf event_DocumentCompleted
+        RemoveHandler Web.DocumentCompleted, AddressOf Web_Resultado
         AddHandler Web.DocumentCompleted, AddressOf event_DocumentCompleted
         Web.Navigate(My.Settings.modWebServices_ClsRUC_Url)
 
