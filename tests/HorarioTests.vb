@@ -22,7 +22,7 @@ Public Class HorarioTests
             Assert.Equal({"Atencion"}, Dialogos.Responder(Sub() resultado = ClsHorario.ValidarHorarioServidor()))
             Assert.False(resultado)
 
-            MoverReloj(3)
+            MoverReloj(If(Now.Minute >= 3, -3, 3))
             Assert.Equal({"Atencion"}, Dialogos.Responder(Sub() resultado = ClsHorario.ValidarHorarioServidor()))
             Assert.True(resultado)
         Finally
