@@ -20,3 +20,10 @@ CREATE TABLE adicional (
     valor TEXT NOT NULL,
     PRIMARY KEY (tabla, registro_id, clave)
 );
+
+-- The photos and files of the products; the files themselves live on the photo service.
+CREATE TABLE foto (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    producto_id INT NOT NULL DEFAULT 0,
+    baja TINYINT(1) NOT NULL DEFAULT 0
+);

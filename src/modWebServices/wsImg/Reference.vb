@@ -471,12 +471,12 @@ Namespace modWebServices.wsImg
             Me.results = results
         End Sub
         
-        Public ReadOnly Property Result() As Boolean
+        Public ReadOnly Property Result() As String
             Get
                 ' Throws if the call failed or was cancelled, so check Error and Cancelled before
                 ' reading Result.
                 Me.RaiseExceptionIfNecessary
-                Return CType(Me.results(0),Boolean)
+                Return CType(Me.results(0),String)
             End Get
         End Property
     End Class
@@ -519,10 +519,10 @@ Namespace modWebServices.wsImg
             Me.results = results
         End Sub
         
-        Public ReadOnly Property Result() As Boolean
+        Public ReadOnly Property Result() As String
             Get
                 Me.RaiseExceptionIfNecessary
-                Return CType(Me.results(0),Boolean)
+                Return CType(Me.results(0),String)
             End Get
         End Property
     End Class
