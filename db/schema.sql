@@ -56,3 +56,10 @@ CREATE TABLE telefono (
     cod_area VARCHAR(10) NOT NULL DEFAULT '',
     numero VARCHAR(30) NOT NULL DEFAULT ''
 );
+
+-- The photos and files of the products; the files themselves live on the photo service.
+CREATE TABLE foto (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    producto_id INT NOT NULL DEFAULT 0,
+    baja TINYINT(1) NOT NULL DEFAULT 0
+);
