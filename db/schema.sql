@@ -20,3 +20,52 @@ CREATE TABLE adicional (
     valor TEXT NOT NULL,
     PRIMARY KEY (tabla, registro_id, clave)
 );
+
+CREATE TABLE vehiculo (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    chapa VARCHAR(20) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE orden (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    nro_orden VARCHAR(20) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE equipo (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    descripcion VARCHAR(200) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE entidad (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    apellido VARCHAR(100) NOT NULL DEFAULT '',
+    nombre VARCHAR(100) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE telefono (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    entidad_id INT NOT NULL,
+    cod_area VARCHAR(10) NOT NULL DEFAULT '',
+    numero VARCHAR(20) NOT NULL DEFAULT '',
+    tipo VARCHAR(30) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE cliente (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    entidad_id INT NOT NULL
+);
+
+CREATE TABLE cliente_sucursal (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    cliente_id INT NOT NULL
+);
+
+CREATE TABLE hoja_ruta (
+    id INT AUTO_INCREMENT PRIMARY KEY
+);
+
+CREATE TABLE hoja_ruta_comprobante (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    hoja_ruta_id INT NOT NULL,
+    cliente_sucursal_id INT NOT NULL
+);

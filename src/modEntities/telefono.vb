@@ -1,0 +1,74 @@
+Imports MySql.Data.MySqlClient
+
+Namespace modEntities
+    ''' <summary>A phone of an entity. The extra value defecto_mensaje = "1" marks the phones that messages go to by default.</summary>
+    Public Class telefono
+        Inherits ClsAdicionales
+        Public Property entidad_id As Integer
+        Public Property cod_area As String = ""
+        Public Property numero As String = ""
+        Public Property tipo As String = ""
+
+        ''' <summary>Ticked to send a message to it (on screen only).</summary>
+        Public Property v_seleccionado As Boolean
+
+        ''' <summary>Messages go to this phone by default (extra value defecto_mensaje).</summary>
+        Public Property vAdicPredeterminado As Boolean
+            Get
+                Return getAdicional("defecto_mensaje") = "1"
+            End Get
+            Set(value As Boolean)
+                setAdicional("defecto_mensaje", If(value, "1", "0"))
+            End Set
+        End Property
+
+        Public ReadOnly Property v_es_mensajes_default As Boolean
+            Get
+                Return vAdicPredeterminado
+            End Get
+        End Property
+
+        Private Const COLUMNAS As String = "id, entidad_id, cod_area, numero, tipo"
+
+        ''' <summary>The phones of the entity, in the order they were added.</summary>
+        Public Shared Function FillListByEntidad(entidad_id As Integer, conn As MySqlConnection, trn As MySqlTransaction) As List(Of telefono)
+            Dim lst As New List(Of telefono)
+            Using cmd As New MySqlCommand("SELECT " & COLUMNAS & " FROM telefono WHERE entidad_id = @entidad_id ORDER BY id", conn, trn)
+                cmd.Parameters.AddWithValue("@entidad_id", entidad_id)
+                Using dr = cmd.ExecuteReader()
+                    While dr.Read()
+                        lst.Add(New telefono With {.id = dr.GetInt32("id"), .entidad_id = dr.GetInt32("entidad_id"),
+                            .cod_area = dr.GetString("cod_area"), .numero = dr.GetString("numero"), .tipo = dr.GetString("tipo")})
+                    End While
+                End Using
+            End Using
+            Return lst
+        End Function
+
+        Private Sub CargarParametros(cmd As MySqlCommand)
+            cmd.Parameters.AddWithValue("@entidad_id", entidad_id)
+            cmd.Parameters.AddWithValue("@cod_area", If(cod_area, ""))
+            cmd.Parameters.AddWithValue("@numero", If(numero, ""))
+            cmd.Parameters.AddWithValue("@tipo", If(tipo, ""))
+        End Sub
+
+        Public Function Insert(conn As MySqlConnection, trn As MySqlTransaction) As Integer
+            Using cmd As New MySqlCommand("INSERT INTO telefono (entidad_id, cod_area, numero, tipo) VALUES (@entidad_id, @cod_area, @numero, @tipo)", conn, trn)
+                CargarParametros(cmd)
+                cmd.ExecuteNonQuery()
+                id = CInt(cmd.LastInsertedId)
+            End Using
+            GuardarAdicionales(conn, trn)
+            Return id
+        End Function
+
+        Public Sub Update(conn As MySqlConnection, trn As MySqlTransaction)
+            Using cmd As New MySqlCommand("UPDATE telefono SET entidad_id = @entidad_id, cod_area = @cod_area, numero = @numero, tipo = @tipo WHERE id = @id", conn, trn)
+                CargarParametros(cmd)
+                cmd.Parameters.AddWithValue("@id", id)
+                cmd.ExecuteNonQuery()
+            End Using
+            GuardarAdicionales(conn, trn)
+        End Sub
+    End Class
+End Namespace
