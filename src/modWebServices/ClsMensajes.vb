@@ -23,8 +23,8 @@ Public Class ClsMensajes
     ''' Constructing an instance evaluates Sucursal.nombre, so ClsVariablesSesion.Instancia.Sucursal
     ''' must already be set or construction throws.
     ''' </summary>
-    Public _Texto1ProximoServicioEquipo As String = parametro.GetValor("SMS_TEXTO1_PROXIMO_SERVICIO", String.Format("{0} informa que es necesaria una revision de su equipo", ClsVariablesSesion.Instancia.Sucursal.nombre), "Primera parte del texto que se utiliza para el aviso del proximo servicio")
-    Public _Texto2ProximoServicioEquipo As String = parametro.GetValor("SMS_TEXTO2_PROXIMO_SERVICIO", "Lo invitamos a acercarse a una de nuestras sucursales.", "Segunda parte del texto que se utiliza para el aviso del proximo servicio")
+    Public _Texto1ProximoServicioEquipo As String = parametro.GetValor("SMS_TEXTO1_PROXIMO_SERVICIO_EQUIPO", String.Format("{0} informa que es necesaria una revision de su equipo", ClsVariablesSesion.Instancia.Sucursal.nombre), "Primera parte del texto que se utiliza para el aviso del proximo servicio")
+    Public _Texto2ProximoServicioEquipo As String = parametro.GetValor("SMS_TEXTO2_PROXIMO_SERVICIO_EQUIPO", "Lo invitamos a acercarse a una de nuestras sucursales.", "Segunda parte del texto que se utiliza para el aviso del proximo servicio")
 
     Public Function TextoMensajeOrdenTrabajoSupervisada(Vehiculo As vehiculo) As String
         Dim Texto As String = _Texto1OrdenTrabajoSupervisada & " " & Vehiculo.chapa & " " & _Texto2OrdenTrabajoSupervisada
@@ -113,19 +113,21 @@ Public Class ClsMensajes
     ''' </summary>
     Public Function ConsutlarSaldoSMS() As String
         Dim WR As WebRequest
-        WR = WebRequest.Create("https://servicio.smsmasivos.com.ar/obtener_saldo.asp?usuario=" & _UsuarioSMS & "&clave=" & _ClaveSMS)
+        WR = WebRequest.Create(My.Settings.modWebServices_SMSMasivos_Url & "obtener_saldo.asp?usuario=" & _UsuarioSMS & "&clave=" & _ClaveSMS)
         ServicePointManager.ServerCertificateValidationCallback = AddressOf CertificateValidationCallBack
         ' Only the first line of the response body is returned.
-        Dim sr As StreamReader = New StreamReader(WR.GetResponse.GetResponseStream)
-        Return sr.ReadLine
+        Using sr As StreamReader = New StreamReader(WR.GetResponse.GetResponseStream)
+            Return sr.ReadLine
+        End Using
     End Function
     Public Function ConsultarSMSENviados() As String
         Try
             Dim WR As WebRequest
-            WR = WebRequest.Create("https://servicio.smsmasivos.com.ar/obtener_envios.asp?usuario=" & _UsuarioSMS & "&clave=" & _ClaveSMS)
+            WR = WebRequest.Create(My.Settings.modWebServices_SMSMasivos_Url & "obtener_envios.asp?usuario=" & _UsuarioSMS & "&clave=" & _ClaveSMS)
             ServicePointManager.ServerCertificateValidationCallback = AddressOf CertificateValidationCallBack
-            Dim sr As StreamReader = New StreamReader(WR.GetResponse.GetResponseStream)
-            Return sr.ReadLine
+            Using sr As StreamReader = New StreamReader(WR.GetResponse.GetResponseStream)
+                Return sr.ReadLine
+            End Using
         Catch e As Exception
             Throw New Exception(e.Message)
         End Try

@@ -101,6 +101,7 @@ Public Class sms_zentanix
 
             Sms.cod_cli = CodCli
             Sms.puerto = Puerto
+            Sms.flag = "RECIBIDOS"
 
             response = Res.ConsultarSMSEnv("<USUARIO_SMS>", "<CLAVE_SMS>", Sms)
             Return response
