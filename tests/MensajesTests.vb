@@ -1,6 +1,7 @@
 Imports System.Windows.Forms
 Imports modEntities
 Imports modWebServices
+Imports modWebServices.SlackApi
 
 <Collection("db")>
 Public Class MensajesTests
@@ -152,6 +153,35 @@ Public Class MensajesTests
             frm.Close()
         End Using
         Assert.Equal({False, True, True}, telefono.FillListByEntidad(5, conn, Nothing).Select(Function(t) t.v_es_mensajes_default).ToArray)
+    End Sub
+
+    <Fact>
+    Public Sub SlackMessageAndFileReachSlackAndAWrongTokenFails()
+        Db.Limpiar("parametro")
+        Param("SLACK_URL_BASE", Db.Stubs & "/slack/")
+        Dim token = Param("SLACK_TOKEN", "xoxb-" & Guid.NewGuid.ToString("N"))
+        Dim canal = Param("SLACK_CHANNEL_NAME", "errores-" & Guid.NewGuid.ToString("N"))
+        Stub("/slack/alta_token?token=" & token)
+        Dim archivo = IO.Path.Combine(IO.Path.GetTempPath, "captura.png")
+        IO.File.WriteAllBytes(archivo, {137, 80, 78, 71, 13, 10, 26, 10, 0, 255})
+
+        Assert.True(Slack.PostChatPostMessage())
+        Assert.True(Slack.PostFileUpload("", archivo, "", Nothing))
+
+        Using wc As New Net.WebClient
+            wc.Headers.Add("Authorization", "Bearer " & token)
+            Dim historia = Newtonsoft.Json.Linq.JObject.Parse(wc.DownloadString(Db.Stubs & "/slack/conversations.history?channel=" & canal))
+            Assert.StartsWith("Error en Sistema:", CStr(historia("messages")(0)("text")))
+            Assert.StartsWith("Version:", CStr(historia("messages")(0)("attachments")(0)("text")))
+            wc.Headers("Authorization") = "Bearer " & token
+            Dim archivos = Newtonsoft.Json.Linq.JObject.Parse(wc.DownloadString(Db.Stubs & "/slack/files.list?channel=" & canal))
+            Assert.Equal("captura.png", CStr(archivos("files")(0)("name")))
+            Assert.Equal(10, CInt(archivos("files")(0)("size")))
+        End Using
+
+        Param("SLACK_TOKEN", "xoxb-revocado")
+        Assert.False(Slack.PostChatPostMessage())
+        Assert.False(Slack.PostFileUpload("", archivo, "", Nothing))
     End Sub
 
 End Class

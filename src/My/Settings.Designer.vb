@@ -174,6 +174,15 @@ Namespace My
                 Return CType(Me("modWebServices_SMSMasivos_Url"),String)
             End Get
         End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://slack.com/api/files.upload")>  _
+        Public ReadOnly Property modWebServices_SlackApi_FilesUpload() As String
+            Get
+                Return CType(Me("modWebServices_SlackApi_FilesUpload"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 

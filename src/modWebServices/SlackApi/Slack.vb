@@ -26,7 +26,6 @@ Namespace modWebServices.SlackApi
             ' The token travels twice: in this Bearer header and in the JSON "token" field.
             client.AddDefaultHeader("Authorization", String.Format("{0} {1}", "Bearer", obj._token))
             client.AddDefaultHeader("Content-Type", "application/json")
-            client.AddDefaultHeader("Content-Type", "application/x-www-form-urlencoded")
 
             Dim request As New RestRequest(serviceUrl, Method.POST)
 
@@ -77,10 +76,10 @@ Namespace modWebServices.SlackApi
             Dim webClient As New Net.WebClient()
             webClient.QueryString = nvc
             webClient.Headers.Add("Authorization", String.Format("{0} {1}", "Bearer", obj._token))
-            Dim responseArray As Byte() = webClient.UploadFile("https://slack.com/api/files.upload", "D:\Downloads\test.jpeg")
+            Dim responseArray As Byte() = webClient.UploadFile(My.Settings.modWebServices_SlackApi_FilesUpload, pathFile)
 
             Dim objResponse As SlackFileResponse = JsonConvert.DeserializeObject(Of SlackFileResponse)(System.Text.Encoding.UTF8.GetString(responseArray))
-
+            Return objResponse.ok
         End Function
 
         Private Sub PostWebhookSlack()
