@@ -21,6 +21,49 @@ CREATE TABLE adicional (
     PRIMARY KEY (tabla, registro_id, clave)
 );
 
+-- Route sheets: the deliveries of one trip, each to a branch of a client.
+CREATE TABLE hoja_ruta (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    nro INT NOT NULL DEFAULT 0,
+    fechahora DATETIME NOT NULL DEFAULT '1900-01-01'
+);
+
+CREATE TABLE hoja_ruta_comprobante (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    hoja_ruta_id INT NOT NULL,
+    cliente_sucursal_id INT NOT NULL
+);
+
+CREATE TABLE cliente (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    entidad_id INT NOT NULL DEFAULT 0
+);
+
+-- A branch (delivery address) of a client, with its place on the map.
+CREATE TABLE cliente_sucursal (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    cliente_id INT NOT NULL DEFAULT 0,
+    nombre VARCHAR(150) NOT NULL DEFAULT '',
+    direccion VARCHAR(250) NOT NULL DEFAULT '',
+    latitud DOUBLE NOT NULL DEFAULT 0,
+    longitud DOUBLE NOT NULL DEFAULT 0
+);
+
+-- The phones of a person (entidad).
+CREATE TABLE telefono (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    entidad_id INT NOT NULL,
+    cod_area VARCHAR(10) NOT NULL DEFAULT '',
+    numero VARCHAR(30) NOT NULL DEFAULT '',
+    tipo VARCHAR(30) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE entidad (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    apellido VARCHAR(100) NOT NULL DEFAULT '',
+    nombre VARCHAR(100) NOT NULL DEFAULT ''
+);
+
 CREATE TABLE vehiculo (
     id INT AUTO_INCREMENT PRIMARY KEY,
     chapa VARCHAR(20) NOT NULL DEFAULT ''
@@ -34,38 +77,4 @@ CREATE TABLE orden (
 CREATE TABLE equipo (
     id INT AUTO_INCREMENT PRIMARY KEY,
     descripcion VARCHAR(200) NOT NULL DEFAULT ''
-);
-
-CREATE TABLE entidad (
-    id INT AUTO_INCREMENT PRIMARY KEY,
-    apellido VARCHAR(100) NOT NULL DEFAULT '',
-    nombre VARCHAR(100) NOT NULL DEFAULT ''
-);
-
-CREATE TABLE telefono (
-    id INT AUTO_INCREMENT PRIMARY KEY,
-    entidad_id INT NOT NULL,
-    cod_area VARCHAR(10) NOT NULL DEFAULT '',
-    numero VARCHAR(20) NOT NULL DEFAULT '',
-    tipo VARCHAR(30) NOT NULL DEFAULT ''
-);
-
-CREATE TABLE cliente (
-    id INT AUTO_INCREMENT PRIMARY KEY,
-    entidad_id INT NOT NULL
-);
-
-CREATE TABLE cliente_sucursal (
-    id INT AUTO_INCREMENT PRIMARY KEY,
-    cliente_id INT NOT NULL
-);
-
-CREATE TABLE hoja_ruta (
-    id INT AUTO_INCREMENT PRIMARY KEY
-);
-
-CREATE TABLE hoja_ruta_comprobante (
-    id INT AUTO_INCREMENT PRIMARY KEY,
-    hoja_ruta_id INT NOT NULL,
-    cliente_sucursal_id INT NOT NULL
 );

@@ -116,10 +116,14 @@ Public Class MensajesTests
         Db.Limpiar("parametro", "entidad", "telefono", "adicional")
         Dim ent As New entidad With {.id = 5, .apellido = "Perez", .nombre = "Ana"}
         Dim conn = ClsVariablesSesion.Instancia.getConn
-        Call New telefono With {.entidad_id = 5, .cod_area = "11", .numero = "4555-1234", .tipo = "MOVIL", .vAdicPredeterminado = True}.Insert(conn, Nothing)
-        Call New telefono With {.entidad_id = 5, .cod_area = "351", .numero = "555 0000", .tipo = "FIJO"}.Insert(conn, Nothing)
+        Dim telefonos As New List(Of telefono) From {
+            New telefono With {.entidad_id = 5, .cod_area = "11", .numero = "4555-1234", .tipo = "MOVIL", .vAdicPredeterminado = True},
+            New telefono With {.entidad_id = 5, .cod_area = "351", .numero = "555 0000", .tipo = "FIJO"}}
+        telefonos.ForEach(Sub(t) t.Insert(conn, Nothing))
+        Dim defectos = "SELECT GROUP_CONCAT(CONCAT(t.cod_area, t.numero, ':', t.tipo, ':', IFNULL(a.valor, '')) ORDER BY t.id) FROM telefono t " &
+                       "LEFT JOIN adicional a ON a.tabla = 'telefono' AND a.registro_id = t.id AND a.clave = 'defecto_mensaje'"
 
-        Using frm As New FrmTelefonoSeleccion(telefono.FillListByEntidad(5, conn, Nothing), ent)
+        Using frm As New FrmTelefonoSeleccion(telefonos, ent)
             frm.Show()
             Application.DoEvents()
             Assert.Equal("Perez Ana", Buscar(Of Label)(frm, "lblClienteValor").Text)
@@ -130,7 +134,7 @@ Public Class MensajesTests
             frm.Close()
         End Using
 
-        Using frm As New FrmTelefonoSeleccion(telefono.FillListByEntidad(5, conn, Nothing), ent)
+        Using frm As New FrmTelefonoSeleccion(telefonos, ent)
             frm.Show()
             Application.DoEvents()
             Buscar(Of TextBox)(frm, "txtNuevoCodArea").Text = "261"
@@ -139,11 +143,10 @@ Public Class MensajesTests
             Assert.Equal({"1145551234", "2614123456"}, CType(frm.Tag, List(Of String)))
             frm.Close()
         End Using
-        Dim nuevo = telefono.FillListByEntidad(5, conn, Nothing).Last
-        Assert.True(nuevo.cod_area = "261" AndAlso nuevo.numero = "4123456" AndAlso nuevo.tipo = "OTRO" AndAlso nuevo.v_es_mensajes_default)
+        Assert.Equal("114555-1234:MOVIL:1,351555 0000:FIJO:,2614123456:OTRO:1", Db.Valor(defectos))
 
         ' Marking the defaults: the clicks on Defecto? are saved.
-        Using frm As New FrmTelefonoSeleccion(telefono.FillListByEntidad(5, conn, Nothing), ent, True)
+        Using frm As New FrmTelefonoSeleccion(telefonos, ent, True)
             frm.Show()
             Application.DoEvents()
             Clic(frm.dgvTelefonos, 0, "colPredeterminadoMensaje")
@@ -152,7 +155,7 @@ Public Class MensajesTests
             Assert.Empty(CType(frm.Tag, List(Of String)))
             frm.Close()
         End Using
-        Assert.Equal({False, True, True}, telefono.FillListByEntidad(5, conn, Nothing).Select(Function(t) t.v_es_mensajes_default).ToArray)
+        Assert.Equal("114555-1234:MOVIL:0,351555 0000:FIJO:1,2614123456:OTRO:1", Db.Valor(defectos))
     End Sub
 
     <Fact>

@@ -1,29 +1,31 @@
 Imports MySql.Data.MySqlClient
 
 Namespace modEntities
-    ''' <summary>A client: an entity that buys.</summary>
+    ''' <summary>A client of the company; its person (entidad) holds its phones.</summary>
     Public Class cliente
         Inherits ClsAdicionales
         Public Property entidad_id As Integer
 
-        Public Sub FillById(id As Integer, conn As MySqlConnection, trn As MySqlTransaction)
+        ''' <summary>The first phone of the client's person, area code and number together, or "".</summary>
+        Public ReadOnly Property v_FirstTelefono As String
+            Get
+                Using cmd As New MySqlCommand("SELECT CONCAT(cod_area, numero) FROM telefono WHERE entidad_id = @entidad_id ORDER BY id LIMIT 1",
+                                              ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
+                    cmd.Parameters.AddWithValue("@entidad_id", entidad_id)
+                    Return CStr(If(cmd.ExecuteScalar(), ""))
+                End Using
+            End Get
+        End Property
+
+        ''' <summary>The client of that id, or Nothing.</summary>
+        Public Shared Function FillById(id As Integer, conn As MySqlConnection, trn As MySqlTransaction) As cliente
             Using cmd As New MySqlCommand("SELECT id, entidad_id FROM cliente WHERE id = @id", conn, trn)
                 cmd.Parameters.AddWithValue("@id", id)
                 Using dr = cmd.ExecuteReader()
-                    If dr.Read() Then
-                        Me.id = dr.GetInt32("id")
-                        entidad_id = dr.GetInt32("entidad_id")
-                    End If
+                    If Not dr.Read() Then Return Nothing
+                    Return New cliente With {.id = dr.GetInt32("id"), .entidad_id = dr.GetInt32("entidad_id")}
                 End Using
             End Using
-        End Sub
-
-        ''' <summary>Area code and number of the entity's first phone, or "" where it has none.</summary>
-        Public ReadOnly Property v_FirstTelefono As String
-            Get
-                Dim tel = telefono.FillListByEntidad(entidad_id, ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn).FirstOrDefault
-                Return If(tel Is Nothing, "", tel.cod_area & tel.numero)
-            End Get
-        End Property
+        End Function
     End Class
 End Namespace

@@ -1,16 +1,34 @@
+Imports MySql.Data.MySqlClient
+
 Namespace modEntities
-    ''' <summary>A route sheet: the deliveries of one trip.</summary>
+    ''' <summary>
+    ''' A route sheet: the deliveries (comprobantes) of one trip, each to a branch of a client.
+    ''' </summary>
     Public Class hoja_ruta
         Inherits ClsAdicionales
+        Public Property nro As Integer
+        Public Property fechahora As DateTime = dbCOLUMNS.getDefaultValue(GetType(DateTime))
 
         Private _lstHojaRutaComprobante As List(Of hoja_ruta_comprobante)
+
+        ''' <summary>The deliveries of the sheet, in the order they were loaded; read once.</summary>
         Public ReadOnly Property lstHojaRutaComprobante As List(Of hoja_ruta_comprobante)
             Get
                 If _lstHojaRutaComprobante Is Nothing Then
-                    _lstHojaRutaComprobante = hoja_ruta_comprobante.FillListByHojaRuta(id, ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
+                    _lstHojaRutaComprobante = hoja_ruta_comprobante.FillList(id, ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
                 End If
                 Return _lstHojaRutaComprobante
             End Get
         End Property
+
+        Public Sub Update(conn As MySqlConnection, trn As MySqlTransaction)
+            Using cmd As New MySqlCommand("UPDATE hoja_ruta SET nro = @nro, fechahora = @fechahora WHERE id = @id", conn, trn)
+                cmd.Parameters.AddWithValue("@nro", nro)
+                cmd.Parameters.AddWithValue("@fechahora", fechahora)
+                cmd.Parameters.AddWithValue("@id", id)
+                cmd.ExecuteNonQuery()
+            End Using
+            GuardarAdicionales(conn, trn)
+        End Sub
     End Class
 End Namespace

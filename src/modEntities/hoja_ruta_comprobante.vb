@@ -1,36 +1,35 @@
 Imports MySql.Data.MySqlClient
 
 Namespace modEntities
-    ''' <summary>A stop of a route sheet: a delivery to a client's address.</summary>
+    ''' <summary>A delivery of a route sheet: the branch of the client that it goes to.</summary>
     Public Class hoja_ruta_comprobante
-        Inherits ClsAdicionales
+        Public Property id As Integer
         Public Property hoja_ruta_id As Integer
         Public Property cliente_sucursal_id As Integer
 
-        ''' <summary>The stops of the route sheet, in their order.</summary>
-        Public Shared Function FillListByHojaRuta(hoja_ruta_id As Integer, conn As MySqlConnection, trn As MySqlTransaction) As List(Of hoja_ruta_comprobante)
+        Private _cliente_sucursal As cliente_sucursal
+
+        Public ReadOnly Property Cliente_sucursal As cliente_sucursal
+            Get
+                If _cliente_sucursal Is Nothing Then
+                    _cliente_sucursal = modEntities.cliente_sucursal.FillById(cliente_sucursal_id, ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
+                End If
+                Return _cliente_sucursal
+            End Get
+        End Property
+
+        Public Shared Function FillList(hoja_ruta_id As Integer, conn As MySqlConnection, trn As MySqlTransaction) As List(Of hoja_ruta_comprobante)
             Dim lst As New List(Of hoja_ruta_comprobante)
             Using cmd As New MySqlCommand("SELECT id, hoja_ruta_id, cliente_sucursal_id FROM hoja_ruta_comprobante WHERE hoja_ruta_id = @hoja_ruta_id ORDER BY id", conn, trn)
                 cmd.Parameters.AddWithValue("@hoja_ruta_id", hoja_ruta_id)
                 Using dr = cmd.ExecuteReader()
                     While dr.Read()
                         lst.Add(New hoja_ruta_comprobante With {.id = dr.GetInt32("id"), .hoja_ruta_id = dr.GetInt32("hoja_ruta_id"),
-                            .cliente_sucursal_id = dr.GetInt32("cliente_sucursal_id")})
+                                                                .cliente_sucursal_id = dr.GetInt32("cliente_sucursal_id")})
                     End While
                 End Using
             End Using
             Return lst
         End Function
-
-        Private _Cliente_sucursal As cliente_sucursal
-        Public ReadOnly Property Cliente_sucursal As cliente_sucursal
-            Get
-                If _Cliente_sucursal Is Nothing Then
-                    _Cliente_sucursal = New cliente_sucursal
-                    _Cliente_sucursal.FillById(cliente_sucursal_id, ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
-                End If
-                Return _Cliente_sucursal
-            End Get
-        End Property
     End Class
 End Namespace

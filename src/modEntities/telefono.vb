@@ -22,28 +22,12 @@ Namespace modEntities
             End Set
         End Property
 
+        ''' <summary>The same flag, as the column Defecto? of the phone selection shows it.</summary>
         Public ReadOnly Property v_es_mensajes_default As Boolean
             Get
                 Return vAdicPredeterminado
             End Get
         End Property
-
-        Private Const COLUMNAS As String = "id, entidad_id, cod_area, numero, tipo"
-
-        ''' <summary>The phones of the entity, in the order they were added.</summary>
-        Public Shared Function FillListByEntidad(entidad_id As Integer, conn As MySqlConnection, trn As MySqlTransaction) As List(Of telefono)
-            Dim lst As New List(Of telefono)
-            Using cmd As New MySqlCommand("SELECT " & COLUMNAS & " FROM telefono WHERE entidad_id = @entidad_id ORDER BY id", conn, trn)
-                cmd.Parameters.AddWithValue("@entidad_id", entidad_id)
-                Using dr = cmd.ExecuteReader()
-                    While dr.Read()
-                        lst.Add(New telefono With {.id = dr.GetInt32("id"), .entidad_id = dr.GetInt32("entidad_id"),
-                            .cod_area = dr.GetString("cod_area"), .numero = dr.GetString("numero"), .tipo = dr.GetString("tipo")})
-                    End While
-                End Using
-            End Using
-            Return lst
-        End Function
 
         Private Sub CargarParametros(cmd As MySqlCommand)
             cmd.Parameters.AddWithValue("@entidad_id", entidad_id)
