@@ -54,7 +54,29 @@ CREATE TABLE telefono (
     id INT AUTO_INCREMENT PRIMARY KEY,
     entidad_id INT NOT NULL,
     cod_area VARCHAR(10) NOT NULL DEFAULT '',
-    numero VARCHAR(30) NOT NULL DEFAULT ''
+    numero VARCHAR(30) NOT NULL DEFAULT '',
+    tipo VARCHAR(30) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE entidad (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    apellido VARCHAR(100) NOT NULL DEFAULT '',
+    nombre VARCHAR(100) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE vehiculo (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    chapa VARCHAR(20) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE orden (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    nro_orden VARCHAR(20) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE equipo (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    descripcion VARCHAR(200) NOT NULL DEFAULT ''
 );
 
 -- The photos and files of the products; the files themselves live on the photo service.
