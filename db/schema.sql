@@ -20,3 +20,212 @@ CREATE TABLE adicional (
     valor TEXT NOT NULL,
     PRIMARY KEY (tabla, registro_id, clave)
 );
+
+-- The catalogue, places, users and stock that the store sync sends to the web store. The web ids
+-- and the other v...Adic values of these rows are extra values (table adicional).
+CREATE TABLE rubro (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    descripcion VARCHAR(150) NOT NULL DEFAULT '',
+    orden INT NOT NULL DEFAULT 0,
+    rubro_padre_id INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE marca (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    descripcion VARCHAR(150) NOT NULL DEFAULT '',
+    baja TINYINT(1) NOT NULL DEFAULT 0
+);
+
+CREATE TABLE pais (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    nombre VARCHAR(100) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE provincia (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    nombre VARCHAR(100) NOT NULL DEFAULT '',
+    pais_id INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE localidad (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    nombre VARCHAR(100) NOT NULL DEFAULT '',
+    cp VARCHAR(20) NOT NULL DEFAULT '',
+    provincia_id INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE sucursal (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    nombre VARCHAR(100) NOT NULL DEFAULT '',
+    telefono VARCHAR(50) NOT NULL DEFAULT '',
+    direccion VARCHAR(150) NOT NULL DEFAULT '',
+    localidad_id INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE sector (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    nombre VARCHAR(100) NOT NULL DEFAULT '',
+    tipo VARCHAR(50) NOT NULL DEFAULT '',
+    sucursal_id INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE deposito (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    nombre VARCHAR(100) NOT NULL DEFAULT '',
+    sector_id INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE entidad (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    apellido VARCHAR(100) NOT NULL DEFAULT '',
+    nombre VARCHAR(100) NOT NULL DEFAULT '',
+    iva VARCHAR(50) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE mail (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    entidad_id INT NOT NULL DEFAULT 0,
+    direccion VARCHAR(100) NOT NULL DEFAULT '',
+    dominio VARCHAR(100) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE telefono (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    entidad_id INT NOT NULL DEFAULT 0,
+    cod_area VARCHAR(10) NOT NULL DEFAULT '',
+    numero VARCHAR(30) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE usuario (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    usuario VARCHAR(100) NOT NULL DEFAULT '',
+    sistema VARCHAR(50) NOT NULL DEFAULT '',
+    activo TINYINT(1) NOT NULL DEFAULT 1,
+    entidad_id INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE carrito (
+    id INT AUTO_INCREMENT PRIMARY KEY
+);
+
+CREATE TABLE promocion_categoria (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    descripcion VARCHAR(150) NOT NULL DEFAULT '',
+    id_web INT NOT NULL DEFAULT 0,
+    baja TINYINT(1) NOT NULL DEFAULT 0
+);
+
+CREATE TABLE promocion (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    descripcion VARCHAR(150) NOT NULL DEFAULT '',
+    tipo VARCHAR(50) NOT NULL DEFAULT '',
+    fecha_inicio DATETIME NOT NULL DEFAULT '1900-01-01',
+    fecha_fin DATETIME NOT NULL DEFAULT '1900-01-01',
+    dada_de_baja TINYINT(1) NOT NULL DEFAULT 0
+);
+
+CREATE TABLE promocion_linea (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    promocion_id INT NOT NULL DEFAULT 0,
+    descripcion VARCHAR(150) NOT NULL DEFAULT '',
+    aplicable VARCHAR(50) NOT NULL DEFAULT '',
+    codigo VARCHAR(50) NOT NULL DEFAULT '',
+    tipo VARCHAR(50) NOT NULL DEFAULT '',
+    descuento DECIMAL(18,4) NOT NULL DEFAULT 0,
+    tope DECIMAL(18,4) NOT NULL DEFAULT 0,
+    producto_id INT NOT NULL DEFAULT 0,
+    entidad_id INT NOT NULL DEFAULT 0,
+    promocion_categoria_id INT NOT NULL DEFAULT 0,
+    inicio_promo DATETIME NOT NULL DEFAULT '1900-01-01',
+    dada_de_baja TINYINT(1) NOT NULL DEFAULT 0
+);
+
+CREATE TABLE producto (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    descripcion VARCHAR(200) NOT NULL DEFAULT '',
+    detalles TEXT NOT NULL DEFAULT '',
+    cod_bar VARCHAR(50) NOT NULL DEFAULT '',
+    seo_titulo VARCHAR(200) NOT NULL DEFAULT '',
+    seo_descripcion VARCHAR(500) NOT NULL DEFAULT '',
+    tags VARCHAR(500) NOT NULL DEFAULT '',
+    precio_vta DECIMAL(18,4) NOT NULL DEFAULT 0,
+    es_bbb TINYINT(1) NOT NULL DEFAULT 0,
+    es_novedad TINYINT(1) NOT NULL DEFAULT 0,
+    es_destacado TINYINT(1) NOT NULL DEFAULT 0,
+    padre_producto_id INT NOT NULL DEFAULT 0,
+    marca_id INT NOT NULL DEFAULT 0,
+    rubro_id INT NOT NULL DEFAULT 0,
+    es_producto_stk TINYINT(1) NOT NULL DEFAULT 0,
+    unidad_fraccion DECIMAL(18,4) NOT NULL DEFAULT 1,
+    activo TINYINT(1) NOT NULL DEFAULT 1
+);
+
+CREATE TABLE producto_lote (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    producto_id INT NOT NULL DEFAULT 0,
+    vencimiento DATETIME NOT NULL DEFAULT '1900-01-01'
+);
+
+CREATE TABLE producto_sucursal (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    producto_id INT NOT NULL DEFAULT 0,
+    sucursal_id INT NOT NULL DEFAULT 0,
+    cantidad_limite DECIMAL(18,4) NOT NULL DEFAULT 0,
+    stock_reserva DECIMAL(18,4) NOT NULL DEFAULT 0
+);
+
+CREATE TABLE producto_cantidad (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    producto_id INT NOT NULL DEFAULT 0,
+    deposito_id INT NOT NULL DEFAULT 0,
+    cantidad DECIMAL(18,4) NOT NULL DEFAULT 0
+);
+
+CREATE TABLE producto_stk (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    producto_id INT NOT NULL DEFAULT 0,
+    deposito_id INT NOT NULL DEFAULT 0,
+    cantidad DECIMAL(18,4) NOT NULL DEFAULT 0
+);
+
+CREATE TABLE combo (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    producto_id INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE combo_producto (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    combo_id INT NOT NULL DEFAULT 0,
+    producto_id INT NOT NULL DEFAULT 0,
+    cantidad DECIMAL(18,4) NOT NULL DEFAULT 1
+);
+
+CREATE TABLE propiedad (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    nombre VARCHAR(150) NOT NULL DEFAULT '',
+    visibilidad VARCHAR(150) NOT NULL DEFAULT '',
+    activo TINYINT(1) NOT NULL DEFAULT 1
+);
+
+CREATE TABLE propiedad_valor (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    propiedad_id INT NOT NULL DEFAULT 0,
+    nombre VARCHAR(150) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE propiedad_producto (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    producto_id INT NOT NULL DEFAULT 0,
+    propiedad_id INT NOT NULL DEFAULT 0,
+    propiedad_valor_id INT NOT NULL DEFAULT 0,
+    valor VARCHAR(200) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE foto (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    producto_id INT NOT NULL DEFAULT 0,
+    orden INT NOT NULL DEFAULT 0,
+    foto LONGBLOB NULL,
+    foto_real LONGBLOB NULL,
+    baja TINYINT(1) NOT NULL DEFAULT 0
+);

@@ -1,9 +1,39 @@
+Imports MySql.Data.MySqlClient
+
 Namespace modEntities
     ''' <summary>A branch of the company.</summary>
     Public Class sucursal
         Inherits ClsAdicionales
         Public Property nombre As String = ""
+        Public Property telefono As String = ""
+        Public Property direccion As String = ""
         Public Property localidad_id As Integer
         Public Property Empresa As empresa = New empresa
+
+        Private Const COLUMNAS As String = "id, nombre, telefono, direccion, localidad_id"
+
+        Private Sub Cargar(dr As IDataRecord)
+            id = CInt(dr("id"))
+            nombre = CStr(dr("nombre"))
+            telefono = CStr(dr("telefono"))
+            direccion = CStr(dr("direccion"))
+            localidad_id = CInt(dr("localidad_id"))
+        End Sub
+
+        ''' <summary>Reads the row again, on the session's connection and transaction.</summary>
+        Public Sub Refresh()
+            ClsBaseDatos.Leer("SELECT " & COLUMNAS & " FROM sucursal WHERE id = @p0", ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn, AddressOf Cargar, id)
+        End Sub
+
+        Private _Localidad As localidad
+        Public ReadOnly Property Localidad As localidad
+            Get
+                If _Localidad Is Nothing OrElse _Localidad.id <> localidad_id Then
+                    _Localidad = New localidad With {.id = localidad_id}
+                    If localidad_id > 0 Then _Localidad.Refresh()
+                End If
+                Return _Localidad
+            End Get
+        End Property
     End Class
 End Namespace

@@ -134,5 +134,21 @@ Namespace modFunciones
             End If
         End Sub
 #End Region
+
+#Region "Text files"
+        ''' <summary>
+        ''' Writes the text to a file of that name in the user's desktop folder (made where it is
+        ''' missing), then shows the message with the file's path; returns the path.
+        ''' </summary>
+        Public Shared Function CrearArchivoTxt(mensaje As String, texto As String, nombreArchivo As String) As String
+            Dim carpeta = Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory, Environment.SpecialFolderOption.Create)
+            If String.IsNullOrEmpty(carpeta) Then carpeta = Path.GetTempPath
+            Directory.CreateDirectory(carpeta)
+            Dim ruta = Path.Combine(carpeta, nombreArchivo)
+            File.WriteAllText(ruta, If(texto, ""), Encoding.UTF8)
+            If Not String.IsNullOrEmpty(mensaje) Then MessageBox.Show(mensaje & vbCrLf & ruta)
+            Return ruta
+        End Function
+#End Region
     End Class
 End Namespace

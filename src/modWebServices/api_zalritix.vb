@@ -141,7 +141,7 @@ Public Class api_zalritix
     ''' </summary>
     Public Shared ReadOnly Property vPrefijoUrl As String
         Get
-            Return parametro.GetValor("PREFIJO URL", "https: //demo.simplcommerce.com", "Prefijo de la direccion URL del servicio web.", , "WEB")
+            Return parametro.GetValor("PREFIJO URL", "https://demo.simplcommerce.com", "Prefijo de la direccion URL del servicio web.", , "WEB")
         End Get
     End Property
 
@@ -490,7 +490,7 @@ Public Class api_zalritix
                 ' value.
                 If param.Value.GetType.ToString.Contains("[") Then
                     If Not param.Key.ToLower.Contains("related") Then
-                        For Each val In param.Value
+                        For Each val As Object In param.Value
                             If val.GetType Is GetType(String) Then
                                 request.AddParameter(param.Key, val.ToString)
                             Else
@@ -1243,8 +1243,8 @@ Public Class api_zalritix
 #End Region
 
 #Region "Funciones Especificas: Pedidos Web"
-    Public Shared Function getOrders(statusId As Integer, cantLimit As Integer, fechaDesde As Date, fechaHasta As Date) As List(Of order)
-        Dim res As New List(Of order)
+    Public Shared Function getOrders(statusId As Integer, cantLimit As Integer, fechaDesde As Date, fechaHasta As Date) As List(Of ent_zalritix.order)
+        Dim res As New List(Of ent_zalritix.order)
 
         If Not Instance.Token.isValid Then
             Instance.Token.Refresh()
@@ -1267,7 +1267,7 @@ Public Class api_zalritix
             Dim result = client.DownloadString(uri)
 
             If result IsNot Nothing Then
-                res = JsonConvert.DeserializeObject(Of List(Of order))(result)
+                res = JsonConvert.DeserializeObject(Of List(Of ent_zalritix.order))(result)
             End If
 
         Catch ex As Exception
@@ -1277,8 +1277,8 @@ Public Class api_zalritix
         Return res
     End Function
 
-    Shared Function getOrder(id As Integer) As order
-        Dim res As New order
+    Shared Function getOrder(id As Integer) As ent_zalritix.order
+        Dim res As New ent_zalritix.order
 
         If Not Instance.Token.isValid Then
             Instance.Token.Refresh()
@@ -1293,7 +1293,7 @@ Public Class api_zalritix
             Dim result = client.DownloadString(uri)
 
             If result IsNot Nothing Then
-                res = JsonConvert.DeserializeObject(Of order)(result)
+                res = JsonConvert.DeserializeObject(Of ent_zalritix.order)(result)
             End If
 
         Catch ex As Exception
@@ -1313,14 +1313,14 @@ Public Class api_zalritix
     ''' path. Other carts are skipped but still counted in the processed total.
     ''' </summary>
     Shared Function SendOrders(lstErpO As List(Of carrito), ByRef strErrores As String) As String
-        Dim lstWebCreate As New List(Of order)
+        Dim lstWebCreate As New List(Of ent_zalritix.order)
 
         Dim cCreate As Integer
         If strErrores Is Nothing Then strErrores = ""
 
         For Each erpO As carrito In lstErpO
             If erpO.vIdWebAdic > 0 Then
-                Dim webO As New order
+                Dim webO As New ent_zalritix.order
                 webO.LoadFromErpObject(erpO)
                 If erpO.vIdWebAdic > 0 Then
                     lstWebCreate.Add(webO)
@@ -1332,7 +1332,7 @@ Public Class api_zalritix
         Return $"Se procesaron {lstErpO.Count} registros. Se modificaron {cCreate} registros." & vbCrLf
     End Function
 
-    Public Shared Function ChangeStatusOrder(w As order, ByRef statusId As Integer, changeNotes As String, ByRef strErrores As String) As String
+    Public Shared Function ChangeStatusOrder(w As ent_zalritix.order, ByRef statusId As Integer, changeNotes As String, ByRef strErrores As String) As String
         If strErrores Is Nothing Then strErrores = ""
         w.npStatusId = statusId
         w.npChangeStatusNote = changeNotes
@@ -1344,7 +1344,7 @@ Public Class api_zalritix
         Return $"Se procesaron 1 registros. Se modificaron {cChangeStatus} registros." & vbCrLf
     End Function
 
-    Private Shared Function postPutOrder(o As order, post As Boolean, ByRef strErrores As String) As Boolean
+    Private Shared Function postPutOrder(o As ent_zalritix.order, post As Boolean, ByRef strErrores As String) As Boolean
         Dim res As Boolean
         Dim lstCampos As String = ""
 
@@ -2043,7 +2043,7 @@ Public Class api_zalritix
     End Sub
 
     Public Sub SendProductPrice(erpO As producto)
-        SendProductPrices(New List(Of producto) From {erpO}, False)
+        SendProductPrices(New List(Of producto) From {erpO}, "")
     End Sub
 
     Public Shared Function SendProductPrices(lstErpO As List(Of producto), ByRef strErrores As String) As String
@@ -2061,9 +2061,7 @@ Public Class api_zalritix
 
             ' Prices decide by id_web, not vIdWebAdic. A product with id_web 0 is first created on
             ' the web through SendProduct.
-            If erpO.id_web > 0 Then
-                lstWebUpdate.Add(webO)
-            Else
+            If erpO.id_web <= 0 Then
                 lstWebCreate.Add(webO)
                 ClsZalritix.EscribirLinea($"---- Enviar a la web el nuevo producto.")
                 cCreate += 1
@@ -2207,7 +2205,7 @@ Public Class api_zalritix
         ' Only propiedades whose name contains product_attribute_group.Separador.
         Dim lstErpResultado As List(Of propiedad) = lstErpTodos.Where(Function(p) p.nombre.Contains(product_attribute_group.Separador)).ToList
 
-        Dim strErrores As String = Boolean.TrueString
+        Dim strErrores As String = ""
         SendProductAttributeGroups(lstErpResultado, strErrores)
     End Sub
 
@@ -2284,7 +2282,7 @@ Public Class api_zalritix
         ' their name are sent.
         Dim lstErpResultado As List(Of propiedad) = lstErpTodos.Where(Function(p) p.nombre.Contains(product_attribute_group.Separador)).ToList
 
-        Dim strErrores As String = Boolean.TrueString
+        Dim strErrores As String = ""
         SendProductAttributes(lstErpResultado, strErrores)
     End Sub
 
@@ -2686,6 +2684,13 @@ Public Class api_zalritix
         For Each erpO As npProductoExistencia In lstErpO
             ClsZalritix.EscribirLinea($"---- Enviar Stock de: Depósito: {erpO.Deposito.nombre} | Producto Código: {erpO.Producto.cod_bar} - {erpO.Producto.descripcion}")
             erpO.Producto.Refresh()
+            ' A warehouse with no web id yet is sent first, so that the stock read from the web and
+            ' the adjustment below both go to its web id.
+            If erpO.Producto.id_web AndAlso erpO.deposito_id > 0 AndAlso erpO.Deposito.vIdWebAdic = 0 Then
+                erpO.Deposito.Refresh()
+                SendWarehouse(erpO.Deposito, strErrores)
+                ClsZalritix.EscribirLinea($"---- Se envió el depósito {erpO.Deposito.nombre}.")
+            End If
             Dim webO As New stock
             webO.LoadFromErpObject(erpO)
 
@@ -2711,17 +2716,6 @@ Public Class api_zalritix
                 Dim AjsutarConElWeb As Integer = StockDesdeERP - stockWeb.quantity
 
                 webO.adjustedQuantity = AjsutarConElWeb
-
-                ' The warehouse is sent first only when there is a positive adjustment and it has
-                ' no web id yet. postPutStock repeats the check for every adjustment, whatever its
-                ' sign.
-                If erpO.deposito_id > 0 AndAlso webO.adjustedQuantity > 0 Then
-                    If erpO.Deposito.vIdWebAdic = 0 Then
-                        erpO.Deposito.Refresh()
-                        SendWarehouse(erpO.Deposito, strErrores)
-                        ClsZalritix.EscribirLinea($"---- Se envió el depósito {erpO.Deposito.nombre}.")
-                    End If
-                End If
 
                 ClsZalritix.EscribirLinea($"---- Vincular en la Web el producto con el depósito.")
                 ' The product is linked to the warehouse on every stock send, before the

@@ -33,7 +33,7 @@ Public Class ent_zalritix
             End Set
         End Property
 
-        Public Property Id As Integer?
+        Public Property Id As Integer? Implements IWebObject.Id
         Public Property name As String
         Public Property displayOrder As Integer?
         Public Property includeInMenu As Boolean?
@@ -192,7 +192,7 @@ Public Class ent_zalritix
             End Set
         End Property
 
-        Public Property Id As Integer?
+        Public Property Id As Integer? Implements IWebObject.Id
         Public Property slug As String
         Public Property name As String
         Public Property isPublished As Boolean?
@@ -325,7 +325,7 @@ Public Class ent_zalritix
             End Set
         End Property
 
-        Public Property Id As Integer?
+        Public Property Id As Integer? Implements IWebObject.Id
         Public Property name As String
         Public Property description As String
         Public Property isActive As Boolean?
@@ -508,7 +508,7 @@ Public Class ent_zalritix
             End Set
         End Property
 
-        Public Property Id As Integer?
+        Public Property Id As Integer? Implements IWebObject.Id
         Public Property fullName As String
         Public Property name As String
         Public Property surname As String
@@ -683,7 +683,7 @@ Public Class ent_zalritix
             End Set
         End Property
 
-        Public Property Id As Integer?
+        Public Property Id As Integer? Implements IWebObject.Id
         Public Property CustomerId As Integer?
         Public Property CustomerName As String
         Public Property CustomerEmail As String
@@ -824,6 +824,13 @@ Public Class ent_zalritix
             End Get
         End Property
 
+        Public Sub LoadFromErpObject(o As Object) Implements IWebObject.LoadFromErpObject
+        End Sub
+
+        Public Function LoadParameters() As Dictionary(Of String, Object) Implements IWebObject.LoadParameters
+            Return New Dictionary(Of String, Object)
+        End Function
+
         ''' <summary>
         ''' Stores the store's order ID on the carrito.
         ''' </summary>
@@ -915,7 +922,7 @@ Public Class ent_zalritix
             End Set
         End Property
 
-        Public Property Id As Integer?
+        Public Property Id As Integer? Implements IWebObject.Id
         Public Property price As Decimal?
         Public Property oldPrice As Decimal?
         Public Property specialPrice As Decimal?
@@ -1216,10 +1223,9 @@ Public Class ent_zalritix
         Public Function getFilesToDeleteFromProducto() As List(Of [file])
             Dim lstFiles As New List(Of [file])
 
-            ' AndAlso binds tighter than Or. This filter therefore keeps every photo with vBaja
-            ' set, plus photos whose row state is "D" and that already have a store ID. Only
-            ' photos that also have fotoReal bytes end up in the list.
-            For Each f In Me.producto.lst_Foto.FindAll(Function(x) x.vBaja Or CType(x.EstadoFila, String) = "D" AndAlso x.vIdWebAdic > 0)
+            ' Photos marked vBaja or in row state "D" that already have a store ID. Only photos
+            ' that also have fotoReal bytes end up in the list.
+            For Each f In Me.producto.lst_Foto.FindAll(Function(x) (x.vBaja Or CType(x.EstadoFila, String) = "D") AndAlso x.vIdWebAdic > 0)
                 If Not f.fotoReal Is Nothing Then lstFiles.Add(New [file] With {.Foto = f, .field_name = "Product.DeletedMediaIds", .bytes = f.fotoReal, .file_name = f.vAdicNombreArchivo})
             Next
 
@@ -1247,7 +1253,7 @@ Public Class ent_zalritix
                 If Me.specialPrice IsNot Nothing Then .Add("Product.specialPrice", Me.specialPrice)
                 If Me.specialPriceStart IsNot Nothing Then .Add("Product.specialPriceStart", Me.specialPriceStart)
                 If Me.specialPriceEnd IsNot Nothing Then .Add("Product.specialPriceEnd", Me.specialPriceEnd)
-                If Me.isVisibleIndividually IsNot Nothing Then .Add("Producto.isVisibleIndividually", CType(Me.isVisibleIndividually, Boolean))
+                If Me.isVisibleIndividually IsNot Nothing Then .Add("Product.isVisibleIndividually", CType(Me.isVisibleIndividually, Boolean))
                 If Me.isCallForPricing IsNot Nothing Then .Add("Product.isCallForPricing", Me.isCallForPricing)
                 If Me.isAllowToOrder IsNot Nothing Then .Add("Product.IsAllowToOrder", Me.isAllowToOrder)
                 If Me.name IsNot Nothing Then .Add("Product.Name", Me.name)
@@ -1376,7 +1382,7 @@ Public Class ent_zalritix
             End Set
         End Property
 
-        Public Property Id As Integer?
+        Public Property Id As Integer? Implements IWebObject.Id
         Public Property name As String
         Public Property newPrice As Decimal?
         Public Property oldPrice As Decimal?
@@ -1559,7 +1565,7 @@ Public Class ent_zalritix
         End Property
 
 
-        Public Property id As Integer?
+        Public Property id As Integer? Implements IWebObject.Id
         Public Property name As String
         Public Property value As String
         Public Property groupId As Integer?
@@ -1763,7 +1769,7 @@ Public Class ent_zalritix
             End Set
         End Property
 
-        Public Property id As Integer?
+        Public Property id As Integer? Implements IWebObject.Id
         Public Property name As String
 
         Public Property ErpObject As Object Implements IWebObject.ErpObject
@@ -1875,7 +1881,7 @@ Public Class ent_zalritix
             End Set
         End Property
 
-        Public Property id As Integer?
+        Public Property id As Integer? Implements IWebObject.Id
         Public Property name As String
         Public Property displayType As String
         Public Property values As List(Of product_option_value)
@@ -2147,7 +2153,7 @@ Public Class ent_zalritix
             End Set
         End Property
 
-        Public Property Id As Integer?
+        Public Property Id As Integer? Implements IWebObject.Id
         Public Property name As String
         Public Property addressId As Integer?
         Public Property contactName As String
@@ -2316,7 +2322,7 @@ Public Class ent_zalritix
             End Set
         End Property
 
-        Public Property Id As Integer?
+        Public Property Id As Integer? Implements IWebObject.Id
         Public Property description As String
         Public Property isActive As Boolean
         Public Property startOn As Date
@@ -2457,6 +2463,10 @@ Public Class ent_zalritix
             Me.promocion.Update(ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
         End Sub
 
+        Function LoadParameters() As Dictionary(Of String, Object) Implements IWebObject.LoadParameters
+            Return New Dictionary(Of String, Object)
+        End Function
+
         Function GetWebObject() As Object Implements IWebObject.GetWebObject
             ' adicionales holds the quantity fields. Products go in GetWebObjectFull's short
             ' shape.
@@ -2501,7 +2511,7 @@ Public Class ent_zalritix
             End Set
         End Property
 
-        Public Property Id As Integer?
+        Public Property Id As Integer? Implements IWebObject.Id
         Public Property warehouseId As Int32
         Public Property productId As Int32
         Public Property quantity As Int32
@@ -2684,7 +2694,7 @@ Public Class ent_zalritix
             End Set
         End Property
 
-        Public Property Id As Integer?
+        Public Property Id As Integer? Implements IWebObject.Id
         Public Property StateOrProvinceId As Integer
         Public Property Name As String
         Public Property codigoPostal As String
@@ -2799,7 +2809,7 @@ Public Class ent_zalritix
             End Set
         End Property
 
-        Public Property Id As Integer?
+        Public Property Id As Integer? Implements IWebObject.Id
         Public Property CountryId As String
         Public Property CountryCode As String
         Public Property Code As String
@@ -2919,10 +2929,11 @@ Public Class ent_zalritix
             End Set
         End Property
 
-        Public Property Id As Integer?
+        <JsonIgnore>
+        Public Property Id As Integer? Implements IWebObject.Id
         ''' <summary>
-        ''' JsonProperty renames CountryId to "Id" when the whole object is serialized. GetWebObject
-        ''' builds its own shape, so that renaming plays no part there.
+        ''' JsonProperty renames CountryId to "Id" when the whole object is serialized (the ERP's Id
+        ''' is left out of JSON). GetWebObject builds its own shape, so that renaming plays no part there.
         ''' </summary>
         <Newtonsoft.Json.JsonProperty(“Id”)>
         Public Property CountryId As String
@@ -3043,7 +3054,7 @@ Public Class ent_zalritix
         End Sub
 
         Public Property userId As Integer?
-        Public Property tordatias As Decimal?
+        Public Property yc As Decimal?
         Public Property descripcion As String
         Public Property habilitado As Boolean?
         Public Property orderId As Integer?
@@ -3080,7 +3091,17 @@ Public Class ent_zalritix
             End Get
         End Property
 
-        Public Property Id As Integer?
+        Public Property Id As Integer? Implements IWebObject.Id
+
+        Public Property ErpObject As Object Implements IWebObject.ErpObject
+            Get
+                ' Both accessors throw, so callers must never read or set ErpObject on this type.
+                Throw New NotImplementedException()
+            End Get
+            Set(value As Object)
+                Throw New NotImplementedException()
+            End Set
+        End Property
 
         Private Property _lstFiles As List(Of [file])
         Public Property lstFiles As List(Of [file]) Implements IWebObject.lstFiles
@@ -3132,13 +3153,13 @@ Public Class ent_zalritix
         End Function
 
         ''' <summary>
-        ''' The body carries userId, tordatias, descripcion and habilitado. tordatiasUser and the
+        ''' The body carries userId, yc, descripcion and habilitado. tordatiasUser and the
         ''' order fields are not part of it.
         ''' </summary>
         Public Function GetWebObject() As Object Implements IWebObject.GetWebObject
             Return New With {
                 Me.userId,
-                Me.tordatias,
+                Me.yc,
                 Me.descripcion,
                 Me.habilitado
             }
@@ -3173,7 +3194,7 @@ Public Class ent_zalritix
             End Set
         End Property
 
-        Public Property Id As Integer?
+        Public Property Id As Integer? Implements IWebObject.Id
         Public Property title As String
         Public Property slug As String
         Public Property isActive As Boolean
@@ -3290,7 +3311,7 @@ Public Class ent_zalritix
         Implements IWebObject
 
         Private _sendEmailProducts As sendEmailProducts
-        Public Property Id As Integer?
+        Public Property Id As Integer? Implements IWebObject.Id
         Public Property emailSubject As String
         Public Property productsSubtitle As String
         Public Property description As String
@@ -3406,6 +3427,8 @@ Public Class ent_zalritix
     ''' </summary>
     Public Interface IWebObject
 
+        ''' <summary>The object's id in the store (PUT and change-status calls put it in the URL).</summary>
+        Property Id As Integer?
         Property ErpObject As Object
         Property lstFiles As List(Of [file])
         Property lstFilesToDelete As List(Of [file])

@@ -1,0 +1,85 @@
+Imports MySql.Data.MySqlClient
+
+Namespace modEntities
+    ''' <summary>A person or company: client, supplier or user of the ERP.</summary>
+    Public Class entidad
+        Inherits ClsAdicionales
+        Public Property apellido As String = ""
+        Public Property nombre As String = ""
+        ''' <summary>The tax condition: "CONSUMIDOR FINAL", "MONOTRIBUTISTA", "RESPONSABLE INSCRIPTO", "EXENTO".</summary>
+        Public Property iva As String = ""
+
+        Private Const COLUMNAS As String = "id, apellido, nombre, iva"
+
+        Private Sub Cargar(dr As IDataRecord)
+            id = CInt(dr("id"))
+            apellido = CStr(dr("apellido"))
+            nombre = CStr(dr("nombre"))
+            iva = CStr(dr("iva"))
+        End Sub
+
+        ''' <summary>Reads the row again, on the session's connection and transaction.</summary>
+        Public Sub Refresh()
+            ClsBaseDatos.Leer("SELECT " & COLUMNAS & " FROM entidad WHERE id = @p0", ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn, AddressOf Cargar, id)
+        End Sub
+
+        Public ReadOnly Property ApeyNom As String
+            Get
+                Return (apellido & " " & nombre).Trim
+            End Get
+        End Property
+
+        ''' <summary>The first of its mail addresses (table mail), or "".</summary>
+        Public ReadOnly Property v_FirstMail As String
+            Get
+                Dim s As String = ""
+                ClsBaseDatos.Leer("SELECT direccion, dominio FROM mail WHERE entidad_id = @p0 ORDER BY id LIMIT 1", ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn,
+                                  Sub(dr) s = CStr(dr("direccion")) & "@" & CStr(dr("dominio")), id)
+                Return s
+            End Get
+        End Property
+
+        ''' <summary>The first of its phones (table telefono), area code and number, or "".</summary>
+        Public ReadOnly Property v_FirstTelefono As String
+            Get
+                Dim s As String = ""
+                ClsBaseDatos.Leer("SELECT cod_area, numero FROM telefono WHERE entidad_id = @p0 ORDER BY id LIMIT 1", ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn,
+                                  Sub(dr) s = (CStr(dr("cod_area")) & " " & CStr(dr("numero"))).Trim, id)
+                Return s
+            End Get
+        End Property
+
+        ''' <summary>The tax condition as the web store numbers it: 1 consumidor final, 2 monotributista, 3 responsable inscripto, 4 exento, 0 other.</summary>
+        Public ReadOnly Property vIvaCondition As Integer
+            Get
+                Select Case iva
+                    Case "CONSUMIDOR FINAL" : Return 1
+                    Case "MONOTRIBUTISTA" : Return 2
+                    Case "RESPONSABLE INSCRIPTO" : Return 3
+                    Case "EXENTO" : Return 4
+                End Select
+                Return 0
+            End Get
+        End Property
+
+        ''' <summary>The entity's id in the web store (0: none).</summary>
+        Public Property vIdWebAdic As Integer
+            Get
+                Return CInt(Val(getAdicional("ID WEB")))
+            End Get
+            Set(value As Integer)
+                setAdicional("ID WEB", value)
+            End Set
+        End Property
+
+        ''' <summary>The same web id as vIdWebAdic, under the name that the web objects read.</summary>
+        Public Property id_web As Integer
+            Get
+                Return vIdWebAdic
+            End Get
+            Set(value As Integer)
+                vIdWebAdic = value
+            End Set
+        End Property
+    End Class
+End Namespace

@@ -1,0 +1,40 @@
+Imports MySql.Data.MySqlClient
+
+Namespace modEntities
+    ''' <summary>A country.</summary>
+    Public Class pais
+        Inherits ClsAdicionales
+        Public Property nombre As String = ""
+
+        Private Const COLUMNAS As String = "id, nombre"
+
+        Private Sub Cargar(dr As IDataRecord)
+            id = CInt(dr("id"))
+            nombre = CStr(dr("nombre"))
+        End Sub
+
+        Public Shared Function FillList(conn As MySqlConnection, Optional trn As MySqlTransaction = Nothing) As List(Of pais)
+            Return ClsBaseDatos.Lista(Of pais)("SELECT " & COLUMNAS & " FROM pais ORDER BY nombre", conn, trn, Sub(o, dr) o.Cargar(dr))
+        End Function
+
+        ''' <summary>Reads the row again, on the session's connection and transaction.</summary>
+        Public Sub Refresh()
+            ClsBaseDatos.Leer("SELECT " & COLUMNAS & " FROM pais WHERE id = @p0", ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn, AddressOf Cargar, id)
+        End Sub
+
+        Public Sub Update(conn As MySqlConnection, Optional trn As MySqlTransaction = Nothing)
+            ClsBaseDatos.Ejecutar("UPDATE pais SET nombre = @p0 WHERE id = @p1", conn, trn, nombre, id)
+            GuardarAdicionales(conn, trn)
+        End Sub
+
+        ''' <summary>The country's id in the web store, as text ("": not sent yet).</summary>
+        Public Property vIdWebAdic As String
+            Get
+                Return getAdicional("ID WEB")
+            End Get
+            Set(value As String)
+                setAdicional("ID WEB", value)
+            End Set
+        End Property
+    End Class
+End Namespace
