@@ -1,0 +1,125 @@
+Imports System.Net
+Imports modEntities
+Imports modWebServices
+Imports Newtonsoft.Json.Linq
+
+''' <summary>The store sync (api_zalritix) against MariaDB and the web store's stand-in (stubs/TiendaWeb.vb).</summary>
+<Collection("db")>
+Public Class TiendaWebTests
+    Private Shared ReadOnly Tablas As String() = {"adicional", "rubro", "marca", "pais", "provincia", "localidad", "sucursal", "sector", "deposito", "entidad",
+        "mail", "telefono", "usuario", "carrito", "promocion_categoria", "promocion", "promocion_linea", "producto", "producto_lote", "producto_sucursal",
+        "producto_cantidad", "producto_stk", "combo", "combo_producto", "propiedad", "propiedad_valor", "propiedad_producto", "foto", "parametro"}
+
+    Public Sub New()
+        Db.Limpiar(Tablas)
+        Dim e = ClsEnumerados.Instancia
+        e.lstMarca = Nothing : e.lstPromocionLinea = Nothing : e.lst_Rubro = Nothing : e.Paises = Nothing : e.Provincias = Nothing
+        e.Localidades = Nothing : e.lst_PropiedadActivas = Nothing : e.lst_Deposito = Nothing : e.lst_DepositoSucursal = Nothing : e.lst_Usuario = Nothing
+        ClsVariablesSesion.Instancia.Sucursal = New sucursal
+        parametro.SetValor("PREFIJO URL", Db.Stubs & "/store", "", 0, ClsEnumerados.Acceso.Web, "WEB")
+        Using c As New WebClient
+            c.UploadString(Db.Stubs & "/store/_reiniciar", "")
+        End Using
+    End Sub
+
+    ''' <summary>Inserts a row and gives its id.</summary>
+    Private Shared Function Fila(sql As String, ParamArray valores() As Object) As Integer
+        Return CInt(Db.Valor(sql & "; SELECT LAST_INSERT_ID()", valores))
+    End Function
+
+    Private Shared Sub Adic(tabla As String, id As Integer, clave As String, valor As Object)
+        Db.Valor("REPLACE INTO adicional (tabla, registro_id, clave, valor) VALUES (@p0, @p1, @p2, @p3)", tabla, id, clave, CStr(valor))
+    End Sub
+
+    Private Shared Function AdicDe(tabla As String, id As Integer, clave As String) As String
+        Return CStr(Db.Valor("SELECT valor FROM adicional WHERE tabla = @p0 AND registro_id = @p1 AND clave = @p2", tabla, id, clave))
+    End Function
+
+    ''' <summary>What the stand-in holds: recursos, stock, depositoProductos, mails and recibido (every request).</summary>
+    Private Shared Function Tienda() As JObject
+        Using c As New WebClient With {.Encoding = Text.Encoding.UTF8}
+            Return JObject.Parse(c.DownloadString(Db.Stubs & "/store/_estado"))
+        End Using
+    End Function
+
+    Private Shared Function Recurso(nombre As String) As List(Of JObject)
+        Dim r = Tienda()("recursos")(nombre)
+        Return If(r Is Nothing, New List(Of JObject), r.Cast(Of JObject).ToList)
+    End Function
+
+    ''' <summary>The requests that the stand-in got, "METHOD /path?query", in order.</summary>
+    Private Shared Function Pedidos() As List(Of String)
+        Return Tienda()("recibido").Select(Function(x) x("metodo").ToString & " " & x("ruta").ToString).ToList
+    End Function
+
+    <Fact>
+    Public Sub S1_TokenIsRenewedInPlaceAndABadPasswordThrows()
+        Dim t As New api_zalritix.jsToken
+        Assert.False(t.isValid)
+        api_zalritix.jsToken.RenewToken(t)
+        Assert.Equal("Bearer", t.token_type)
+        Assert.True(t.isValid)
+        Dim primero = t.access_token
+        t.Refresh()
+        Assert.NotEqual(primero, t.access_token)
+        Dim form = Tienda()("recibido").Last()("form")
+        Assert.Equal("admin@SimplCommerce.com", form("username")(0).ToString)
+        Assert.Equal("ro.client", form("client_id")(0).ToString)
+
+        parametro.SetValor("SimplCommerce.password", "otra", "password", 0, ClsEnumerados.Acceso.Web, "SimplCommerce")
+        Assert.Throws(Of WebException)(Sub() api_zalritix.jsToken.getNewToken())
+    End Sub
+
+    <Fact>
+    Public Sub S2_CategorySendsItsParentFirstThenUpdatesByPut()
+        Dim padre = Fila("INSERT INTO rubro (descripcion, orden) VALUES ('Almacen', 1)")
+        Dim hijo = Fila("INSERT INTO rubro (descripcion, orden, rubro_padre_id) VALUES ('Bebidas', 2, @p0)", padre)
+        Adic("rubro", hijo, "EN MENU WEB", "1")
+        Dim errores = ""
+
+        api_zalritix.SendCategory(ClsEnumerados.Instancia.lst_Rubro.Find(Function(r) r.id = hijo), errores)
+
+        Assert.Equal("", errores)
+        Dim cats = Recurso("categories")
+        Dim webPadre = CInt(AdicDe("rubro", padre, "ID WEB")), webHijo = CInt(AdicDe("rubro", hijo, "ID WEB"))
+        Assert.Equal("Almacen", cats.Single(Function(c) CInt(c("id")) = webPadre)("name").ToString)
+        Dim c2 = cats.Single(Function(c) CInt(c("id")) = webHijo)
+        Assert.Equal(webPadre, CInt(c2("parentId")))
+        Assert.True(CBool(c2("includeInMenu")))
+        Assert.Equal(New String() {"POST /api/categories", "POST /api/categories"}, Pedidos().Where(Function(p) p.Contains("categories")).ToArray)
+
+        ClsEnumerados.Instancia.lst_Rubro = Nothing
+        api_zalritix.SendCategories(ClsEnumerados.Instancia.lst_Rubro, errores)
+        Assert.Equal($"PUT /api/categories/{webHijo}", Pedidos().Last)
+        Assert.Equal(2, Recurso("categories").Count)
+    End Sub
+
+    <Fact>
+    Public Sub S3_BrandIsPostedThenPutAndAFailedPutLeavesTheRowAndReportsIt()
+        Dim id = Fila("INSERT INTO marca (descripcion) VALUES ('Gran Marca')")
+        Fila("INSERT INTO marca (descripcion, baja) VALUES ('Vieja', 1)")
+        Dim errores = ""
+        Dim lst = ClsEnumerados.Instancia.lstMarca.FindAll(Function(x) Not x.v_Baja)
+
+        Dim res = api_zalritix.SendBrands(lst, False, errores)
+
+        Assert.Contains("Se crearon 1 de 1", res)
+        Dim web = CInt(AdicDe("marca", id, "ID WEB"))
+        Dim b = Recurso("brands").Single
+        Assert.Equal(web, CInt(b("id")))
+        Assert.Equal("Gran_Marca", b("slug").ToString)
+
+        lst(0).descripcion = "Gran Marca SA"
+        api_zalritix.SendBrand(lst(0), errores)
+        Assert.Equal("", errores)
+        Assert.Equal($"PUT /api/brands/{web}", Pedidos().Last)
+        Assert.Equal("Gran Marca SA", Recurso("brands").Single()("name").ToString)
+
+        lst(0).vIdWebAdic = 999
+        res = api_zalritix.SendBrand(lst(0), errores)
+        Assert.Contains("se modificaron 0 de 1", res)
+        Assert.Equal("No se pudieron enviar los datos de la marca: Gran Marca SA.", errores)
+        Assert.Equal(web.ToString, AdicDe("marca", id, "ID WEB"))
+    End Sub
+
+End Class
