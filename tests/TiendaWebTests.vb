@@ -47,9 +47,9 @@ Public Class TiendaWebTests
         Return If(r Is Nothing, New List(Of JObject), r.Cast(Of JObject).ToList)
     End Function
 
-    ''' <summary>The requests that the stand-in got, "METHOD /path?query", in order.</summary>
+    ''' <summary>The requests that the stand-in got but the logins, "METHOD /path?query", in order.</summary>
     Private Shared Function Pedidos() As List(Of String)
-        Return Tienda()("recibido").Select(Function(x) x("metodo").ToString & " " & x("ruta").ToString).ToList
+        Return Tienda()("recibido").Select(Function(x) x("metodo").ToString & " " & x("ruta").ToString).Where(Function(x) x <> "POST /connect/token").ToList
     End Function
 
     <Fact>
@@ -120,6 +120,84 @@ Public Class TiendaWebTests
         Assert.Contains("se modificaron 0 de 1", res)
         Assert.Equal("No se pudieron enviar los datos de la marca: Gran Marca SA.", errores)
         Assert.Equal(web.ToString, AdicDe("marca", id, "ID WEB"))
+    End Sub
+
+    <Fact>
+    Public Sub S4_CouponLinesOfOneCodeGoAsOneCartRule()
+        Dim ent = Fila("INSERT INTO entidad (apellido, nombre) VALUES ('Perez', 'Ana')")
+        Adic("entidad", ent, "ID WEB", 77)
+        Dim prod = Fila("INSERT INTO producto (descripcion) VALUES ('Yerba')")
+        Adic("producto", prod, "ID WEB", 55)
+        Dim promo = Fila("INSERT INTO promocion (descripcion, fecha_inicio, fecha_fin) VALUES ('Verano', '2025-01-01', '2025-03-31')")
+        Dim l1 = Fila("INSERT INTO promocion_linea (promocion_id, descripcion, aplicable, codigo, tipo, descuento, tope, producto_id) " &
+                      "VALUES (@p0, 'Yerba 10%', 'FACTURA', 'VERANO10', 'PORCENTAJE', 10, 500, @p1)", promo, prod)
+        Dim l2 = Fila("INSERT INTO promocion_linea (promocion_id, descripcion, aplicable, codigo, tipo, descuento, entidad_id) " &
+                      "VALUES (@p0, 'Ana 10%', 'FACTURA', 'VERANO10', 'PORCENTAJE', 10, @p1)", promo, ent)
+        Dim l3 = Fila("INSERT INTO promocion_linea (promocion_id, descripcion, aplicable) VALUES (@p0, 'Sin cupon', 'FACTURA')", promo)
+        Adic("promocion_linea", l1, "LIMITE USO TOTAL", 100)
+        Dim errores = ""
+        Dim lst = ClsEnumerados.Instancia.lstPromocionLinea.FindAll(Function(x) Not String.IsNullOrWhiteSpace(x.codigo) AndAlso Not x.Promocion.vDadaDeBaja)
+
+        Dim res = api_zalritix.SendCartRules(lst, errores)
+
+        Assert.Contains("Se crearon 1 de 1 registros, y se modificaron 1 de 1", res)
+        Dim regla = Recurso("cart-rules").Single
+        Assert.Equal({"VERANO10", "by_percent", "Verano", "2025-01-01", "2025-03-31"},
+                     {regla("couponCode"), regla("ruleToApply"), regla("name"), regla("startOn"), regla("endOn")}.Select(Function(x) x.ToString))
+        Assert.Equal(55, CInt(regla("products")(0)("id")))
+        Assert.Equal(77, CInt(regla("userIds")(0)))
+        Assert.Equal(100, CInt(regla("usageLimitPerCoupon")))
+        Assert.Equal({regla("id").ToString, regla("id").ToString, Nothing}, {AdicDe("promocion_linea", l1, "ID WEB"), AdicDe("promocion_linea", l2, "ID WEB"), AdicDe("promocion_linea", l3, "ID WEB")})
+        Assert.Equal($"PUT /api/cart-rules/{regla("id")}", Pedidos().Last)
+    End Sub
+
+    <Fact>
+    Public Sub S5_DistrictSendsItsProvinceAndCountryFirst()
+        Dim pa = Fila("INSERT INTO pais (nombre) VALUES ('Argentina')")
+        Dim pr = Fila("INSERT INTO provincia (nombre, pais_id) VALUES ('Buenos Aires', @p0)", pa)
+        Dim lo = Fila("INSERT INTO localidad (nombre, cp, provincia_id) VALUES ('La Plata', '1900', @p0)", pr)
+        Dim errores = ""
+
+        api_zalritix.SendDistrict(ClsEnumerados.Instancia.Localidades.Single, errores)
+
+        Assert.Equal("", errores)
+        Assert.Equal({"POST /api/countries", "POST /api/states-provinces", "POST /api/districts"}, Pedidos())
+        Dim pais = Recurso("countries").Single, prov = Recurso("states-provinces").Single, loc = Recurso("districts").Single
+        Assert.Equal({"AR", "ARG", "Argentina"}, {pais("code"), pais("code3"), pais("name")}.Select(Function(x) x.ToString))
+        Assert.Equal(pais("id").ToString, prov("countryId").ToString)
+        Assert.Equal(CInt(prov("id")), CInt(loc("stateOrProvinceId")))
+        Assert.Equal("1900", loc("codigoPostal").ToString)
+        Assert.Equal({pais("id").ToString, prov("id").ToString, loc("id").ToString},
+                     {AdicDe("pais", pa, "ID WEB"), AdicDe("provincia", pr, "ID WEB"), AdicDe("localidad", lo, "ID WEB")})
+
+        api_zalritix.SendCountries(ClsEnumerados.Instancia.Paises, errores)
+        Assert.Equal($"PUT /api/countries/{pais("id")}", Pedidos().Last)
+        Assert.Equal("", errores)
+    End Sub
+
+    <Fact>
+    Public Sub S6_OnlineUserIsPostedOnceThenPutAndReadBack()
+        Dim ent = Fila("INSERT INTO entidad (apellido, nombre, iva) VALUES ('Gomez', 'Luis', 'MONOTRIBUTISTA')")
+        Fila("INSERT INTO mail (entidad_id, direccion, dominio) VALUES (@p0, 'luis', 'example.com')", ent)
+        Fila("INSERT INTO telefono (entidad_id, cod_area, numero) VALUES (@p0, '221', '4567890')", ent)
+        Dim u = Fila("INSERT INTO usuario (usuario, sistema, activo, entidad_id) VALUES ('luis', 'VENTA ONLINE', 1, @p0)", ent)
+        Fila("INSERT INTO usuario (usuario, sistema, activo) VALUES ('caja', 'ERP', 1)")
+        Dim errores = ""
+        Dim lst = ClsEnumerados.Instancia.lst_Usuario.FindAll(Function(x) x.sistema = "VENTA ONLINE" AndAlso x.activo)
+
+        api_zalritix.SendUsers(lst, True, errores)
+
+        Dim web = CInt(AdicDe("usuario", u, "ID WEB"))
+        Dim usr = Recurso("users").Single
+        Assert.Equal(web, CInt(usr("id")))
+        Assert.Equal({"luis@example.com", "Gomez Luis", "221 4567890", "2"}, {usr("email"), usr("fullName"), usr("phoneNumber"), usr("ivaCondition")}.Select(Function(x) x.ToString))
+
+        api_zalritix.SendUser(lst(0), errores)
+        Assert.Equal("", errores)
+        Assert.Equal($"PUT /api/users/{web}", Pedidos().Last)
+
+        Assert.Equal("luis@example.com", api_zalritix.getUsers(Date.Today).Single.email)
+        Assert.Equal("Luis", api_zalritix.getUser(web).name)
     End Sub
 
 End Class
