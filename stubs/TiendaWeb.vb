@@ -159,6 +159,9 @@ Namespace Stubs
                 If nombre Is Nothing Then Continue For
                 If archivo IsNot Nothing Then
                     p.Archivos.Add(Tuple.Create(nombre, archivo, latin.GetBytes(contenido)))
+                ElseIf nombre = "application/json" Then
+                    ' A JSON body sent together with files travels as a part named by its type.
+                    p.Json = JToken.Parse(Encoding.UTF8.GetString(latin.GetBytes(contenido)))
                 Else
                     If Not p.Form.ContainsKey(nombre) Then p.Form(nombre) = New List(Of String)
                     p.Form(nombre).Add(Encoding.UTF8.GetString(latin.GetBytes(contenido)))
@@ -180,7 +183,7 @@ Namespace Stubs
         ''' <summary>A form value as JSON: numbers, true/false and JSON text as such, the rest as text.</summary>
         Private Shared Function Valor(s As String) As JToken
             Dim l As Long, d As Decimal
-            If Long.TryParse(s, l) Then Return l
+            If Long.TryParse(s, l) AndAlso l.ToString = s Then Return l
             If Decimal.TryParse(s, Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture, d) Then Return d
             If s.Equals("true", StringComparison.OrdinalIgnoreCase) Then Return True
             If s.Equals("false", StringComparison.OrdinalIgnoreCase) Then Return False
@@ -202,6 +205,8 @@ Namespace Stubs
                 Next
             End If
             For Each kv In p.Form
+                ' Like the store's model binding, a field of another object than Product is not read.
+                If kv.Key.Contains(".") AndAlso Not kv.Key.StartsWith("Product.") Then Continue For
                 Dim k = Clave(kv.Key)
                 If k.EndsWith("Ids") OrElse kv.Value.Count > 1 Then
                     o(k) = New JArray(kv.Value.Select(Function(v) Valor(v)))

@@ -200,4 +200,51 @@ Public Class TiendaWebTests
         Assert.Equal("Luis", api_zalritix.getUser(web).name)
     End Sub
 
+    <Fact>
+    Public Sub S7_ProductGoesWithBrandCategoryPhotosOptionsVariationsAndAttributes()
+        Dim marca = Fila("INSERT INTO marca (descripcion) VALUES ('Acme')")
+        Dim rubro = Fila("INSERT INTO rubro (descripcion) VALUES ('Ropa')")
+        Dim variacion = Fila("INSERT INTO propiedad (nombre) VALUES ('VARIACION')")
+        Dim rojo = Fila("INSERT INTO propiedad_valor (propiedad_id, nombre) VALUES (@p0, 'Rojo')", variacion)
+        Dim alto = Fila("INSERT INTO propiedad (nombre, visibilidad) VALUES ('Medidas | Alto', 'HOME')")
+        Dim padre = Fila("INSERT INTO producto (descripcion, detalles, cod_bar, precio_vta, marca_id, rubro_id) VALUES ('Remera', @p0, '779001', 1000, @p1, @p2)", "Algodon" & vbLf & "Talle M", marca, rubro)
+        Fila("INSERT INTO propiedad_producto (producto_id, propiedad_id, valor) VALUES (@p0, @p1, '70 cm')", padre, alto)
+        For Each color In {"Rojo", "Azul"}
+            Dim hijo = Fila("INSERT INTO producto (descripcion, cod_bar, precio_vta, padre_producto_id) VALUES (@p0, @p1, 1000, @p2)", "Remera | " & color, "779001" & color, padre)
+            Fila("INSERT INTO propiedad_producto (producto_id, propiedad_id, propiedad_valor_id, valor) VALUES (@p0, @p1, @p2, @p3)", hijo, variacion, rojo, color)
+        Next
+        Dim imagen = Fila("INSERT INTO foto (producto_id, orden, foto, foto_real) VALUES (@p0, 1, @p1, @p2)", padre, New Byte() {1, 2}, New Byte() {1, 2, 3, 4})
+        Adic("foto", imagen, "NOMBRE", "remera.png")
+        Dim ficha = Fila("INSERT INTO foto (producto_id, orden, foto_real) VALUES (@p0, 2, @p1)", padre, New Byte() {5, 6, 7})
+        Adic("foto", ficha, "NOMBRE", "ficha.pdf")
+        Dim errores = ""
+
+        api_zalritix.SendProduct(producto.FillListByFilter(ClsVariablesSesion.Instancia.getConn, New List(Of Integer) From {rubro}).Find(Function(x) x.id = padre), errores)
+
+        Assert.Equal("", errores)
+        Dim web = CInt(AdicDe("producto", padre, "ID WEB"))
+        Assert.Equal({"POST /api/brands", "POST /api/categories", "POST /api/product-options", "POST /api/product-attribute-groups", "POST /api/product-attributes",
+                      "POST /api/products", $"PUT /api/products/editar-opciones/{web}", $"PUT /api/products/editar-variaciones/{web}", $"GET /api/products/{web}",
+                      $"PUT /api/products/editar-atributos/{web}"}, Pedidos())
+        Dim p = Recurso("products").Single
+        Assert.Equal({"Remera", "779001", "True", "True", "Algodon<br/>Talle M"},
+                     {p("name"), p("sku"), p("isVisibleIndividually"), p("isPublished"), p("description")}.Select(Function(x) x.ToString))
+        Assert.Equal(1000D, CDec(p("price")))
+        Assert.Equal(Recurso("brands").Single()("id"), p("brandId"))
+        Assert.Equal(Recurso("categories").Single()("id"), p("categoryIds")(0))
+        Assert.Equal("remera.png", p("productImages").Single()("caption").ToString)
+        Assert.Single(p("productDocuments"))
+        Assert.Equal({"Rojo", "Azul"}, p("options").Single()("values").Select(Function(v) v("key").ToString))
+        Assert.Equal({"Rojo", "Azul"}, p("variations").Select(Function(v) v("normalizedName").ToString))
+        Assert.Equal({"Alto", "70 cm"}, {p("attributes").Single()("name").ToString, p("attributes").Single()("value").ToString})
+        Assert.Equal(p("productImages").Single()("id").ToString, AdicDe("foto", imagen, "ID WEB"))
+        Assert.Equal(Recurso("product-attribute-groups").Single()("id").ToString, AdicDe("propiedad", alto, "ID WEB GRUPO"))
+
+        Dim leido = api_zalritix.getProduct(web)
+        Assert.Equal("Remera", leido.name)
+        leido.isPublished = False
+        api_zalritix.ChangeStatusProduct(leido, errores)
+        Assert.False(CBool(Recurso("products").Single()("isPublished")))
+    End Sub
+
 End Class

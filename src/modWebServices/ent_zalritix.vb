@@ -1234,6 +1234,7 @@ Public Class ent_zalritix
 
         Sub UpdateIdWeb(ByVal idWeb As Integer) Implements IWebObject.UpdateIdWeb
             Me.producto.vIdWebAdic = idWeb
+            Me.Id = idWeb
             Me.producto.Update(ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
         End Sub
 
