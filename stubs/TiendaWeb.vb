@@ -228,10 +228,13 @@ Namespace Stubs
             Return id IsNot Nothing AndAlso id.Type <> JTokenType.Null AndAlso Tabla(nombre).ContainsKey(CInt(Val(id.ToString)))
         End Function
 
-        Private Function Crear(nombre As String, o As JObject) As JObject
-            ultimoId(nombre) = If(ultimoId.ContainsKey(nombre), ultimoId(nombre), 0) + 1
-            o("id") = ultimoId(nombre)
-            Tabla(nombre)(ultimoId(nombre)) = o
+        ''' <summary>Stores a new row under the id asked for where it is free (the ERP's own id of a place), else under the next id.</summary>
+        Private Function Crear(nombre As String, o As JObject, Optional idPedido As Integer = 0) As JObject
+            Dim ultimo = If(ultimoId.ContainsKey(nombre), ultimoId(nombre), 0)
+            Dim id = If(idPedido > 0 AndAlso Not Tabla(nombre).ContainsKey(idPedido), idPedido, ultimo + 1)
+            ultimoId(nombre) = Math.Max(ultimo, id)
+            o("id") = id
+            Tabla(nombre)(id) = o
             Return o
         End Function
 
@@ -261,13 +264,15 @@ Namespace Stubs
                 Return
             End If
 
-            ' The row's id is the store's: an id sent in the body (an ERP id, or a country's code) is kept as "code".
+            ' A numeric id in the body of a new row (the ERP's id of a town or province) becomes the row's id
+            ' where it is free; a text one (a country's code) is kept as "code".
+            Dim idPedido = If(d("id") IsNot Nothing AndAlso IsNumeric(d("id").ToString), CInt(Val(d("id").ToString)), 0)
             If d("id") IsNot Nothing AndAlso d("id").Type = JTokenType.String AndAlso Not IsNumeric(d("id").ToString) Then d("code") = d("id")
             d.Remove("id")
             d("latestUpdatedOn") = Date.Now.ToString("s")
             If p.Metodo = "POST" AndAlso idTexto = "" Then
                 d("createdOn") = d("latestUpdatedOn")
-                Dim o = Crear(nombre, d)
+                Dim o = Crear(nombre, d, idPedido)
                 If nombre = "products" Then Medios(o, p)
                 ctx.Response.AddHeader("Location", $"{ctx.Request.Url.GetLeftPart(UriPartial.Authority)}/{Prefijo}/api/{nombre}/{o("id")}")
                 Http.Json(ctx, 201, o)

@@ -170,8 +170,12 @@ Public Class TiendaWebTests
         Assert.Equal({pais("id").ToString, prov("id").ToString, loc("id").ToString},
                      {AdicDe("pais", pa, "ID WEB"), AdicDe("provincia", pr, "ID WEB"), AdicDe("localidad", lo, "ID WEB")})
 
-        api_zalritix.SendCountries(ClsEnumerados.Instancia.Paises, errores)
-        Assert.Equal($"PUT /api/countries/{pais("id")}", Pedidos().Last)
+        Assert.Equal({pr, lo}, {CInt(prov("id")), CInt(loc("id"))})
+
+        ClsEnumerados.Instancia.Localidades.Single.nombre = "Ciudad de La Plata"
+        api_zalritix.SendDistricts(ClsEnumerados.Instancia.Localidades, errores)
+        Assert.Equal($"PUT /api/districts/{lo}", Pedidos().Last)
+        Assert.Equal("Ciudad de La Plata", Recurso("districts").Single()("name").ToString)
         Assert.Equal("", errores)
     End Sub
 
@@ -245,6 +249,200 @@ Public Class TiendaWebTests
         leido.isPublished = False
         api_zalritix.ChangeStatusProduct(leido, errores)
         Assert.False(CBool(Recurso("products").Single()("isPublished")))
+    End Sub
+
+    <Fact>
+    Public Sub S8_PricesGoInOnePutWithEachProductOnceAndNewProductsFirst()
+        Fila("INSERT INTO producto (descripcion, cod_bar, precio_vta) VALUES ('Yerba', '1', 1000)")
+        Fila("INSERT INTO producto (descripcion, cod_bar, precio_vta) VALUES ('Mate', '2', 300)")
+        Dim lst = producto.FillListByFilter(ClsVariablesSesion.Instancia.getConn, New List(Of Integer) From {0})
+        Dim errores = ""
+        api_zalritix.SendProduct(lst(0), errores)
+        lst(0).vPrecioVta = 1500
+
+        Dim res = api_zalritix.SendProductPrices(lst, errores)
+
+        Assert.Equal("", errores)
+        Assert.Contains("Se crearon 1 y se modificaron 2 registros.", res)
+        Assert.Equal({"POST /api/products", "GET /api/products/1", "POST /api/products", "GET /api/products/2", "PUT /api/product-prices"}, Pedidos())
+        Dim cuerpo = Tienda()("recibido").Last()("json")
+        Assert.Equal({"Yerba", "Mate"}, cuerpo.Select(Function(x) x("name").ToString))
+        Assert.Equal(1500D, api_zalritix.Instance.getProductPrices("").Single(Function(x) x.Id = lst(0).id_web).newPrice)
+        Assert.Equal(300D, CDec(Recurso("products").Single(Function(x) x("name").ToString = "Mate")("price")))
+    End Sub
+
+    <Fact>
+    Public Sub S9_AttributeSendsItsGroupFirstAndOptionsGoAlone()
+        Dim alto = Fila("INSERT INTO propiedad (nombre, visibilidad) VALUES ('Medidas | Alto', 'HOME')")
+        Fila("INSERT INTO propiedad (nombre) VALUES ('Color')")
+        Fila("INSERT INTO propiedad (nombre, activo) VALUES ('Vieja | Talle', 0)")
+        Dim rojo = Fila("INSERT INTO propiedad_valor (propiedad_id, nombre) VALUES (0, 'Rojo')")
+        Dim errores = ""
+        Dim lst = ClsEnumerados.Instancia.lst_PropiedadActivas.Where(Function(p) p.nombre.Contains(ent_zalritix.product_attribute_group.Separador)).ToList
+
+        api_zalritix.SendProductAttributes(lst, errores)
+
+        Assert.Equal("", errores)
+        Assert.Equal({"POST /api/product-attribute-groups", "POST /api/product-attributes"}, Pedidos())
+        Dim grupo = api_zalritix.getProductAttributeGroups.Single, atributo = api_zalritix.getProductAttributes.Single
+        Assert.Equal({"Medidas", "Alto"}, {grupo.name, atributo.name})
+        Assert.Equal(grupo.id, atributo.groupId)
+        Assert.Equal({atributo.id.ToString, grupo.id.ToString}, {AdicDe("propiedad", alto, "ID WEB"), AdicDe("propiedad", alto, "ID WEB GRUPO")})
+
+        api_zalritix.SendProductAttribute(lst.Single, errores)
+        Assert.Equal($"PUT /api/product-attributes/{atributo.id}", Pedidos().Last)
+
+        Dim valor As New propiedad_valor With {.id = rojo}
+        valor.Refresh()
+        api_zalritix.SendProductOption(valor, errores)
+        Assert.Equal("Rojo", Recurso("product-options").Single()("name").ToString)
+        Assert.Equal(Recurso("product-options").Single()("id").ToString, AdicDe("propiedad_valor", rojo, "ID WEB"))
+    End Sub
+
+    ''' <summary>A branch in La Plata with a sale sector and its web warehouse "Salon", and a store sector with "Fondo".</summary>
+    Private Shared Function Sucursal(ByRef deposito As Integer) As Integer
+        Dim pa = Fila("INSERT INTO pais (nombre) VALUES ('Argentina')")
+        Dim pr = Fila("INSERT INTO provincia (nombre, pais_id) VALUES ('Buenos Aires', @p0)", pa)
+        Dim lo = Fila("INSERT INTO localidad (nombre, cp, provincia_id) VALUES ('La Plata', '1900', @p0)", pr)
+        Dim suc = Fila("INSERT INTO sucursal (nombre, telefono, direccion, localidad_id) VALUES ('Centro', '221-4000000', 'Calle 7 nro 1000', @p0)", lo)
+        Dim venta = Fila("INSERT INTO sector (nombre, tipo, sucursal_id) VALUES ('Salon', 'VENTA', @p0)", suc)
+        Dim stock = Fila("INSERT INTO sector (nombre, tipo, sucursal_id) VALUES ('Deposito', 'DEPOSITO', @p0)", suc)
+        deposito = Fila("INSERT INTO deposito (nombre, sector_id) VALUES ('Salon', @p0)", venta)
+        Adic("deposito", deposito, "ES WEB", "1")
+        Fila("INSERT INTO deposito (nombre, sector_id) VALUES ('Fondo', @p0)", stock)
+        Return suc
+    End Function
+
+    <Fact>
+    Public Sub S10_WarehouseSendsItsDistrictFirstAndGetsItsProducts()
+        Dim dep As Integer
+        Sucursal(dep)
+        Dim prod = Fila("INSERT INTO producto (descripcion, cod_bar, precio_vta) VALUES ('Yerba', '1', 1000)")
+        Dim errores = ""
+        Dim lst = ClsEnumerados.Instancia.lst_Deposito.FindAll(Function(x) x.Sector.vEsTipoVenta And x.vEsWebAdic)
+
+        api_zalritix.SendWarehouses(lst, errores)
+
+        Assert.Equal("", errores)
+        Assert.Equal({"POST /api/countries", "POST /api/states-provinces", "POST /api/districts", "POST /api/warehouses"}, Pedidos())
+        Dim w = Recurso("warehouses").Single
+        Assert.Equal({"Salon", "Centro", "Calle 7 nro 1000", "La Plata", "1900"}, {w("name"), w("contactName"), w("addressLine1"), w("city"), w("zipCode")}.Select(Function(x) x.ToString))
+        Assert.Equal(Recurso("districts").Single()("id"), w("districtId"))
+        Assert.Equal(w("id").ToString, AdicDe("deposito", dep, "ID WEB"))
+
+        Dim p = producto.FillListByFilter(ClsVariablesSesion.Instancia.getConn, New List(Of Integer) From {0})
+        api_zalritix.SendProducts(p, errores)
+        api_zalritix.SendWharehouseProducts(lst(0), p, errores)
+        Assert.Equal({CInt(p(0).id_web)}, Tienda()("depositoProductos")(w("id").ToString).Select(Function(x) CInt(x)))
+        api_zalritix.SendAllWarehouseProducts(errores)
+        Assert.Equal($"POST /api/warehouses/{w("id")}/add-all-products", Pedidos().Last)
+    End Sub
+
+    <Fact>
+    Public Sub S11_StockSendsItsWarehouseFirstThenTheDifferenceLessTheReserve()
+        Dim dep As Integer
+        Dim suc = Sucursal(dep)
+        Dim prod = Fila("INSERT INTO producto (descripcion, cod_bar, precio_vta) VALUES ('Yerba', '1', 1000)")
+        Dim errores = ""
+        api_zalritix.SendProduct(producto.FillListByFilter(ClsVariablesSesion.Instancia.getConn, New List(Of Integer) From {0}).Single, errores)
+        Fila("INSERT INTO producto_sucursal (producto_id, sucursal_id, stock_reserva) VALUES (@p0, @p1, 2)", prod, suc)
+        Dim existencia As New npProductoExistencia With {.producto_id = prod, .deposito_id = dep, .cantidad = 12}
+
+        api_zalritix.SendStock(existencia, errores)
+
+        Assert.Equal("", errores)
+        Dim w = CInt(AdicDe("deposito", dep, "ID WEB")), p = CInt(AdicDe("producto", prod, "ID WEB"))
+        Assert.Contains($"GET /api/stocks/stock?warehouseId={w}&productId={p}", Pedidos())
+        Assert.Equal(10, CInt(Tienda()("stock").Single()("quantity")))
+
+        existencia.cantidad = 7
+        api_zalritix.SendStock(existencia, errores)
+        Assert.Equal(-5, CInt(Tienda()("recibido").Last()("json")(0)("adjustedQuantity")))
+        Assert.Equal(5, CInt(Tienda()("stock").Single()("quantity")))
+    End Sub
+
+    <Fact>
+    Public Sub S11_ProductSendsItsItemStockAndTheCombosItsItemsCanMake()
+        Dim dep As Integer
+        ClsVariablesSesion.Instancia.Sucursal = New sucursal With {.id = Sucursal(dep)}
+        parametro.SetValor("STOCK_DE_COMBOS_AUTOMATICO", "1", "", 0, ClsEnumerados.Acceso.ADMINISTRADOR, "WEB")
+        Dim a = Fila("INSERT INTO producto (descripcion, cod_bar, precio_vta, es_producto_stk) VALUES ('Vino', '1', 100, 1)")
+        Fila("INSERT INTO producto_stk (producto_id, deposito_id, cantidad) VALUES (@p0, @p1, 4), (@p0, @p1, 3)", a, dep)
+        Dim b = Fila("INSERT INTO producto (descripcion, cod_bar, precio_vta) VALUES ('Queso', '2', 100)")
+        Fila("INSERT INTO producto_cantidad (producto_id, deposito_id, cantidad) VALUES (@p0, @p1, 5)", b, dep)
+        Dim c = Fila("INSERT INTO producto (descripcion, cod_bar, precio_vta) VALUES ('Picada', '3', 300)")
+        Fila("INSERT INTO producto_cantidad (producto_id, deposito_id, cantidad) VALUES (@p0, @p1, 0)", c, dep)
+        Dim combo = Fila("INSERT INTO combo (producto_id) VALUES (@p0)", c)
+        Fila("INSERT INTO combo_producto (combo_id, producto_id, cantidad) VALUES (@p0, @p1, 2), (@p0, @p2, 1)", combo, a, b)
+        Dim errores = ""
+
+        api_zalritix.SendProducts(producto.FillListByFilter(ClsVariablesSesion.Instancia.getConn, New List(Of Integer) From {0}).FindAll(Function(x) x.id <> b), errores)
+
+        Assert.Equal("", errores)
+        Dim stock = Tienda()("stock").ToDictionary(Function(x) CInt(x("productId")), Function(x) CInt(x("quantity")))
+        Assert.Equal(7, stock(CInt(AdicDe("producto", a, "ID WEB"))))
+        Assert.Equal(3, stock(CInt(AdicDe("producto", c, "ID WEB"))))
+    End Sub
+
+    <Fact>
+    Public Sub S12_PromotionGoesWithItsSentCategoryThenByPut()
+        Dim cat = Fila("INSERT INTO promocion_categoria (descripcion) VALUES ('Ofertas de Verano')")
+        Dim prod = Fila("INSERT INTO producto (descripcion, precio_vta) VALUES ('Yerba', 1000)")
+        Adic("producto", prod, "ID WEB", 55)
+        Dim promo = Fila("INSERT INTO promocion (descripcion, fecha_inicio, fecha_fin) VALUES ('2x1 Yerba', '2025-01-01', '2025-01-31')")
+        Dim l = Fila("INSERT INTO promocion_linea (promocion_id, aplicable, tipo, descuento, producto_id, promocion_categoria_id) " &
+                     "VALUES (@p0, 'FACTURA LINEA CLIENTE', 'PORCENTAJE', 50, @p1, @p2)", promo, prod, cat)
+        Adic("promocion_linea", l, "CANT CADA", 2)
+        Dim pl = ClsEnumerados.Instancia.lstPromocionLinea.Single
+        Dim errores = ""
+
+        api_zalritix.SendPromocionCategoria(pl.Promocion_Categoria, errores)
+        api_zalritix.SendPromocion(pl.Promocion, errores)
+
+        Assert.Equal("", errores)
+        Dim c = Recurso("promocion-categoria").Single, p = Recurso("promociones").Single
+        Assert.Equal({"Ofertas de Verano", "Ofertas_de_Verano"}, {c("title").ToString, c("slug").ToString})
+        Assert.Equal(CInt(c("id")), CInt(Db.Valor("SELECT id_web FROM promocion_categoria WHERE id = @p0", cat)))
+        Assert.Equal({"2x1 Yerba", "porcentaje", "50", "2"}, {p("description"), p("discountType"), p("discountAmount"), p("adicionales")("cantCada")}.Select(Function(x) x.ToString))
+        Assert.Equal(c("id"), p("promocionCategoriaId"))
+        Assert.Equal(55, CInt(p("products").Single()("id")))
+        Assert.Equal(p("id").ToString, AdicDe("promocion", promo, "ID WEB"))
+
+        api_zalritix.SendPromociones(New List(Of promocion) From {pl.Promocion}, errores)
+        Assert.Equal($"PUT /api/promociones/{p("id")}", Pedidos().Last)
+    End Sub
+
+    <Fact>
+    Public Sub S13_PointsOfAnOrderAreReadAndMovedAndProductsMailed()
+        Dim ent = Fila("INSERT INTO entidad (apellido, nombre) VALUES ('Gomez', 'Luis')")
+        Fila("INSERT INTO mail (entidad_id, direccion, dominio) VALUES (@p0, 'luis', 'example.com')", ent)
+        Fila("INSERT INTO usuario (usuario, sistema, activo, entidad_id) VALUES ('luis', 'VENTA ONLINE', 1, @p0)", ent)
+        Fila("INSERT INTO producto (descripcion, precio_vta) VALUES ('Yerba', 1000)")
+        Dim errores = ""
+        api_zalritix.SendUsers(ClsEnumerados.Instancia.lst_Usuario, False, errores)
+        api_zalritix.SendProducts(producto.FillListByFilter(ClsVariablesSesion.Instancia.getConn, New List(Of Integer) From {0}), errores)
+        Dim usr = CInt(Recurso("users").Single()("id")), prod = CInt(Recurso("products").Single()("id"))
+        Dim orden As JObject
+        Using cl As New WebClient
+            cl.Headers(HttpRequestHeader.ContentType) = "application/json"
+            orden = JObject.Parse(cl.UploadString(Db.Stubs & "/store/_orders", $"{{""customerId"": {usr}, ""tordatiasSumados"": 150, ""tordatiasUsados"": 200}}"))
+        End Using
+
+        Dim t = api_zalritix.getTordatiasOrderId(CInt(orden("id")))
+        Assert.Equal({CDec(usr), 150D, 200D}, {CDec(t.tordatiasUser.userId), t.tordatiasUser.tordatiaSumados.Value, t.tordatiasUser.tordatiaUsados.Value})
+
+        api_zalritix.SendTordatiaUser(New ent_zalritix.tordatias With {.userId = usr, .yc = -150, .descripcion = "POR CANCELACIÓN DE ORDER", .habilitado = True}, errores)
+        Assert.Equal("", errores)
+        Assert.Equal(-150D, CDec(Recurso("tordatias-user").Single()("yc")))
+        api_zalritix.SendTordatiaUser(New ent_zalritix.tordatias With {.userId = 999, .yc = 10}, errores)
+        Assert.Equal("No se pudieron enviar los datos de los tordatias del cliente.", errores)
+
+        errores = ""
+        api_zalritix.sendEmailProducts(New ent_zalritix.sendEmailProducts With {.emailSubject = "Para vos", .productsSubtitle = "Te recomendamos", .description = "Hola",
+                                                                                .descriptionToBottom = "Saludos", .customerId = usr, .productsId = New List(Of Integer) From {prod}}, errores)
+        Assert.Equal("", errores)
+        Dim m = Tienda()("mails").Single
+        Assert.Equal({"luis@example.com", "Para vos", "Yerba"}, {m("to"), m("subject"), m("products")(0)}.Select(Function(x) x.ToString))
     End Sub
 
 End Class
