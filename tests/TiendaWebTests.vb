@@ -384,6 +384,35 @@ Public Class TiendaWebTests
         Assert.Equal(3, stock(CInt(AdicDe("producto", c, "ID WEB"))))
     End Sub
 
+    ''' <summary>Runs accion while a timer closes the message boxes that it shows.</summary>
+    Private Shared Sub CerrandoMensajes(accion As Action)
+        Using t As New Windows.Forms.Timer With {.Interval = 300}
+            AddHandler t.Tick, Sub()
+                                   For Each f In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).Where(Function(x) x.GetType.Name.Contains("MessageBox")).ToList
+                                       f.Close()
+                                   Next
+                               End Sub
+            t.Start()
+            accion()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub S11_AllStockSendsTheProductsOfTheSaleWarehousesAndWritesItsReport()
+        Dim dep As Integer
+        Sucursal(dep)
+        Dim prod = Fila("INSERT INTO producto (descripcion, cod_bar, precio_vta) VALUES ('Yerba', '1', 1000)")
+        Fila("INSERT INTO producto (descripcion, cod_bar, precio_vta) VALUES ('Mate', '2', 300)")
+        Fila("INSERT INTO producto_cantidad (producto_id, deposito_id, cantidad) VALUES (@p0, @p1, 4)", prod, dep)
+
+        CerrandoMensajes(Sub() api_zalritix.SendAllStock())
+
+        Assert.Equal("Yerba", Recurso("products").Single()("name").ToString)
+        Assert.Equal(4, CInt(Tienda()("stock").Single()("quantity")))
+        Dim informe = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), "ErroresExpProductos.txt")
+        Assert.StartsWith("Se procesaron 1 registros. Se crearon 1", IO.File.ReadAllText(informe))
+    End Sub
+
     <Fact>
     Public Sub S12_PromotionGoesWithItsSentCategoryThenByPut()
         Dim cat = Fila("INSERT INTO promocion_categoria (descripcion) VALUES ('Ofertas de Verano')")
