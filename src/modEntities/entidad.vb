@@ -1,5 +1,3 @@
-Imports MySql.Data.MySqlClient
-
 Namespace modEntities
     ''' <summary>A person or company: client, supplier or user of the ERP.</summary>
     Public Class entidad

@@ -1,5 +1,3 @@
-Imports MySql.Data.MySqlClient
-
 Namespace modEntities
     ''' <summary>
     ''' The stock of a product kept per item (lot, serial number) in a warehouse. The searches give

@@ -1,5 +1,3 @@
-Imports MySql.Data.MySqlClient
-
 Namespace modEntities
     ''' <summary>A sector of a branch; its tipo says what it does ("VENTA": it sells).</summary>
     Public Class sector

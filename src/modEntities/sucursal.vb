@@ -1,5 +1,3 @@
-Imports MySql.Data.MySqlClient
-
 Namespace modEntities
     ''' <summary>A branch of the company.</summary>
     Public Class sucursal
