@@ -64,7 +64,6 @@ CREATE TABLE sucursal (
 
 CREATE TABLE sector (
     id INT AUTO_INCREMENT PRIMARY KEY,
-    nombre VARCHAR(100) NOT NULL DEFAULT '',
     tipo VARCHAR(50) NOT NULL DEFAULT '',
     sucursal_id INT NOT NULL DEFAULT 0
 );
@@ -98,7 +97,6 @@ CREATE TABLE telefono (
 
 CREATE TABLE usuario (
     id INT AUTO_INCREMENT PRIMARY KEY,
-    usuario VARCHAR(100) NOT NULL DEFAULT '',
     sistema VARCHAR(50) NOT NULL DEFAULT '',
     activo TINYINT(1) NOT NULL DEFAULT 1,
     entidad_id INT NOT NULL DEFAULT 0

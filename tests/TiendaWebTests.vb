@@ -184,8 +184,8 @@ Public Class TiendaWebTests
         Dim ent = Fila("INSERT INTO entidad (apellido, nombre, iva) VALUES ('Gomez', 'Luis', 'MONOTRIBUTISTA')")
         Fila("INSERT INTO mail (entidad_id, direccion, dominio) VALUES (@p0, 'luis', 'example.com')", ent)
         Fila("INSERT INTO telefono (entidad_id, cod_area, numero) VALUES (@p0, '221', '4567890')", ent)
-        Dim u = Fila("INSERT INTO usuario (usuario, sistema, activo, entidad_id) VALUES ('luis', 'VENTA ONLINE', 1, @p0)", ent)
-        Fila("INSERT INTO usuario (usuario, sistema, activo) VALUES ('caja', 'ERP', 1)")
+        Dim u = Fila("INSERT INTO usuario (sistema, activo, entidad_id) VALUES ('VENTA ONLINE', 1, @p0)", ent)
+        Fila("INSERT INTO usuario (sistema, activo) VALUES ('ERP', 1)")
         Dim errores = ""
         Dim lst = ClsEnumerados.Instancia.lst_Usuario.FindAll(Function(x) x.sistema = "VENTA ONLINE" AndAlso x.activo)
 
@@ -305,8 +305,8 @@ Public Class TiendaWebTests
         Dim pr = Fila("INSERT INTO provincia (nombre, pais_id) VALUES ('Buenos Aires', @p0)", pa)
         Dim lo = Fila("INSERT INTO localidad (nombre, cp, provincia_id) VALUES ('La Plata', '1900', @p0)", pr)
         Dim suc = Fila("INSERT INTO sucursal (nombre, telefono, direccion, localidad_id) VALUES ('Centro', '221-4000000', 'Calle 7 nro 1000', @p0)", lo)
-        Dim venta = Fila("INSERT INTO sector (nombre, tipo, sucursal_id) VALUES ('Salon', 'VENTA', @p0)", suc)
-        Dim stock = Fila("INSERT INTO sector (nombre, tipo, sucursal_id) VALUES ('Deposito', 'DEPOSITO', @p0)", suc)
+        Dim venta = Fila("INSERT INTO sector (tipo, sucursal_id) VALUES ('VENTA', @p0)", suc)
+        Dim stock = Fila("INSERT INTO sector (tipo, sucursal_id) VALUES ('DEPOSITO', @p0)", suc)
         deposito = Fila("INSERT INTO deposito (nombre, sector_id) VALUES ('Salon', @p0)", venta)
         Adic("deposito", deposito, "ES WEB", "1")
         Fila("INSERT INTO deposito (nombre, sector_id) VALUES ('Fondo', @p0)", stock)
@@ -445,7 +445,7 @@ Public Class TiendaWebTests
     Public Sub S13_PointsOfAnOrderAreReadAndMovedAndProductsMailed()
         Dim ent = Fila("INSERT INTO entidad (apellido, nombre) VALUES ('Gomez', 'Luis')")
         Fila("INSERT INTO mail (entidad_id, direccion, dominio) VALUES (@p0, 'luis', 'example.com')", ent)
-        Fila("INSERT INTO usuario (usuario, sistema, activo, entidad_id) VALUES ('luis', 'VENTA ONLINE', 1, @p0)", ent)
+        Fila("INSERT INTO usuario (sistema, activo, entidad_id) VALUES ('VENTA ONLINE', 1, @p0)", ent)
         Fila("INSERT INTO producto (descripcion, precio_vta) VALUES ('Yerba', 1000)")
         Dim errores = ""
         api_zalritix.SendUsers(ClsEnumerados.Instancia.lst_Usuario, False, errores)

@@ -2,15 +2,13 @@ Namespace modEntities
     ''' <summary>A sector of a branch; its tipo says what it does ("VENTA": it sells).</summary>
     Public Class sector
         Public Property id As Integer
-        Public Property nombre As String = ""
         Public Property tipo As String = ""
         Public Property sucursal_id As Integer
 
-        Private Const COLUMNAS As String = "id, nombre, tipo, sucursal_id"
+        Private Const COLUMNAS As String = "id, tipo, sucursal_id"
 
         Private Sub Cargar(dr As IDataRecord)
             id = CInt(dr("id"))
-            nombre = CStr(dr("nombre"))
             tipo = CStr(dr("tipo"))
             sucursal_id = CInt(dr("sucursal_id"))
         End Sub

@@ -4,16 +4,14 @@ Namespace modEntities
     ''' <summary>A user of the ERP; the users of the web store have sistema "VENTA ONLINE".</summary>
     Public Class usuario
         Inherits ClsAdicionales
-        Public Property usuario As String = ""
         Public Property sistema As String = ""
         Public Property activo As Boolean
         Public Property entidad_id As Integer
 
-        Private Const COLUMNAS As String = "id, usuario, sistema, activo, entidad_id"
+        Private Const COLUMNAS As String = "id, sistema, activo, entidad_id"
 
         Private Sub Cargar(dr As IDataRecord)
             id = CInt(dr("id"))
-            usuario = CStr(dr("usuario"))
             sistema = CStr(dr("sistema"))
             activo = CBool(dr("activo"))
             entidad_id = CInt(dr("entidad_id"))
@@ -24,7 +22,7 @@ Namespace modEntities
         End Function
 
         Public Sub Update(conn As MySqlConnection, Optional trn As MySqlTransaction = Nothing)
-            ClsBaseDatos.Ejecutar("UPDATE usuario SET usuario = @p0, sistema = @p1, activo = @p2, entidad_id = @p3 WHERE id = @p4", conn, trn, usuario, sistema, activo, entidad_id, id)
+            ClsBaseDatos.Ejecutar("UPDATE usuario SET sistema = @p0, activo = @p1, entidad_id = @p2 WHERE id = @p3", conn, trn, sistema, activo, entidad_id, id)
             GuardarAdicionales(conn, trn)
         End Sub
 
