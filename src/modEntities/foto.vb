@@ -1,91 +1,87 @@
-Imports System.Drawing.Drawing2D
 Imports MySql.Data.MySqlClient
 
 Namespace modEntities
     ''' <summary>
-    ''' A photo or file of a product. The file itself lives on the photo service (ClsFoto): its name
-    ''' and folder there are the extra values NOMBRE and PATH, and its id on the web store is ID_WEB.
-    ''' foto (thumbnail) and fotoReal (original) hold the bytes fetched from the service, and
-    ''' vArchivoAGuardar the bytes still to be uploaded.
+    ''' A photo or file of a product. Its extra values NOMBRE and PATH name the file and its folder
+    ''' (on the photo service, when the ERP uses it); foto is the thumbnail and fotoReal the whole file,
+    ''' and vArchivoAGuardar the bytes still to be uploaded.
     ''' </summary>
     Public Class foto
         Inherits ClsAdicionales
         Public Property producto_id As Integer
-        ''' <summary>The photo was taken off the product (column baja).</summary>
-        Public Property vBaja As Boolean
-        ''' <summary>The state of the row in the list being edited: "D" when it is to be deleted.</summary>
-        Public Property EstadoFila As String = ""
-
+        Public Property orden As Integer
         Public Property foto As Byte()
         Public Property fotoReal As Byte()
+        ''' <summary>The photo was removed from the product (column baja).</summary>
+        Public Property vBaja As Boolean
+        ''' <summary>The row's state in a screen's list ("D": deleted there); not stored.</summary>
+        Public Property EstadoFila As Char
+        ''' <summary>The bytes of a file chosen to be stored, until they are uploaded (not stored here).</summary>
         Public Property vArchivoAGuardar As Byte()
 
-        Private Shared ReadOnly ExtensionesImagen As String() = {"jpg", "jpeg", "png", "gif", "bmp"}
+        Private Const COLUMNAS As String = "id, producto_id, orden, foto, foto_real, baja"
 
+        Private Sub Cargar(dr As IDataRecord)
+            id = CInt(dr("id"))
+            producto_id = CInt(dr("producto_id"))
+            orden = CInt(dr("orden"))
+            foto = If(IsDBNull(dr("foto")), Nothing, CType(dr("foto"), Byte()))
+            fotoReal = If(IsDBNull(dr("foto_real")), Nothing, CType(dr("foto_real"), Byte()))
+            vBaja = CBool(dr("baja"))
+        End Sub
+
+        Public Shared Function FillListByProducto(producto_id As Integer, conn As MySqlConnection, Optional trn As MySqlTransaction = Nothing) As List(Of foto)
+            Return ClsBaseDatos.Lista(Of foto)("SELECT " & COLUMNAS & " FROM foto WHERE producto_id = @p0 ORDER BY orden, id", conn, trn, Sub(o, dr) o.Cargar(dr), producto_id)
+        End Function
+
+        Public Function Insert(conn As MySqlConnection, trn As MySqlTransaction) As Integer
+            id = ClsBaseDatos.Ejecutar("INSERT INTO foto (producto_id, orden, foto, foto_real, baja) VALUES (@p0, @p1, @p2, @p3, @p4)",
+                                       conn, trn, producto_id, orden, foto, fotoReal, vBaja)
+            GuardarAdicionales(conn, trn)
+            Return id
+        End Function
+
+        ''' <summary>Saves the row; bytes set to Nothing (not held in memory) keep what is stored.</summary>
+        Public Sub Update(conn As MySqlConnection, Optional trn As MySqlTransaction = Nothing)
+            ClsBaseDatos.Ejecutar("UPDATE foto SET producto_id = @p0, orden = @p1, foto = COALESCE(@p2, foto), foto_real = COALESCE(@p3, foto_real), baja = @p4 WHERE id = @p5",
+                                  conn, trn, producto_id, orden, foto, fotoReal, vBaja, id)
+            GuardarAdicionales(conn, trn)
+        End Sub
+
+        ''' <summary>The file's name (extra value NOMBRE).</summary>
         Public ReadOnly Property vAdicNombreArchivo As String
             Get
                 Return getAdicional("NOMBRE")
             End Get
         End Property
 
-        Public Property vIdWebAdic As Integer
-            Get
-                Dim idWeb As Integer
-                Integer.TryParse(getAdicional("ID_WEB"), idWeb)
-                Return idWeb
-            End Get
-            Set(value As Integer)
-                setAdicional("ID_WEB", value)
-            End Set
-        End Property
-
-        ''' <summary>True when the file's name has the extension of an image.</summary>
+        ''' <summary>The file is an image, by the extension of its name.</summary>
         Public ReadOnly Property vEsImagen As Boolean
             Get
-                Return ExtensionesImagen.Contains(modFunciones.FuncUtiles.GetExtensionFromPath(vAdicNombreArchivo).ToLower)
+                Return {"jpg", "jpeg", "png", "gif", "bmp", "webp"}.Contains(IO.Path.GetExtension(vAdicNombreArchivo).TrimStart("."c).ToLower)
             End Get
         End Property
 
-        ''' <summary>The icon of a file that is not an image: a page with the file's extension on it.</summary>
+        ''' <summary>The icon that stands for a file that is not an image: a page with the file's extension.</summary>
         Public Function vIconoArchivo(nombreArchivo As String) As Image
-            Dim icono As New Bitmap(64, 64)
-            Using g = Graphics.FromImage(icono)
-                g.SmoothingMode = SmoothingMode.AntiAlias
-                g.Clear(Color.Transparent)
-                Dim hoja = {New Point(12, 4), New Point(40, 4), New Point(52, 16), New Point(52, 60), New Point(12, 60)}
-                g.FillPolygon(Brushes.White, hoja)
-                g.DrawPolygon(Pens.DimGray, hoja)
-                g.DrawLines(Pens.DimGray, {New Point(40, 4), New Point(40, 16), New Point(52, 16)})
-                Using fuente As New Font(FontFamily.GenericSansSerif, 9, FontStyle.Bold)
-                    g.DrawString(modFunciones.FuncUtiles.GetExtensionFromPath(nombreArchivo).ToUpper, fuente, Brushes.SteelBlue,
-                                 New RectangleF(12, 24, 40, 24), New StringFormat With {.Alignment = StringAlignment.Center})
-                End Using
+            Dim bmp As New Bitmap(64, 64)
+            Using g = Graphics.FromImage(bmp), letra As New Font(FontFamily.GenericSansSerif, 11, FontStyle.Bold)
+                g.Clear(Color.White)
+                g.DrawRectangle(Pens.Gray, 8, 2, 47, 59)
+                g.DrawString(IO.Path.GetExtension(If(nombreArchivo, "")).TrimStart("."c).ToUpper, letra, Brushes.DarkBlue, New RectangleF(8, 22, 48, 20),
+                             New StringFormat With {.Alignment = StringAlignment.Center})
             End Using
-            Return icono
+            Return bmp
         End Function
 
-        Private Sub CargarParametros(cmd As MySqlCommand)
-            cmd.Parameters.AddWithValue("@producto_id", producto_id)
-            cmd.Parameters.AddWithValue("@baja", vBaja)
-        End Sub
-
-        Public Function Insert(conn As MySqlConnection, trn As MySqlTransaction) As Integer
-            Using cmd As New MySqlCommand("INSERT INTO foto (producto_id, baja) VALUES (@producto_id, @baja)", conn, trn)
-                CargarParametros(cmd)
-                cmd.ExecuteNonQuery()
-                id = CInt(cmd.LastInsertedId)
-            End Using
-            GuardarAdicionales(conn, trn)
-            Return id
-        End Function
-
-        Public Sub Update(conn As MySqlConnection, Optional trn As MySqlTransaction = Nothing)
-            Using cmd As New MySqlCommand("UPDATE foto SET producto_id = @producto_id, baja = @baja WHERE id = @id", conn, trn)
-                CargarParametros(cmd)
-                cmd.Parameters.AddWithValue("@id", id)
-                cmd.ExecuteNonQuery()
-            End Using
-            GuardarAdicionales(conn, trn)
-        End Sub
+        ''' <summary>The photo's id in the web store (0: not uploaded yet).</summary>
+        Public Property vIdWebAdic As Integer
+            Get
+                Return CInt(Val(getAdicional("ID WEB")))
+            End Get
+            Set(value As Integer)
+                setAdicional("ID WEB", value)
+            End Set
+        End Property
     End Class
 End Namespace
