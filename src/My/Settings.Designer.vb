@@ -165,6 +165,33 @@ Namespace My
                 Return CType(Me("modWebServices_wsZentanixSMS_ZentanixWsdl"),String)
             End Get
         End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://api.openai.com/v1/chat/completions")>  _
+        Public ReadOnly Property modWebServices_OpenAIClient_apiUrl() As String
+            Get
+                Return CType(Me("modWebServices_OpenAIClient_apiUrl"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://api.openai.com/v1")>  _
+        Public ReadOnly Property modWebServices_api_openai_URL_API() As String
+            Get
+                Return CType(Me("modWebServices_api_openai_URL_API"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://203.0.113.10/api/generate")>  _
+        Public ReadOnly Property modWebServices_ollama_ollamaUrl() As String
+            Get
+                Return CType(Me("modWebServices_ollama_ollamaUrl"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 

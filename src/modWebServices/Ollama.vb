@@ -12,7 +12,7 @@ Public Class ollama
     ''' </summary>
     Public Function SendRequest(prompt As String) As String
         ' Configurar la URL de tu servidor de Ollama
-        Dim ollamaUrl As String = "http://203.0.113.10/api/generate"
+        Dim ollamaUrl As String = My.Settings.modWebServices_ollama_ollamaUrl
         Dim client As New RestClient(ollamaUrl)
 
         ' Crear una nueva solicitud
@@ -22,7 +22,7 @@ Public Class ollama
         Dim jsonPayload As String = JsonConvert.SerializeObject(New With {
             .model = "llama3",
             .prompt = prompt,
-            .temperature = 0.7
+            .options = New With {.temperature = 0.7}
         })
 
         ' Agregar los encabezados y el payload JSON

@@ -9,7 +9,7 @@ Namespace modWebServices
 ''' </summary>
 Public Class OpenAIClient
     Private ReadOnly apiKey As String
-    Private ReadOnly apiUrl As String = "https://api.openai.com/v1/chat/completions"
+    Private ReadOnly apiUrl As String = My.Settings.modWebServices_OpenAIClient_apiUrl
 
     ''' <summary>
     ''' The key is read once per instance, so later changes to the variable are not seen by this

@@ -12,7 +12,7 @@ Namespace modWebServices
     ''' </summary>
     Public Class api_openai
 
-        Public Const URL_API As String = "https://api.openai.com/v1"
+        Public Shared ReadOnly URL_API As String = My.Settings.modWebServices_api_openai_URL_API
 
         ''' <summary>Clave de la API de OpenAI, guardada encriptada en el parámetro "OPENAI API KEY".</summary>
         Public Shared ReadOnly Property vApiKey As String
@@ -35,8 +35,12 @@ Namespace modWebServices
         Public Shared ReadOnly Property EstaConfigurado As Boolean
             Get
                 ' This decrypts on every read, with a 20000-iteration key derivation. A plain-text
-                ' value counts as not configured.
-                Return Not String.IsNullOrWhiteSpace(vApiKey)
+                ' value counts as not configured, and so does one that does not decrypt.
+                Try
+                    Return Not String.IsNullOrWhiteSpace(vApiKey)
+                Catch
+                    Return False
+                End Try
             End Get
         End Property
 

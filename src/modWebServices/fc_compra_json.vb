@@ -271,14 +271,12 @@ Public Class fc_compra_json
                 End If
             End Get
         End Property
-        ''' <summary>
-        ''' This has no JsonIgnore, so Json.NET writes it out when a line is serialized.
-        ''' </summary>
+        <JsonIgnore>
         Public ReadOnly Property vImporteSinBonificacion() As String
             Get
                 If Me.vBonificacionDec = 0 Then
                     Return Me.vImporte
-                ElseIf Me.npImporteIncluyeBonificacion Then
+                ElseIf Me.npImporteIncluyeBonificacion AndAlso Me.vBonificacionDec < 100 Then
                     ' Same reverse calculation as vImporteSinBonificacionDec. Example: 90 with 10
                     ' percent shows 100.
                     Dim Importe_sin_bonificacion = Me.vImporteDec / (1 - (Me.vBonificacionDec / 100))
