@@ -60,7 +60,7 @@ Namespace Stubs
 
         ''' <summary>
         ''' The invoice in the text, in the fields of the schema "factura_compra" (amounts as
-        ''' numbers), and the issuer's CUIT (digits); Nothing where the text holds no invoice.
+        ''' numbers), and the seller's CUIT (digits); Nothing where the text holds no invoice.
         ''' </summary>
         Public Function Leer(texto As String, ByRef cuit As String) As JObject
             Dim fc As New JObject From {{"nro_factura", ""}, {"tipo", ""}, {"fecha", ""}, {"vencimiento", ""},

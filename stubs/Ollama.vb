@@ -1,6 +1,7 @@
 ' Stand-in of a local Ollama server's POST /api/generate (here /ollama/api/generate), in place of the
-' host that the class ollama calls. No model runs here: the installed model "llama3" answers by
-' repeating the words of the prompt, streamed as Ollama streams, one JSON object a line
+' host that the class ollama calls (http://203.0.113.10/api/generate). No model runs here: the
+' installed model "llama3" answers by repeating the words of the prompt, streamed as Ollama streams,
+' one JSON object a line
 ' ({"model", "created_at", "response", "done": false} per piece, then a last one with "done": true
 ' and the counts), or as one object where "stream" is false. Another model gives 404, as Ollama does.
 Namespace Stubs
