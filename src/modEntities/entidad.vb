@@ -6,6 +6,8 @@ Namespace modEntities
         Public Property nombre As String = ""
         ''' <summary>The tax condition: "CONSUMIDOR FINAL", "MONOTRIBUTISTA", "RESPONSABLE INSCRIPTO", "EXENTO".</summary>
         Public Property iva As String = ""
+        ''' <summary>The tax id (CUIT/CUIL).</summary>
+        Public Property cuil As String = ""
 
         Private Const COLUMNAS As String = "id, apellido, nombre, iva"
 
