@@ -165,6 +165,15 @@ Namespace My
                 Return CType(Me("modWebServices_wsZentanixSMS_ZentanixWsdl"),String)
             End Get
         End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://api.mercadopago.com")>  _
+        Public ReadOnly Property modWebServices_mp_Url() As String
+            Get
+                Return CType(Me("modWebServices_mp_Url"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 

@@ -445,7 +445,7 @@ Public Class mercadopago_responseJson
         End Set
     End Property
 
-    <JsonProperty("merchant_ount_id")>
+    <JsonProperty("merchant_account_id")>
     Public Property MerchantAccountId() As Object
         Get
             Return Me._MerchantAccountId

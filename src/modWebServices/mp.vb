@@ -3,7 +3,11 @@ Public Class mp
     ''' <summary>
     ''' Base address only. The path properties below return paths that are appended to it.
     ''' </summary>
-    Public Shared ReadOnly Property vPrefijoUrl As String = "https://api.mercadopago.com"
+    Public Shared ReadOnly Property vPrefijoUrl As String
+        Get
+            Return My.Settings.modWebServices_mp_Url
+        End Get
+    End Property
 
     Public Shared ReadOnly Property KeyPriv As String
         Get

@@ -183,8 +183,9 @@ Public Class mp_pago
             .total_amount = Math.Round(importePago, 2, MidpointRounding.AwayFromZero)
         End With
         mpOrder.items.Add(mpOrderItem)
-        ' A non-numeric sponsor id makes CInt throw before any request is sent.
-        If Not String.IsNullOrWhiteSpace(cfg_Configuracion.Param_MP_SPONSOR_ID) Then
+        ' As in the invoice variant, the placeholder text means no sponsor. Any other non-numeric
+        ' sponsor id makes CInt throw before any request is sent.
+        If Not String.IsNullOrWhiteSpace(cfg_Configuracion.Param_MP_SPONSOR_ID) AndAlso cfg_Configuracion.Param_MP_SPONSOR_ID <> "<MP_SPONSOR_ID>" Then
             mpOrder.sponsor = New mp_order.Sponsor_()
             mpOrder.sponsor.id = CInt(cfg_Configuracion.Param_MP_SPONSOR_ID)
         End If
@@ -471,6 +472,13 @@ Public Class mp_pago
         Return listadoPagos
     End Function
 
+    ''' <summary>
+    ''' The form with the error message as third argument, as FrmPagoQR calls it.
+    ''' </summary>
+    Public Shared Function VerificarPago(notificacionPago As notificacion_pago, external_reference As String, ByRef strError As String) As notificacion_pago
+        Return VerificarPago(notificacionPago, external_reference, False, strError)
+    End Function
+
     Public Shared Function VerificarPago(notificacionPago As notificacion_pago, external_reference As String, Optional ByRef coincideReferencia As Boolean = False, Optional ByRef strError As String = "") As notificacion_pago
         ' Reset first, so the caller only sees True when the reference matched in this call.
         coincideReferencia = False
@@ -695,11 +703,13 @@ Public Class mp_pago
 
         ' An empty string comes back when the point of sale cannot be read from Mercado Pago.
         url = getUrlImagenQRCaja(pos_id_txt, strError)
-        Client = New RestClient(url)
-        ' No resource path: the GET goes to the image URL itself.
-        Request = New RestRequest(Method.GET)
 
         Try
+            ' Inside the Try: an empty URL makes RestClient throw, which is shown like any other
+            ' download error.
+            Client = New RestClient(url)
+            ' No resource path: the GET goes to the image URL itself.
+            Request = New RestRequest(Method.GET)
             Dim response As IRestResponse = Client.Execute(Request)
 
             ' Any status other than 200 is shown to the user and leaves the PictureBox unchanged.

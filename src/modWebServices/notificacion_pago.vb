@@ -46,6 +46,22 @@ Public Class notificacion_pago
         End Set
     End Property
 
+    ''' <summary>
+    ''' The amount of the payment. respuesta holds the payment once the notification was checked
+    ''' against Mercado Pago (VerificarPago); before that it holds the bare notice, and this is 0.
+    ''' </summary>
+    Public ReadOnly Property vImporte As Decimal
+        Get
+            If Me.plataforma <> "MERCADOPAGO" OrElse String.IsNullOrWhiteSpace(Me.respuesta) Then Return 0
+            Try
+                Dim pago As mercadopago_responseJson = mercadopago_responseJson.FromJson(Me.respuesta)
+                Return If(pago Is Nothing, 0, CDec(pago.TransactionAmount))
+            Catch ex As Exception
+                Return 0
+            End Try
+        End Get
+    End Property
+
     Public ReadOnly Property vEstado As String
         Get
             ' Lowercasing makes the match case-insensitive, so "APPROVED" also shows as

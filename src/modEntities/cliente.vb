@@ -1,0 +1,38 @@
+Imports MySql.Data.MySqlClient
+
+Namespace modEntities
+    ''' <summary>A client of the company; its person (entidad) holds its name.</summary>
+    Public Class cliente
+        Inherits ClsAdicionales
+        Public Property entidad_id As Integer
+
+        Private _entidad As entidad
+
+        Public ReadOnly Property Entidad As entidad
+            Get
+                If _entidad Is Nothing Then
+                    _entidad = modEntities.entidad.FillById(entidad_id, ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
+                End If
+                Return _entidad
+            End Get
+        End Property
+
+        ''' <summary>Surname and name of the client's person.</summary>
+        Public ReadOnly Property ApeyNom As String
+            Get
+                Return If(Entidad Is Nothing, "", Entidad.ApeyNom)
+            End Get
+        End Property
+
+        ''' <summary>The client of that id, or Nothing.</summary>
+        Public Shared Function FillById(id As Integer, conn As MySqlConnection, trn As MySqlTransaction) As cliente
+            Using cmd As New MySqlCommand("SELECT id, entidad_id FROM cliente WHERE id = @id", conn, trn)
+                cmd.Parameters.AddWithValue("@id", id)
+                Using dr = cmd.ExecuteReader()
+                    If Not dr.Read() Then Return Nothing
+                    Return New cliente With {.id = dr.GetInt32("id"), .entidad_id = dr.GetInt32("entidad_id")}
+                End Using
+            End Using
+        End Function
+    End Class
+End Namespace
