@@ -18,7 +18,8 @@ Public Module Db
             Dim seccion = CType(ConfigurationManager.GetSection(grupo & "/My.MySettings"), ClientSettingsSection)
             If seccion Is Nothing Then Continue For
             For Each s As SettingElement In seccion.Settings
-                settings(s.Name) = Convert.ChangeType(s.Value.ValueXml.InnerText, settings.Properties(s.Name).PropertyType)
+                ' The addresses of the stand-ins follow STUBS_PORT.
+                settings(s.Name) = Convert.ChangeType(s.Value.ValueXml.InnerText.Replace("http://127.0.0.1:18080", Stubs), settings.Properties(s.Name).PropertyType)
             Next
         Next
         If Environment.GetEnvironmentVariable("ERP_DB") <> "" Then settings("db") = Environment.GetEnvironmentVariable("ERP_DB")
