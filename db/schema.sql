@@ -58,6 +58,7 @@ CREATE TABLE telefono (
     tipo VARCHAR(30) NOT NULL DEFAULT ''
 );
 
+-- People and companies (a client's name is that of its entidad).
 CREATE TABLE entidad (
     id INT AUTO_INCREMENT PRIMARY KEY,
     apellido VARCHAR(100) NOT NULL DEFAULT '',
@@ -128,7 +129,8 @@ CREATE TABLE sucursal (
     nombre VARCHAR(100) NOT NULL DEFAULT '',
     telefono VARCHAR(50) NOT NULL DEFAULT '',
     direccion VARCHAR(150) NOT NULL DEFAULT '',
-    localidad_id INT NOT NULL DEFAULT 0
+    localidad_id INT NOT NULL DEFAULT 0,
+    nro INT NOT NULL DEFAULT 0
 );
 
 CREATE TABLE sector (
@@ -272,4 +274,25 @@ CREATE TABLE propiedad_producto (
     propiedad_id INT NOT NULL DEFAULT 0,
     propiedad_valor_id INT NOT NULL DEFAULT 0,
     valor VARCHAR(200) NOT NULL DEFAULT ''
+);
+
+-- Points of sale (tills) of the branch; their Mercado Pago ids are extra values (adicional).
+CREATE TABLE pto_vta (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    nro INT NOT NULL DEFAULT 0,
+    descripcion VARCHAR(150) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE factura (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    nro_factura VARCHAR(30) NOT NULL DEFAULT '',
+    pto_vta_id INT NOT NULL DEFAULT 0,
+    cliente_id INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE recibo (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    nro_recibo VARCHAR(30) NOT NULL DEFAULT '',
+    pto_vta_id INT NOT NULL DEFAULT 0,
+    cliente_id INT NOT NULL DEFAULT 0
 );

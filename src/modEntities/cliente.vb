@@ -1,10 +1,21 @@
 Imports MySql.Data.MySqlClient
 
 Namespace modEntities
-    ''' <summary>A client of the company; its person (entidad) holds its phones.</summary>
+    ''' <summary>A client of the company; its person (entidad) holds its name and phones.</summary>
     Public Class cliente
         Inherits ClsAdicionales
         Public Property entidad_id As Integer
+
+        Private _entidad As entidad
+
+        Public ReadOnly Property Entidad As entidad
+            Get
+                If _entidad Is Nothing Then
+                    _entidad = modEntities.entidad.FillById(entidad_id, ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
+                End If
+                Return _entidad
+            End Get
+        End Property
 
         ''' <summary>The first phone of the client's person, area code and number together, or "".</summary>
         Public ReadOnly Property v_FirstTelefono As String
@@ -14,6 +25,13 @@ Namespace modEntities
                     cmd.Parameters.AddWithValue("@entidad_id", entidad_id)
                     Return CStr(If(cmd.ExecuteScalar(), ""))
                 End Using
+            End Get
+        End Property
+
+        ''' <summary>Surname and name of the client's person.</summary>
+        Public ReadOnly Property ApeyNom As String
+            Get
+                Return If(Entidad Is Nothing, "", Entidad.ApeyNom)
             End Get
         End Property
 

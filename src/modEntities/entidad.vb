@@ -18,6 +18,12 @@ Namespace modEntities
             iva = CStr(dr("iva"))
         End Sub
 
+        ''' <summary>The person of that id, or Nothing.</summary>
+        Public Shared Function FillById(id As Integer, conn As MySql.Data.MySqlClient.MySqlConnection, trn As MySql.Data.MySqlClient.MySqlTransaction) As entidad
+            Dim lst = ClsBaseDatos.Lista(Of entidad)("SELECT " & COLUMNAS & " FROM entidad WHERE id = @p0", conn, trn, Sub(o, dr) o.Cargar(dr), id)
+            Return lst.FirstOrDefault
+        End Function
+
         ''' <summary>Reads the row again, on the session's connection and transaction.</summary>
         Public Sub Refresh()
             ClsBaseDatos.Leer("SELECT " & COLUMNAS & " FROM entidad WHERE id = @p0", ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn, AddressOf Cargar, id)

@@ -7,8 +7,9 @@ Namespace modEntities
         Public Property direccion As String = ""
         Public Property localidad_id As Integer
         Public Property Empresa As empresa = New empresa
+        Public Property nro As Integer
 
-        Private Const COLUMNAS As String = "id, nombre, telefono, direccion, localidad_id"
+        Private Const COLUMNAS As String = "id, nombre, telefono, direccion, localidad_id, nro"
 
         Private Sub Cargar(dr As IDataRecord)
             id = CInt(dr("id"))
@@ -16,6 +17,7 @@ Namespace modEntities
             telefono = CStr(dr("telefono"))
             direccion = CStr(dr("direccion"))
             localidad_id = CInt(dr("localidad_id"))
+            nro = CInt(dr("nro"))
         End Sub
 
         ''' <summary>Reads the row again, on the session's connection and transaction.</summary>
@@ -31,6 +33,20 @@ Namespace modEntities
                     If localidad_id > 0 Then _Localidad.Refresh()
                 End If
                 Return _Localidad
+            End Get
+        End Property
+
+        ''' <summary>The number of the branch as shown on screens, e.g. 001.</summary>
+        Public ReadOnly Property vNro As String
+            Get
+                Return nro.ToString("000")
+            End Get
+        End Property
+
+        ''' <summary>The id that the ERP gave the branch as a store in Mercado Pago (extra value external_store_id).</summary>
+        Public ReadOnly Property vExternalStoreIdAdic As String
+            Get
+                Return getAdicional("external_store_id")
             End Get
         End Property
     End Class
