@@ -9,18 +9,13 @@ End Class
 
 Public Module Db
     ''' <summary>
-    ''' Gives the library the settings of App.config. Mono reads settings only from the entry
-    ''' program's .config, and the test host has none, so they are copied over here, once.
+    ''' The library takes its settings from App.config; ERP_DB and STUBS_PORT move them to another
+    ''' database and to the stand-ins on another port.
     ''' </summary>
     Sub New()
         Dim settings = CType(GetType(ClsMain).Assembly.GetType("My.MySettings").GetProperty("Default").GetValue(Nothing), ApplicationSettingsBase)
-        For Each grupo In {"userSettings", "applicationSettings"}
-            Dim seccion = CType(ConfigurationManager.GetSection(grupo & "/My.MySettings"), ClientSettingsSection)
-            If seccion Is Nothing Then Continue For
-            For Each s As SettingElement In seccion.Settings
-                ' The stand-ins answer on $STUBS_PORT: App.config names their default port, 18080.
-                settings(s.Name) = Convert.ChangeType(s.Value.ValueXml.InnerText.Replace("http://127.0.0.1:18080", Stubs), settings.Properties(s.Name).PropertyType)
-            Next
+        For Each p As SettingsProperty In settings.Properties
+            If TypeOf settings(p.Name) Is String Then settings(p.Name) = CStr(settings(p.Name)).Replace("http://127.0.0.1:18080", Stubs)
         Next
         If Environment.GetEnvironmentVariable("ERP_DB") <> "" Then settings("db") = Environment.GetEnvironmentVariable("ERP_DB")
     End Sub
