@@ -35,6 +35,11 @@ Namespace modEntities
             Return Adicionales.ContainsKey(clave)
         End Function
 
+        ''' <summary>The entity has that extra value under that key.</summary>
+        Public Function hasAdicional(clave As String, valor As String) As Boolean
+            Return hasAdicional(clave) AndAlso getAdicional(clave) = valor
+        End Function
+
         ''' <summary>The extra value of that key, or "" where it has none.</summary>
         Public Function getAdicional(clave As String) As String
             Dim valor As String = Nothing

@@ -174,5 +174,57 @@ Namespace modEntities
                 _lst_Usuario = value
             End Set
         End Property
+
+        Private _lst_SucursalActivas As List(Of sucursal)
+
+        ''' <summary>The branches in use. Read once; set it to Nothing to read again.</summary>
+        Public Property lst_SucursalActivas As List(Of sucursal)
+            Get
+                If _lst_SucursalActivas Is Nothing Then _lst_SucursalActivas = sucursal.FillListActivas(ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
+                Return _lst_SucursalActivas
+            End Get
+            Set(value As List(Of sucursal))
+                _lst_SucursalActivas = value
+            End Set
+        End Property
+
+        Private _lstTarjetaBanco As List(Of tarjeta_banco)
+
+        ''' <summary>Every card taken. Read once; set it to Nothing to read again.</summary>
+        Public Property lstTarjetaBanco As List(Of tarjeta_banco)
+            Get
+                If _lstTarjetaBanco Is Nothing Then _lstTarjetaBanco = tarjeta_banco.FillList(ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
+                Return _lstTarjetaBanco
+            End Get
+            Set(value As List(Of tarjeta_banco))
+                _lstTarjetaBanco = value
+            End Set
+        End Property
+
+        Private _lstPtoVtaSucursal As List(Of pto_vta)
+
+        ''' <summary>The points of sale of the session's branch. Read once; set it to Nothing to read again.</summary>
+        Public Property lstPtoVtaSucursal As List(Of pto_vta)
+            Get
+                If _lstPtoVtaSucursal Is Nothing Then _lstPtoVtaSucursal = pto_vta.FillListBySucursal(ClsVariablesSesion.Instancia.Sucursal.id, ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
+                Return _lstPtoVtaSucursal
+            End Get
+            Set(value As List(Of pto_vta))
+                _lstPtoVtaSucursal = value
+            End Set
+        End Property
+
+        Private _Formas_Pago As List(Of forma_pago)
+
+        ''' <summary>Every payment form. Read once; set it to Nothing to read again.</summary>
+        Public Property Formas_Pago As List(Of forma_pago)
+            Get
+                If _Formas_Pago Is Nothing Then _Formas_Pago = forma_pago.FillList(ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
+                Return _Formas_Pago
+            End Get
+            Set(value As List(Of forma_pago))
+                _Formas_Pago = value
+            End Set
+        End Property
     End Class
 End Namespace

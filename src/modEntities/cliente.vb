@@ -5,6 +5,83 @@ Namespace modEntities
     Public Class cliente
         Inherits ClsAdicionales
         Public Property entidad_id As Integer
+        Public Property sucursal_id As Integer
+        Public Property profesion_id As Integer
+        Public Property ocupacion_id As Integer
+        Public Property fecha_alta As DateTime = CDate(dbCOLUMNS.getDefaultValue(GetType(DateTime)))
+        Public Property legajo As String = ""
+        ''' <summary>How the row is saved by InsertUpdate: "N" inserted (with its id), else updated.</summary>
+        Public Property EstadoFila_cliente As Char
+
+        Private Const COLUMNAS As String = "id, entidad_id, sucursal_id, profesion_id, ocupacion_id, fecha_alta, legajo"
+
+        Private Sub Cargar(dr As IDataRecord)
+            id = CInt(dr("id"))
+            entidad_id = CInt(dr("entidad_id"))
+            sucursal_id = CInt(dr("sucursal_id"))
+            profesion_id = CInt(dr("profesion_id"))
+            ocupacion_id = CInt(dr("ocupacion_id"))
+            fecha_alta = CDate(dr("fecha_alta"))
+            legajo = CStr(dr("legajo"))
+            _lst_Cliente_sucursal = Nothing
+        End Sub
+
+        ''' <summary>Reads the client of that entity into this one; with none, entidad_id stays 0.</summary>
+        Public Sub FillBycliente(entidad_id As Integer, conn As MySqlConnection)
+            Me.entidad_id = 0
+            ClsBaseDatos.Leer("SELECT " & COLUMNAS & " FROM cliente WHERE entidad_id = @p0 ORDER BY id LIMIT 1", conn, ClsVariablesSesion.Instancia.getTrn, AddressOf Cargar, entidad_id)
+        End Sub
+
+        ''' <summary>Takes the entity as the client's person.</summary>
+        Public Sub cargarPropiedadesEntidad(e As entidad)
+            Entidad = e
+            entidad_id = e.id
+        End Sub
+
+        ''' <summary>Inserts the client when EstadoFila_cliente is "N", else updates it; then its extra values.</summary>
+        Public Sub InsertUpdate(conn As MySqlConnection, trn As MySqlTransaction)
+            If EstadoFila_cliente = "N"c Then
+                id = ClsBaseDatos.Ejecutar("INSERT INTO cliente (id, entidad_id, sucursal_id, profesion_id, ocupacion_id, fecha_alta, legajo) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6)",
+                                           conn, trn, If(id > 0, CObj(id), Nothing), entidad_id, sucursal_id, profesion_id, ocupacion_id, fecha_alta, legajo)
+            Else
+                ClsBaseDatos.Ejecutar("UPDATE cliente SET entidad_id = @p0, sucursal_id = @p1, profesion_id = @p2, ocupacion_id = @p3, fecha_alta = @p4, legajo = @p5 WHERE id = @p6",
+                                      conn, trn, entidad_id, sucursal_id, profesion_id, ocupacion_id, fecha_alta, legajo, id)
+            End If
+            GuardarAdicionales(conn, trn)
+        End Sub
+
+        Private _Entidad As entidad
+        Public Property Entidad As entidad
+            Get
+                If _Entidad Is Nothing OrElse _Entidad.id <> entidad_id Then
+                    _Entidad = New entidad With {.id = entidad_id}
+                    If entidad_id > 0 Then _Entidad.Refresh()
+                End If
+                Return _Entidad
+            End Get
+            Set(value As entidad)
+                _Entidad = value
+            End Set
+        End Property
+
+        Private _lst_Cliente_sucursal As List(Of cliente_sucursal)
+        ''' <summary>The client's branches (delivery addresses).</summary>
+        Public ReadOnly Property lst_Cliente_sucursal As List(Of cliente_sucursal)
+            Get
+                If _lst_Cliente_sucursal Is Nothing Then _lst_Cliente_sucursal = cliente_sucursal.FillListByCliente(id, ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
+                Return _lst_Cliente_sucursal
+            End Get
+        End Property
+
+        ''' <summary>The client's id in the web store (0: none).</summary>
+        Public Property vIdWebAdic As Integer
+            Get
+                Return CInt(Val(getAdicional("ID WEB")))
+            End Get
+            Set(value As Integer)
+                setAdicional("ID WEB", value)
+            End Set
+        End Property
 
         ''' <summary>The first phone of the client's person, area code and number together, or "".</summary>
         Public ReadOnly Property v_FirstTelefono As String

@@ -1,3 +1,5 @@
+Imports MySql.Data.MySqlClient
+
 Namespace modEntities
     ''' <summary>A person or company: client, supplier or user of the ERP.</summary>
     Public Class entidad
@@ -6,15 +8,69 @@ Namespace modEntities
         Public Property nombre As String = ""
         ''' <summary>The tax condition: "CONSUMIDOR FINAL", "MONOTRIBUTISTA", "RESPONSABLE INSCRIPTO", "EXENTO".</summary>
         Public Property iva As String = ""
+        Public Property tipo_documento As String = ""
+        Public Property nro_documento As String = ""
+        Public Property cuil As String = ""
+        Public Property tienemail As Boolean
+        Public Property tienetelefono As Boolean
+        Public Property domicilio As String = ""
+        Public Property localidad_id As Integer
 
-        Private Const COLUMNAS As String = "id, apellido, nombre, iva"
+        Private Const COLUMNAS As String = "id, apellido, nombre, iva, tipo_documento, nro_documento, cuil, tienemail, tienetelefono, domicilio, localidad_id"
 
         Private Sub Cargar(dr As IDataRecord)
             id = CInt(dr("id"))
             apellido = CStr(dr("apellido"))
             nombre = CStr(dr("nombre"))
             iva = CStr(dr("iva"))
+            tipo_documento = CStr(dr("tipo_documento"))
+            nro_documento = CStr(dr("nro_documento"))
+            cuil = CStr(dr("cuil"))
+            tienemail = CBool(dr("tienemail"))
+            tienetelefono = CBool(dr("tienetelefono"))
+            domicilio = CStr(dr("domicilio"))
+            localidad_id = CInt(dr("localidad_id"))
+            _lstMail = Nothing
+            _lst_Telefono = Nothing
         End Sub
+
+        ''' <summary>The entities of that web id (extra value ID WEB).</summary>
+        Public Shared Function FillListbyIdWeb(id_web As Integer, conn As MySqlConnection) As List(Of entidad)
+            Return ClsBaseDatos.Lista(Of entidad)("SELECT " & COLUMNAS & " FROM entidad e WHERE EXISTS (SELECT 1 FROM adicional a WHERE a.tabla = 'entidad' " &
+                                                  "AND a.registro_id = e.id AND a.clave = 'ID WEB' AND a.valor = @p0) ORDER BY e.id",
+                                                  conn, ClsVariablesSesion.Instancia.getTrn, Sub(o, dr) o.Cargar(dr), CStr(id_web))
+        End Function
+
+        ''' <summary>Inserts the entity where it has no id yet, else updates it; then its extra values.</summary>
+        Public Sub InsertUpdate(conn As MySqlConnection, trn As MySqlTransaction)
+            Dim valores As Object() = {apellido, nombre, iva, tipo_documento, nro_documento, cuil, tienemail, tienetelefono, domicilio, localidad_id, id}
+            If id = 0 Then
+                id = ClsBaseDatos.Ejecutar("INSERT INTO entidad (apellido, nombre, iva, tipo_documento, nro_documento, cuil, tienemail, tienetelefono, domicilio, localidad_id) " &
+                                           "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9)", conn, trn, valores)
+            Else
+                ClsBaseDatos.Ejecutar("UPDATE entidad SET apellido = @p0, nombre = @p1, iva = @p2, tipo_documento = @p3, nro_documento = @p4, cuil = @p5, " &
+                                      "tienemail = @p6, tienetelefono = @p7, domicilio = @p8, localidad_id = @p9 WHERE id = @p10", conn, trn, valores)
+            End If
+            GuardarAdicionales(conn, trn)
+        End Sub
+
+        Private _lstMail As List(Of mail)
+        ''' <summary>Its mail addresses.</summary>
+        Public ReadOnly Property lstMail As List(Of mail)
+            Get
+                If _lstMail Is Nothing Then _lstMail = mail.FillListByEntidad(id, ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
+                Return _lstMail
+            End Get
+        End Property
+
+        Private _lst_Telefono As List(Of telefono)
+        ''' <summary>Its phones.</summary>
+        Public ReadOnly Property lst_Telefono As List(Of telefono)
+            Get
+                If _lst_Telefono Is Nothing Then _lst_Telefono = telefono.FillListByEntidad(id, ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
+                Return _lst_Telefono
+            End Get
+        End Property
 
         ''' <summary>Reads the row again, on the session's connection and transaction.</summary>
         Public Sub Refresh()

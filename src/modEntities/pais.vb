@@ -17,6 +17,19 @@ Namespace modEntities
             Return ClsBaseDatos.Lista(Of pais)("SELECT " & COLUMNAS & " FROM pais ORDER BY nombre", conn, trn, Sub(o, dr) o.Cargar(dr))
         End Function
 
+        ''' <summary>The countries of that web id (extra value ID WEB, a code such as "AR").</summary>
+        Public Shared Function FillListbyIdWeb(id_web As String, conn As MySqlConnection) As List(Of pais)
+            Return ClsBaseDatos.Lista(Of pais)("SELECT " & COLUMNAS & " FROM pais t WHERE EXISTS (SELECT 1 FROM adicional a WHERE a.tabla = 'pais' " &
+                                               "AND a.registro_id = t.id AND a.clave = 'ID WEB' AND a.valor = @p0) ORDER BY t.id",
+                                               conn, ClsVariablesSesion.Instancia.getTrn, Sub(o, dr) o.Cargar(dr), id_web)
+        End Function
+
+        Public Function Insert(conn As MySqlConnection, trn As MySqlTransaction) As Integer
+            id = ClsBaseDatos.Ejecutar("INSERT INTO pais (nombre) VALUES (@p0)", conn, trn, nombre)
+            GuardarAdicionales(conn, trn)
+            Return id
+        End Function
+
         ''' <summary>Reads the row again, on the session's connection and transaction.</summary>
         Public Sub Refresh()
             ClsBaseDatos.Leer("SELECT " & COLUMNAS & " FROM pais WHERE id = @p0", ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn, AddressOf Cargar, id)

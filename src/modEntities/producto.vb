@@ -66,6 +66,12 @@ Namespace modEntities
             Return Consultar("WHERE FIND_IN_SET(rubro_id, @p0) ORDER BY id", conn, Nothing, ClsBaseDatos.Ids(rubro_ids))
         End Function
 
+        ''' <summary>The products of those web ids (extra value ID WEB).</summary>
+        Public Shared Function FillListByWebIds(web_ids As List(Of Integer), conn As MySqlConnection, trn As MySqlTransaction) As List(Of producto)
+            Return Consultar("p WHERE EXISTS (SELECT 1 FROM adicional a WHERE a.tabla = 'producto' AND a.registro_id = p.id AND a.clave = 'ID WEB' " &
+                             "AND FIND_IN_SET(a.valor, @p0)) ORDER BY p.id", conn, trn, ClsBaseDatos.Ids(web_ids))
+        End Function
+
         ''' <summary>Reads the row again, on the session's connection and transaction.</summary>
         Public Sub Refresh()
             ClsBaseDatos.Leer("SELECT " & COLUMNAS & " FROM producto WHERE id = @p0", ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn, AddressOf Cargar, id)
@@ -84,6 +90,18 @@ Namespace modEntities
         Public ReadOnly Property vDetalleHtml As String
             Get
                 Return System.Net.WebUtility.HtmlEncode(detalles).Replace(vbCrLf, vbLf).Replace(vbLf, "<br/>")
+            End Get
+        End Property
+
+        Private _PadreProducto As producto
+        ''' <summary>The product that this one is a child of (id 0 where it has none).</summary>
+        Public ReadOnly Property PadreProducto As producto
+            Get
+                If _PadreProducto Is Nothing OrElse _PadreProducto.id <> padre_producto_id Then
+                    _PadreProducto = New producto With {.id = padre_producto_id}
+                    If padre_producto_id > 0 Then _PadreProducto.Refresh()
+                End If
+                Return _PadreProducto
             End Get
         End Property
 

@@ -3,5 +3,13 @@ Namespace modEntities
     Public Class punto
         Public Property latitud As Double
         Public Property longitud As Double
+
+        Public Sub New()
+        End Sub
+
+        Public Sub New(latitud As Double, longitud As Double)
+            Me.latitud = latitud
+            Me.longitud = longitud
+        End Sub
     End Class
 End Namespace

@@ -1,3 +1,5 @@
+Imports MySql.Data.MySqlClient
+
 Namespace modEntities
     ''' <summary>A branch of the company.</summary>
     Public Class sucursal
@@ -7,8 +9,9 @@ Namespace modEntities
         Public Property direccion As String = ""
         Public Property localidad_id As Integer
         Public Property Empresa As empresa = New empresa
+        Public Property activa As Boolean = True
 
-        Private Const COLUMNAS As String = "id, nombre, telefono, direccion, localidad_id"
+        Private Const COLUMNAS As String = "id, nombre, telefono, direccion, localidad_id, activa"
 
         Private Sub Cargar(dr As IDataRecord)
             id = CInt(dr("id"))
@@ -16,7 +19,23 @@ Namespace modEntities
             telefono = CStr(dr("telefono"))
             direccion = CStr(dr("direccion"))
             localidad_id = CInt(dr("localidad_id"))
+            activa = CBool(dr("activa"))
         End Sub
+
+        ''' <summary>The branches in use.</summary>
+        Public Shared Function FillListActivas(conn As MySqlConnection, Optional trn As MySqlTransaction = Nothing) As List(Of sucursal)
+            Return ClsBaseDatos.Lista(Of sucursal)("SELECT " & COLUMNAS & " FROM sucursal WHERE activa = 1 ORDER BY id", conn, trn, Sub(o, dr) o.Cargar(dr))
+        End Function
+
+        ''' <summary>The branch sells to clients (extra value VENTAS = "1").</summary>
+        Public Property vVentasAdic As Boolean
+            Get
+                Return getAdicional("VENTAS") = "1"
+            End Get
+            Set(value As Boolean)
+                setAdicional("VENTAS", If(value, "1", "0"))
+            End Set
+        End Property
 
         ''' <summary>Reads the row again, on the session's connection and transaction.</summary>
         Public Sub Refresh()

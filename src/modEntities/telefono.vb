@@ -8,6 +8,36 @@ Namespace modEntities
         Public Property cod_area As String = ""
         Public Property numero As String = ""
         Public Property tipo As String = ""
+        ''' <summary>Whose phone it is, or a note on it.</summary>
+        Public Property observaciones As String = ""
+        ''' <summary>The state of the row on screen: "N" new, "U" changed, "D" deleted.</summary>
+        Public Property EstadoFila As Char
+
+        Private _Entidad As entidad
+        Public Property Entidad As entidad
+            Get
+                If _Entidad Is Nothing OrElse _Entidad.id <> entidad_id Then
+                    _Entidad = New entidad With {.id = entidad_id}
+                    If entidad_id > 0 Then _Entidad.Refresh()
+                End If
+                Return _Entidad
+            End Get
+            Set(value As entidad)
+                _Entidad = value
+            End Set
+        End Property
+
+        Public Shared Function FillListByEntidad(entidad_id As Integer, conn As MySqlConnection, Optional trn As MySqlTransaction = Nothing) As List(Of telefono)
+            Return ClsBaseDatos.Lista(Of telefono)("SELECT id, entidad_id, cod_area, numero, tipo, observaciones FROM telefono WHERE entidad_id = @p0 ORDER BY id", conn, trn,
+                                                   Sub(o, dr)
+                                                       o.id = CInt(dr("id"))
+                                                       o.entidad_id = CInt(dr("entidad_id"))
+                                                       o.cod_area = CStr(dr("cod_area"))
+                                                       o.numero = CStr(dr("numero"))
+                                                       o.tipo = CStr(dr("tipo"))
+                                                       o.observaciones = CStr(dr("observaciones"))
+                                                   End Sub, entidad_id)
+        End Function
 
         ''' <summary>Ticked to send a message to it (on screen only).</summary>
         Public Property v_seleccionado As Boolean
@@ -34,10 +64,11 @@ Namespace modEntities
             cmd.Parameters.AddWithValue("@cod_area", If(cod_area, ""))
             cmd.Parameters.AddWithValue("@numero", If(numero, ""))
             cmd.Parameters.AddWithValue("@tipo", If(tipo, ""))
+            cmd.Parameters.AddWithValue("@observaciones", If(observaciones, ""))
         End Sub
 
         Public Function Insert(conn As MySqlConnection, trn As MySqlTransaction) As Integer
-            Using cmd As New MySqlCommand("INSERT INTO telefono (entidad_id, cod_area, numero, tipo) VALUES (@entidad_id, @cod_area, @numero, @tipo)", conn, trn)
+            Using cmd As New MySqlCommand("INSERT INTO telefono (entidad_id, cod_area, numero, tipo, observaciones) VALUES (@entidad_id, @cod_area, @numero, @tipo, @observaciones)", conn, trn)
                 CargarParametros(cmd)
                 cmd.ExecuteNonQuery()
                 id = CInt(cmd.LastInsertedId)
@@ -47,7 +78,7 @@ Namespace modEntities
         End Function
 
         Public Sub Update(conn As MySqlConnection, trn As MySqlTransaction)
-            Using cmd As New MySqlCommand("UPDATE telefono SET entidad_id = @entidad_id, cod_area = @cod_area, numero = @numero, tipo = @tipo WHERE id = @id", conn, trn)
+            Using cmd As New MySqlCommand("UPDATE telefono SET entidad_id = @entidad_id, cod_area = @cod_area, numero = @numero, tipo = @tipo, observaciones = @observaciones WHERE id = @id", conn, trn)
                 CargarParametros(cmd)
                 cmd.Parameters.AddWithValue("@id", id)
                 cmd.ExecuteNonQuery()

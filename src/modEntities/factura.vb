@@ -1,0 +1,84 @@
+Imports MySql.Data.MySqlClient
+
+Namespace modEntities
+    ''' <summary>
+    ''' A sale invoice. An invoice of a web sale keeps its order's id in the web store (id_web) and
+    ''' its web payment in extra values (id_pago_web: the payment platform, id_web_order, the card data).
+    ''' </summary>
+    Public Class factura
+        Inherits ClsAdicionales
+        ''' <summary>The letter of the invoice: "A", "B", "X" ...</summary>
+        Public Property tipo As String = ""
+        ''' <summary>Point of sale and number: "0001-00000015".</summary>
+        Public Property nro_factura As String = ""
+        Public Property fecha As DateTime = CDate(dbCOLUMNS.getDefaultValue(GetType(DateTime)))
+        Public Property vencimiento As DateTime = CDate(dbCOLUMNS.getDefaultValue(GetType(DateTime)))
+        Public Property entidad_id As Integer
+        Public Property sucursal_id As Integer
+        Public Property pagado As Boolean
+        Public Property conciliado As Boolean
+        ''' <summary>The id of the invoice's order in the web store (0: not a web sale).</summary>
+        Public Property id_web As Integer
+
+        Private Const COLUMNAS As String = "id, tipo, nro_factura, fecha, vencimiento, entidad_id, sucursal_id, pagado, conciliado, id_web"
+
+        Private Sub Cargar(dr As IDataRecord)
+            id = CInt(dr("id"))
+            tipo = CStr(dr("tipo"))
+            nro_factura = CStr(dr("nro_factura"))
+            fecha = CDate(dr("fecha"))
+            vencimiento = CDate(dr("vencimiento"))
+            entidad_id = CInt(dr("entidad_id"))
+            sucursal_id = CInt(dr("sucursal_id"))
+            pagado = CBool(dr("pagado"))
+            conciliado = CBool(dr("conciliado"))
+            id_web = CInt(dr("id_web"))
+            _lst_Pago = Nothing
+        End Sub
+
+        ''' <summary>The paid invoices whose payment came through the web store (extra value id_pago_web set).</summary>
+        Public Shared Function FillListByPagosWebConfirmados(conn As MySqlConnection) As List(Of factura)
+            Return ClsBaseDatos.Lista(Of factura)("SELECT " & COLUMNAS & " FROM factura f WHERE f.pagado = 1 AND EXISTS (SELECT 1 FROM adicional a " &
+                                                  "WHERE a.tabla = 'factura' AND a.registro_id = f.id AND a.clave = 'id_pago_web' AND a.valor <> '') ORDER BY f.id",
+                                                  conn, ClsVariablesSesion.Instancia.getTrn, Sub(o, dr) o.Cargar(dr))
+        End Function
+
+        ''' <summary>Reads the row again, on the session's connection and transaction.</summary>
+        Public Sub Refresh()
+            ClsBaseDatos.Leer("SELECT " & COLUMNAS & " FROM factura WHERE id = @p0", ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn, AddressOf Cargar, id)
+        End Sub
+
+        Public Sub Update(conn As MySqlConnection, Optional trn As MySqlTransaction = Nothing)
+            ClsBaseDatos.Ejecutar("UPDATE factura SET tipo = @p0, nro_factura = @p1, fecha = @p2, vencimiento = @p3, entidad_id = @p4, sucursal_id = @p5, " &
+                                  "pagado = @p6, conciliado = @p7, id_web = @p8 WHERE id = @p9", conn, trn,
+                                  tipo, nro_factura, fecha, vencimiento, entidad_id, sucursal_id, pagado, conciliado, id_web, id)
+            GuardarAdicionales(conn, trn)
+        End Sub
+
+        ''' <summary>The invoice as printed: "FC", its letter and its number ("FC B 0001-00000015").</summary>
+        Public ReadOnly Property v_PrefijoTipoNro As String
+            Get
+                Return $"FC {tipo} {nro_factura}"
+            End Get
+        End Property
+
+        ''' <summary>The platform of the invoice's web payment (extra value id_pago_web): "Mobbex", "MercadoPago" ...</summary>
+        Public Property vIdPagoWebAdic As String
+            Get
+                Return getAdicional("id_pago_web")
+            End Get
+            Set(value As String)
+                setAdicional("id_pago_web", value)
+            End Set
+        End Property
+
+        Private _lst_Pago As List(Of pago)
+        ''' <summary>The payments of the invoice.</summary>
+        Public ReadOnly Property lst_Pago As List(Of pago)
+            Get
+                If _lst_Pago Is Nothing Then _lst_Pago = pago.FillListByFacturaIds(New List(Of Integer) From {id}, ClsVariablesSesion.Instancia.getConn)
+                Return _lst_Pago
+            End Get
+        End Property
+    End Class
+End Namespace
