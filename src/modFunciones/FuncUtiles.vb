@@ -149,6 +149,80 @@ Namespace modFunciones
             If Not String.IsNullOrEmpty(mensaje) Then MessageBox.Show(mensaje & vbCrLf & ruta)
             Return ruta
         End Function
+
+        ''' <summary>
+        ''' Writes the text (after the header, where one is given) to the file of that name in the
+        ''' folder, adding the extension where the name lacks it; crearCarpeta makes a missing
+        ''' folder. Shows the message with the path when mostrarMensaje is set, opens the file when
+        ''' abrirArchivo is. Returns "" when the file is written, else why it is not.
+        ''' </summary>
+        Public Shared Function CrearArchivoTxt(mostrarMensaje As Boolean, mensaje As String, carpeta As String, texto As String, nombreArchivo As String,
+                                               extension As String, codificacion As Encoding, abrirArchivo As Boolean,
+                                               Optional crearCarpeta As Boolean = False, Optional encabezado As String = "") As String
+            Try
+                If crearCarpeta Then Directory.CreateDirectory(carpeta)
+                If Not Directory.Exists(carpeta) Then Return $"No existe la carpeta {carpeta}."
+                If Not String.IsNullOrEmpty(extension) AndAlso Not nombreArchivo.EndsWith(extension, StringComparison.OrdinalIgnoreCase) Then nombreArchivo &= extension
+                Dim ruta = Path.Combine(carpeta, nombreArchivo)
+                File.WriteAllText(ruta, If(encabezado, "") & If(texto, ""), If(codificacion, Encoding.UTF8))
+                If mostrarMensaje Then MessageBox.Show(mensaje & vbCrLf & ruta)
+                If abrirArchivo Then Process.Start(ruta)
+                Return ""
+            Catch ex As Exception
+                Return $"No se pudo crear el archivo {nombreArchivo}: {ex.Message}"
+            End Try
+        End Function
+#End Region
+
+#Region "Mails and file upload"
+        ''' <summary>
+        ''' A mail to send from the address through its SMTP account (port 0: 25). mensaje gets why
+        ''' the account cannot send, where it cannot.
+        ''' </summary>
+        Public Shared Function CrearMail(desde As String, usuario As String, password As String, servidorSMTP As String, puerto As Integer,
+                                         desdeNombre As String, enableSsl As Boolean, ByRef mensaje As String) As ClsEnvioMail
+            If String.IsNullOrWhiteSpace(servidorSMTP) Then mensaje = $"La cuenta {desde} no tiene servidor SMTP."
+            Return New ClsEnvioMail With {.Desde = desde, .Usuario = usuario, .Password = password, .ServidorSMTP = servidorSMTP,
+                                          .Puerto = If(puerto > 0, puerto, 25), .DesdeNombre = desdeNombre, .EnableSsl = enableSsl}
+        End Function
+
+        ''' <summary>
+        ''' Sends the mail to the addresses (separated by commas or semicolons), with its
+        ''' attachments. Returns False where it could not be sent.
+        ''' </summary>
+        Public Shared Function EnviarMail(mail As ClsEnvioMail, para As String, asunto As String, cuerpo As String, esHtml As Boolean) As Boolean
+            Try
+                Using msj As New Net.Mail.MailMessage()
+                    msj.From = New Net.Mail.MailAddress(mail.Desde, mail.DesdeNombre)
+                    For Each direccion In para.Split({","c, ";"c}, StringSplitOptions.RemoveEmptyEntries)
+                        msj.To.Add(direccion.Trim)
+                    Next
+                    msj.Subject = If(String.IsNullOrEmpty(asunto), mail.Asunto, asunto)
+                    msj.Body = cuerpo
+                    msj.IsBodyHtml = esHtml
+                    mail.Adjuntos.ForEach(Sub(a) msj.Attachments.Add(a))
+                    Using smtp As New Net.Mail.SmtpClient(mail.ServidorSMTP, mail.Puerto)
+                        smtp.EnableSsl = mail.EnableSsl
+                        If Not String.IsNullOrEmpty(mail.Usuario) Then smtp.Credentials = New Net.NetworkCredential(mail.Usuario, mail.Password)
+                        smtp.Send(msj)
+                    End Using
+                End Using
+                Return True
+            Catch ex As Exception
+                Return False
+            End Try
+        End Function
+
+        ''' <summary>Uploads the file of the folder by SFTP to the user's folder on the host (port "": 22), replacing it.</summary>
+        Public Shared Sub SubirArchivoSFTP(host As String, usuario As String, clave As String, puerto As String, carpeta As String, nombreArchivo As String)
+            Using sftp As New Renci.SshNet.SftpClient(host, If(String.IsNullOrWhiteSpace(puerto), 22, CInt(puerto)), usuario, clave)
+                sftp.Connect()
+                Using arch = File.OpenRead(Path.Combine(carpeta, nombreArchivo))
+                    sftp.UploadFile(arch, nombreArchivo, True)
+                End Using
+                sftp.Disconnect()
+            End Using
+        End Sub
 #End Region
     End Class
 End Namespace
