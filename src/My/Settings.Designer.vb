@@ -168,6 +168,15 @@ Namespace My
         
         <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://api.mobbex.com")>  _
+        Public ReadOnly Property modWebServices_ClsZalritix_Mobbex() As String
+            Get
+                Return CType(Me("modWebServices_ClsZalritix_Mobbex"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.DefaultSettingValueAttribute("https://py.tributalo.com")>  _
         Public ReadOnly Property modWebServices_ClsRUC_Url() As String
             Get

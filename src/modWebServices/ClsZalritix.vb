@@ -175,7 +175,7 @@ Public Class ClsZalritix
         If lstLoc.Count = 0 Then
             Dim lstProvincia = provincia.FillListbyIdWeb(IIf(shippingAddress.stateOrProvinceId Is Nothing, 1, shippingAddress.stateOrProvinceId), ClsVariablesSesion.Instancia.getConn)
             If lstProvincia.Count = 0 Then
-                Dim lstPais = pais.FillListbyIdWeb(CInt(CStr(IIf(shippingAddress.countryId Is Nothing, "AR", shippingAddress.countryId))), ClsVariablesSesion.Instancia.getConn)
+                Dim lstPais = pais.FillListbyIdWeb(CStr(IIf(shippingAddress.countryId Is Nothing, "AR", shippingAddress.countryId)), ClsVariablesSesion.Instancia.getConn)
                 If lstPais.Count = 0 Then
                     Dim paisNuevo As New pais
                     With paisNuevo
@@ -271,8 +271,8 @@ Public Class ClsZalritix
         ' Assigning Nothing clears earlier results, because the getter then creates a fresh empty
         ' list.
         lstOrder = Nothing
-        Dim usuarioId As Integer = 0
-        Dim lstOrderCab = api_zalritix.getOrders(estadoId, usuarioId, desde, hasta)
+        Dim cantLimit As Integer = 0
+        Dim lstOrderCab = api_zalritix.getOrders(estadoId, cantLimit, desde, hasta)
         For Each ordCab In lstOrderCab
             '********************************************************
             '* Con los datos de la cabecera traigo el detalle
@@ -316,7 +316,24 @@ Public Class ClsZalritix
         If Not String.IsNullOrWhiteSpace(mensajeError) Then
             Throw New Exception("No se pudo cambiar el estado de la venta Web.")
         End If
-        ' The state change comes first. If it throws, no products are re-sent.
+        ' The state change comes first. If it throws, no points are moved and no products are
+        ' re-sent. The points that the order earned are taken back (150 earned sends -150), and
+        ' the points it used are given back as a positive amount, whatever their stored sign.
+        Dim tordatiasOrden = api_zalritix.getTordatiasOrderId(Ord.Id)
+        Dim sumados As Decimal? = tordatiasOrden.tordatiasUser.tordatiaSumados
+        Dim usados As Decimal? = tordatiasOrden.tordatiasUser.tordatiaUsados
+        For Each yc In {If(sumados.HasValue, -sumados.Value, 0D), If(usados.HasValue, Math.Abs(usados.Value), 0D)}
+            If yc <> 0 Then
+                Dim t As New ent_zalritix.tordatias
+                t.userId = tordatiasOrden.tordatiasUser.userId
+                t.orderId = tordatiasOrden.orderId
+                t.yc = yc
+                t.descripcion = $"POR CANCELACIÓN DE ORDER {Ord.Id}"
+                t.habilitado = True
+                api_zalritix.SendTordatiaUser(t, mensajeError)
+            End If
+        Next
+
         Dim lstProd = producto.FillListByWebIds((From i In Ord.orderItems Select i.productId).ToList, ClsVariablesSesion.Instancia.getConn, Nothing)
         ReenviarProductos(lstProd)
     End Sub
@@ -389,7 +406,7 @@ Public Class ClsZalritix
         If Fc.getAdicional("id_pago_web") IsNot Nothing AndAlso Fc.getAdicional("id_pago_web") = "Mobbex" Then
             EscribirLinea("Obtengo los datos de Mobbex para guardarlos")
 
-            Dim client = New RestSharp.RestClient("https://api.mobbex.com")
+            Dim client = New RestSharp.RestClient(My.Settings.modWebServices_ClsZalritix_Mobbex)
 
             Dim request = New RestSharp.RestRequest("/p/entity/operations", RestSharp.Method.GET)
             request.AddHeader("x-api-key", "YOUR_MOBBEX_API_KEY")
@@ -422,8 +439,8 @@ Public Class ClsZalritix
                         ' Only payments without a saved card record get one.
                         If p.PagoTarjeta.id = 0 Then
                             ' The card brand is looked up by the first six digits of the card
-                            ' number. CInt throws if those are not numeric.
-                            Dim tarjeta = ClsEnumerados.Instancia.lstTarjetaBanco.Find(Function(x) x.codigo = CInt(Left(d.card_number, 6)))
+                            ' number, as text.
+                            Dim tarjeta = ClsEnumerados.Instancia.lstTarjetaBanco.Find(Function(x) x.codigo = Left(d.card_number, 6))
 
                             If tarjeta IsNot Nothing Then
                                 p.PagoTarjeta.pago_id = p.id
@@ -471,8 +488,8 @@ Public Class ClsZalritix
         ' Both dates take the column default for DateTime, and state 1 is requested.
         Dim desde As DateTime = dbCOLUMNS.getDefaultValue(GetType(DateTime))
         Dim hasta As DateTime = dbCOLUMNS.getDefaultValue(GetType(DateTime))
-        Dim usuarioId As Integer = 0
-        Dim lstOrderCab = api_zalritix.getOrders(1, usuarioId, desde, hasta)
+        Dim cantLimit As Integer = 0
+        Dim lstOrderCab = api_zalritix.getOrders(1, cantLimit, desde, hasta)
         For Each ordCab In lstOrderCab
             '********************************************************
             '* Con los datos de la cabecera traigo el detalle
@@ -599,8 +616,11 @@ Public Class ClsZalritix
                 ' and the fallback locality.
                 Dim suc As sucursal = ObtenerSucursalCliente(usu, mjeError,
                                                              ultActualizacion, fechaHastaProx)
-                ' A client with no branch is skipped and not imported.
-                If suc Is Nothing OrElse suc.id = 0 Then Continue For
+                ' A client with no branch is skipped and not imported; its transaction is closed.
+                If suc Is Nothing OrElse suc.id = 0 Then
+                    ClsVariablesSesion.Instancia.getTrn.Rollback()
+                    Continue For
+                End If
 
 
                 ImportarCliente(usu, mjeError, ultActualizacion, fechaHastaProx)
@@ -789,10 +809,10 @@ Public Class ClsZalritix
             Dim mje As String = "Se creó el usuario."
             If u.id = 0 Then
                 u.entidad_id = e.id
-                ' New web users get an empty password, no superuser flag and Acceso.NADIE.
+                ' New web users get an empty password, no superuser flag and Acceso.PROFESIONAL.
                 u.password = ""
                 u.superusuario = False
-                u.acceso = ClsEnumerados.Acceso.NADIE
+                u.acceso = ClsEnumerados.Acceso.PROFESIONAL
                 u.sistema = "VENTA ONLINE"
                 u.EstadoFila_usuario = "N"c
             Else
@@ -874,7 +894,7 @@ Public Class ClsZalritix
             .tienemail = Not String.IsNullOrWhiteSpace(direccionMail)
             .tienetelefono = Not String.IsNullOrWhiteSpace(phoneNumber)
 
-            .domicilio = defaultAddress.addressLine1
+            If defaultAddress IsNot Nothing Then .domicilio = defaultAddress.addressLine1
             ' With no district on the address, the entity takes the locality of the current
             ' session branch. That is why the branch is set before this call.
             If defaultAddress IsNot Nothing AndAlso defaultAddress.districtId > 0 Then
@@ -882,6 +902,17 @@ Public Class ClsZalritix
                 .localidad_id = loc.id
             Else
                 .localidad_id = ClsVariablesSesion.Instancia.Sucursal.localidad_id
+            End If
+
+            ' Values other than 1 to 4 leave iva as it was set above.
+            If ivaCondition = 1 Then
+                .iva = "CONSUMIDOR FINAL"
+            ElseIf ivaCondition = 2 Then
+                .iva = "MONOTRIBUTISTA"
+            ElseIf ivaCondition = 3 Then
+                .iva = "RESPONSABLE INSCRIPTO"
+            ElseIf ivaCondition = 4 Then
+                .iva = "EXENTO"
             End If
 
             Dim mje = "Se creó la entidad."
@@ -915,17 +946,6 @@ Public Class ClsZalritix
                         EscribirLinea("--- Se agrego el mail.")
                     End If
                 End If
-            End If
-
-            ' Values other than 1 to 4 leave iva as it was set above.
-            If ivaCondition = 1 Then
-                .iva = "CONSUMIDOR FINAL"
-            ElseIf ivaCondition = 2 Then
-                .iva = "MONOTRIBUTISTA"
-            ElseIf ivaCondition = 3 Then
-                .iva = "RESPONSABLE INSCRIPTO"
-            ElseIf ivaCondition = 4 Then
-                .iva = "EXENTO"
             End If
         End With
         Return e

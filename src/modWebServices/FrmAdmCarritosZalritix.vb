@@ -1,6 +1,7 @@
 Imports modEntities
 Imports modEntities.dbCOLUMNS
 Imports modEstilos.ClsEstilo
+Imports modFunciones
 Imports modFunciones.FuncUtiles
 
 Namespace modWebServices

@@ -1340,6 +1340,7 @@ Public Class api_zalritix
         ' Status and note are set on the order, then POSTed to the change-status path with "/{Id}"
         ' already appended. The count is 0 or 1. statusId is ByRef but never changed here.
         cChangeStatus += If(PostWithFiles(w, vUrlApiOrdersChangeStatus & String.Format("/{0}", w.Id)), 1, 0)
+        If cChangeStatus = 0 Then strErrores &= $"No se pudo cambiar el estado de la orden {w.Id} a {statusId}."
 
         Return $"Se procesaron 1 registros. Se modificaron {cChangeStatus} registros." & vbCrLf
     End Function
