@@ -36,7 +36,12 @@ CREATE TABLE hoja_ruta_comprobante (
 
 CREATE TABLE cliente (
     id INT AUTO_INCREMENT PRIMARY KEY,
-    entidad_id INT NOT NULL DEFAULT 0
+    entidad_id INT NOT NULL DEFAULT 0,
+    sucursal_id INT NOT NULL DEFAULT 0,
+    profesion_id INT NOT NULL DEFAULT 0,
+    ocupacion_id INT NOT NULL DEFAULT 0,
+    fecha_alta DATETIME NOT NULL DEFAULT '1900-01-01',
+    legajo VARCHAR(50) NOT NULL DEFAULT ''
 );
 
 -- A branch (delivery address) of a client, with its place on the map.
@@ -46,7 +51,10 @@ CREATE TABLE cliente_sucursal (
     nombre VARCHAR(150) NOT NULL DEFAULT '',
     direccion VARCHAR(250) NOT NULL DEFAULT '',
     latitud DOUBLE NOT NULL DEFAULT 0,
-    longitud DOUBLE NOT NULL DEFAULT 0
+    longitud DOUBLE NOT NULL DEFAULT 0,
+    localidad_id INT NOT NULL DEFAULT 0,
+    observaciones VARCHAR(500) NOT NULL DEFAULT '',
+    zona_id INT NOT NULL DEFAULT 0
 );
 
 -- The phones of a person (entidad).
@@ -55,7 +63,8 @@ CREATE TABLE telefono (
     entidad_id INT NOT NULL,
     cod_area VARCHAR(10) NOT NULL DEFAULT '',
     numero VARCHAR(30) NOT NULL DEFAULT '',
-    tipo VARCHAR(30) NOT NULL DEFAULT ''
+    tipo VARCHAR(30) NOT NULL DEFAULT '',
+    observaciones VARCHAR(250) NOT NULL DEFAULT ''
 );
 
 -- People and companies (a client's name is that of its entidad).
@@ -63,7 +72,14 @@ CREATE TABLE entidad (
     id INT AUTO_INCREMENT PRIMARY KEY,
     apellido VARCHAR(100) NOT NULL DEFAULT '',
     nombre VARCHAR(100) NOT NULL DEFAULT '',
-    iva VARCHAR(50) NOT NULL DEFAULT ''
+    iva VARCHAR(50) NOT NULL DEFAULT '',
+    tipo_documento VARCHAR(20) NOT NULL DEFAULT '',
+    nro_documento VARCHAR(20) NOT NULL DEFAULT '',
+    cuil VARCHAR(20) NOT NULL DEFAULT '',
+    tienemail TINYINT(1) NOT NULL DEFAULT 0,
+    tienetelefono TINYINT(1) NOT NULL DEFAULT 0,
+    domicilio VARCHAR(250) NOT NULL DEFAULT '',
+    localidad_id INT NOT NULL DEFAULT 0
 );
 
 CREATE TABLE vehiculo (
@@ -130,7 +146,8 @@ CREATE TABLE sucursal (
     telefono VARCHAR(50) NOT NULL DEFAULT '',
     direccion VARCHAR(150) NOT NULL DEFAULT '',
     localidad_id INT NOT NULL DEFAULT 0,
-    nro INT NOT NULL DEFAULT 0
+    nro INT NOT NULL DEFAULT 0,
+    activa TINYINT(1) NOT NULL DEFAULT 1
 );
 
 CREATE TABLE sector (
@@ -149,14 +166,19 @@ CREATE TABLE mail (
     id INT AUTO_INCREMENT PRIMARY KEY,
     entidad_id INT NOT NULL DEFAULT 0,
     direccion VARCHAR(100) NOT NULL DEFAULT '',
-    dominio VARCHAR(100) NOT NULL DEFAULT ''
+    dominio VARCHAR(100) NOT NULL DEFAULT '',
+    contacto VARCHAR(250) NOT NULL DEFAULT ''
 );
 
 CREATE TABLE usuario (
     id INT AUTO_INCREMENT PRIMARY KEY,
     sistema VARCHAR(50) NOT NULL DEFAULT '',
     activo TINYINT(1) NOT NULL DEFAULT 1,
-    entidad_id INT NOT NULL DEFAULT 0
+    entidad_id INT NOT NULL DEFAULT 0,
+    usuario VARCHAR(150) NOT NULL DEFAULT '',
+    password VARCHAR(150) NOT NULL DEFAULT '',
+    superusuario TINYINT(1) NOT NULL DEFAULT 0,
+    acceso INT NOT NULL DEFAULT 0
 );
 
 CREATE TABLE carrito (
@@ -279,20 +301,107 @@ CREATE TABLE propiedad_producto (
 -- Points of sale (tills) of the branch; their Mercado Pago ids are extra values (adicional).
 CREATE TABLE pto_vta (
     id INT AUTO_INCREMENT PRIMARY KEY,
-    nro INT NOT NULL DEFAULT 0,
-    descripcion VARCHAR(150) NOT NULL DEFAULT ''
+    nro VARCHAR(10) NOT NULL DEFAULT '',
+    descripcion VARCHAR(150) NOT NULL DEFAULT '',
+    sucursal_id INT NOT NULL DEFAULT 0,
+    orden INT NOT NULL DEFAULT 0,
+    conciliado TINYINT(1) NOT NULL DEFAULT 0,
+    es_fiscal TINYINT(1) NOT NULL DEFAULT 0,
+    fe_webservice TINYINT(1) NOT NULL DEFAULT 0
 );
 
 CREATE TABLE factura (
     id INT AUTO_INCREMENT PRIMARY KEY,
     nro_factura VARCHAR(30) NOT NULL DEFAULT '',
     pto_vta_id INT NOT NULL DEFAULT 0,
-    cliente_id INT NOT NULL DEFAULT 0
+    cliente_id INT NOT NULL DEFAULT 0,
+    tipo VARCHAR(5) NOT NULL DEFAULT '',
+    fecha DATETIME NOT NULL DEFAULT '1900-01-01',
+    vencimiento DATETIME NOT NULL DEFAULT '1900-01-01',
+    entidad_id INT NOT NULL DEFAULT 0,
+    sucursal_id INT NOT NULL DEFAULT 0,
+    pagado TINYINT(1) NOT NULL DEFAULT 0,
+    conciliado TINYINT(1) NOT NULL DEFAULT 0,
+    id_web INT NOT NULL DEFAULT 0
 );
 
 CREATE TABLE recibo (
     id INT AUTO_INCREMENT PRIMARY KEY,
     nro_recibo VARCHAR(30) NOT NULL DEFAULT '',
     pto_vta_id INT NOT NULL DEFAULT 0,
-    cliente_id INT NOT NULL DEFAULT 0
+    cliente_id INT NOT NULL DEFAULT 0,
+    conciliado TINYINT(1) NOT NULL DEFAULT 0,
+    fechahora DATETIME NOT NULL DEFAULT '1900-01-01',
+    sucursal_id INT NOT NULL DEFAULT 0,
+    tipo VARCHAR(5) NOT NULL DEFAULT '',
+    tipo_recibo VARCHAR(30) NOT NULL DEFAULT '',
+    usuario_id INT NOT NULL DEFAULT 0,
+    observaciones VARCHAR(500) NOT NULL DEFAULT '',
+    proceso_id INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE pago (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    factura_id INT NOT NULL DEFAULT 0,
+    recibo_id INT NOT NULL DEFAULT 0,
+    forma_pago_id INT NOT NULL DEFAULT 0,
+    importe DECIMAL(18,4) NOT NULL DEFAULT 0,
+    proceso_id INT NOT NULL DEFAULT 0,
+    response TEXT NOT NULL DEFAULT ''
+);
+
+CREATE TABLE recibo_linea (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    recibo_id INT NOT NULL DEFAULT 0,
+    factura_id INT NOT NULL DEFAULT 0,
+    comprobante VARCHAR(30) NOT NULL DEFAULT '',
+    descripcion VARCHAR(250) NOT NULL DEFAULT '',
+    importe DECIMAL(18,4) NOT NULL DEFAULT 0,
+    cuenta_id INT NOT NULL DEFAULT 0,
+    moneda_id INT NOT NULL DEFAULT 0,
+    vencimiento DATETIME NOT NULL DEFAULT '1900-01-01'
+);
+
+CREATE TABLE forma_pago (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    cuenta_id INT NOT NULL DEFAULT 0
+);
+
+-- The card data of a payment, its account data, and the cards taken (by BIN).
+CREATE TABLE PagoTarjeta (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    pago_id INT NOT NULL DEFAULT 0,
+    fecha DATETIME NOT NULL DEFAULT '1900-01-01',
+    vencimiento DATETIME NOT NULL DEFAULT '1900-01-01',
+    tarjeta_banco_id INT NOT NULL DEFAULT 0,
+    lote_id INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE PagoCtaCte (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    pago_id INT NOT NULL DEFAULT 0,
+    vencimiento DATETIME NOT NULL DEFAULT '1900-01-01'
+);
+
+CREATE TABLE tarjeta_banco (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    codigo VARCHAR(10) NOT NULL DEFAULT ''
+);
+
+-- Delivery zones: the rectangle of the map that each one covers.
+CREATE TABLE zona (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    latitud_min DOUBLE NOT NULL DEFAULT 0,
+    latitud_max DOUBLE NOT NULL DEFAULT 0,
+    longitud_min DOUBLE NOT NULL DEFAULT 0,
+    longitud_max DOUBLE NOT NULL DEFAULT 0
+);
+
+-- Mail templates by category, each sent from an address (mail) with its SMTP account.
+CREATE TABLE salutacion (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    categoria VARCHAR(100) NOT NULL DEFAULT '',
+    asunto VARCHAR(250) NOT NULL DEFAULT '',
+    mensaje TEXT NOT NULL DEFAULT '',
+    mail_id INT NOT NULL DEFAULT 0
 );

@@ -228,6 +228,15 @@ Namespace My
                 Return CType(Me("modWebServices_mp_Url"),String)
             End Get
         End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://api.mobbex.com")>  _
+        Public ReadOnly Property modWebServices_ClsZalritix_Mobbex() As String
+            Get
+                Return CType(Me("modWebServices_ClsZalritix_Mobbex"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 

@@ -2,20 +2,53 @@ Imports MySql.Data.MySqlClient
 
 Namespace modEntities
     ''' <summary>
-    ''' A point of sale (till) of the branch. Its ids in Mercado Pago are extra values: pos_id (the
-    ''' till's numeric id there) and external_pos_id (the id that the ERP gave it there).
+    ''' A point of sale (till) of a branch: the prefix (vNro) of the numbers of its vouchers. Its extra
+    ''' value COMPROBANTE says which vouchers it makes (COBRANZA: receipts); its ids in Mercado Pago are
+    ''' the extra values pos_id (the till's numeric id there) and external_pos_id (the id that the ERP
+    ''' gave it there).
     ''' </summary>
     Public Class pto_vta
         Inherits ClsAdicionales
-        Public Property nro As Integer
+        Public Property sucursal_id As Integer
+        ''' <summary>The number of the point of sale (column nro): "0001" or 1.</summary>
+        Public Property nro As String = ""
         Public Property descripcion As String = ""
+        Public Property orden As Integer
+        Public Property conciliado As Boolean
+        ''' <summary>It prints on a fiscal printer (column es_fiscal).</summary>
+        Public Property vEsFiscal As Boolean
+        ''' <summary>Its vouchers are authorised by the tax office's web service (column fe_webservice).</summary>
+        Public Property v_FEWebService As Boolean
         ''' <summary>The branch of the till: the session's branch, whose tills the ERP works with.</summary>
         Public Property Sucursal As sucursal = ClsVariablesSesion.Instancia.Sucursal
 
-        ''' <summary>The number as printed on the documents, e.g. 0003.</summary>
+        Private Const COLUMNAS As String = "id, sucursal_id, nro, descripcion, orden, conciliado, es_fiscal, fe_webservice"
+
+        Private Sub Cargar(dr As IDataRecord)
+            id = CInt(dr("id"))
+            sucursal_id = CInt(dr("sucursal_id"))
+            nro = CStr(dr("nro"))
+            descripcion = CStr(dr("descripcion"))
+            orden = CInt(dr("orden"))
+            conciliado = CBool(dr("conciliado"))
+            vEsFiscal = CBool(dr("es_fiscal"))
+            v_FEWebService = CBool(dr("fe_webservice"))
+        End Sub
+
+        ''' <summary>The point of sale of that id, or Nothing.</summary>
+        Public Shared Function FillById(id As Integer, conn As MySqlConnection, trn As MySqlTransaction) As pto_vta
+            Return ClsBaseDatos.Lista(Of pto_vta)("SELECT " & COLUMNAS & " FROM pto_vta WHERE id = @p0", conn, trn, Sub(o, dr) o.Cargar(dr), id).FirstOrDefault
+        End Function
+
+        ''' <summary>The points of sale of the branch.</summary>
+        Public Shared Function FillListBySucursal(sucursal_id As Integer, conn As MySqlConnection, Optional trn As MySqlTransaction = Nothing) As List(Of pto_vta)
+            Return ClsBaseDatos.Lista(Of pto_vta)("SELECT " & COLUMNAS & " FROM pto_vta WHERE sucursal_id = @p0 ORDER BY orden, id", conn, trn, Sub(o, dr) o.Cargar(dr), sucursal_id)
+        End Function
+
+        ''' <summary>The prefix of the numbers, as printed on the vouchers: "0003".</summary>
         Public ReadOnly Property vNro As String
             Get
-                Return nro.ToString("0000")
+                Return CInt(Val(nro)).ToString("0000")
             End Get
         End Property
 
@@ -36,16 +69,5 @@ Namespace modEntities
                 Return getAdicional("external_pos_id")
             End Get
         End Property
-
-        ''' <summary>The point of sale of that id, or Nothing.</summary>
-        Public Shared Function FillById(id As Integer, conn As MySqlConnection, trn As MySqlTransaction) As pto_vta
-            Using cmd As New MySqlCommand("SELECT id, nro, descripcion FROM pto_vta WHERE id = @id", conn, trn)
-                cmd.Parameters.AddWithValue("@id", id)
-                Using dr = cmd.ExecuteReader()
-                    If Not dr.Read() Then Return Nothing
-                    Return New pto_vta With {.id = dr.GetInt32("id"), .nro = dr.GetInt32("nro"), .descripcion = dr.GetString("descripcion")}
-                End Using
-            End Using
-        End Function
     End Class
 End Namespace
