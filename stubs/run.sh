@@ -8,6 +8,7 @@ dotnet build Stubs.vbproj -nologo -v q -o bin/run >/dev/null
 MONO_IOMAP=all nohup mono bin/run/Stubs.exe "$port" > "stubs.$port.log" 2>&1 &
 echo $! > "stubs.$port.pid"
 for _ in $(seq 60); do
+    kill -0 "$(cat "stubs.$port.pid")" 2>/dev/null || break
     curl -s -o /dev/null "http://127.0.0.1:$port/" && exit 0
     sleep 0.5
 done
