@@ -296,3 +296,65 @@ CREATE TABLE recibo (
     pto_vta_id INT NOT NULL DEFAULT 0,
     cliente_id INT NOT NULL DEFAULT 0
 );
+
+-- PagoTIC: an invoice's person, letter, kind (VENTA...), process and due date; a receipt's kind
+-- and process; a person's document number.
+ALTER TABLE factura
+    ADD COLUMN IF NOT EXISTS entidad_id INT NOT NULL DEFAULT 0,
+    ADD COLUMN IF NOT EXISTS tipo VARCHAR(5) NOT NULL DEFAULT '',
+    ADD COLUMN IF NOT EXISTS tipo_factura VARCHAR(30) NOT NULL DEFAULT '',
+    ADD COLUMN IF NOT EXISTS proceso_id INT NOT NULL DEFAULT 0,
+    ADD COLUMN IF NOT EXISTS vencimiento DATETIME NOT NULL DEFAULT '1900-01-01';
+
+ALTER TABLE recibo
+    ADD COLUMN IF NOT EXISTS tipo VARCHAR(5) NOT NULL DEFAULT '',
+    ADD COLUMN IF NOT EXISTS proceso_id INT NOT NULL DEFAULT 0;
+
+ALTER TABLE entidad
+    ADD COLUMN IF NOT EXISTS nro_documento VARCHAR(20) NOT NULL DEFAULT '';
+
+CREATE TABLE proceso (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    proceso_cat_id INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE factura_linea (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    factura_id INT NOT NULL DEFAULT 0,
+    descripcion VARCHAR(200) NOT NULL DEFAULT '',
+    cantidad DECIMAL(18,4) NOT NULL DEFAULT 0,
+    precio_unitario DECIMAL(18,4) NOT NULL DEFAULT 0
+);
+
+-- The payments of invoices and receipts; those made through a payment platform have a
+-- pago_digital, whose nro_cupon is the platform's payment id.
+CREATE TABLE pago (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    factura_id INT NOT NULL DEFAULT 0,
+    recibo_id INT NOT NULL DEFAULT 0,
+    importe DECIMAL(18,4) NOT NULL DEFAULT 0,
+    cotizacion DECIMAL(18,6) NOT NULL DEFAULT 1
+);
+
+CREATE TABLE pago_digital (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    pago_id INT NOT NULL DEFAULT 0,
+    importe_bruto DECIMAL(18,4) NOT NULL DEFAULT 0,
+    importe_comision DECIMAL(18,4) NOT NULL DEFAULT 0,
+    fecha_pago DATETIME NOT NULL DEFAULT '1900-01-01',
+    nro_cupon VARCHAR(100) NOT NULL DEFAULT '',
+    json TEXT NOT NULL DEFAULT ''
+);
+
+-- The contracts of the clients and their services (paid by PagoTIC subscription).
+CREATE TABLE contrato (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    cliente_id INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE contrato_servicio (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    contrato_id INT NOT NULL DEFAULT 0,
+    descripcion VARCHAR(200) NOT NULL DEFAULT '',
+    importe DECIMAL(18,4) NOT NULL DEFAULT 0
+);

@@ -9,6 +9,13 @@
 '                                             every till) and updated_at (from, local time)
 '   PUT  /pagos/{plataforma}/{id}             the checked payment: a body with "status" becomes the
 '                                             notification's respuesta and state; other keys are set
+'   PagoTIC (plataforma paypertic) sends the payment itself (its id is the key) and the library
+'   posts its payment requests too: a notice of a known payment updates its notification, whose
+'   respuesta is the payment as JSON; the device is the payment's Clover merchant_id or, for a
+'   link, the external_reference of its first detail; procesado starts at 0.
+'   GET  /pagos/paypertic/search              filters dispositivo (when given, even empty),
+'                                             updated_at (from, local time), estado, procesado
+'   GET  /pagos/paypertic/{payment id}        the notification of that payment
 '   POST /logs, GET /logs                     payment logs; filters clave, external_reference,
 '                                             nivel, evento, notificacion_id, desde, hasta, limit
 ' Every call but the notices needs a header "Authorization: Bearer <token>".
@@ -26,13 +33,27 @@ Namespace Stubs
         Public Sub Atender(ctx As HttpListenerContext, ruta As String) Implements IServicio.Atender
             Dim metodo = ctx.Request.HttpMethod
             Dim partes = ruta.Trim("/"c).Split("/"c)
-            If metodo = "POST" AndAlso partes.Length >= 2 AndAlso partes(0) = "pagos" Then
+            If metodo = "POST" AndAlso partes.Length >= 2 AndAlso partes(0) = "pagos" AndAlso partes(1) = "paypertic" Then
+                RecibirPagoTic(ctx, Http.Cuerpo(ctx))
+                Return
+            ElseIf metodo = "POST" AndAlso partes.Length >= 2 AndAlso partes(0) = "pagos" Then
                 Recibir(ctx, partes(1), If(partes.Length > 2, partes(2), ""), Http.Cuerpo(ctx))
                 Return
             End If
             Dim auth = If(ctx.Request.Headers("Authorization"), "")
             If Not auth.StartsWith("Bearer ") OrElse auth.Substring(7).Trim() = "" Then
                 Http.Json(ctx, 401, New JObject From {{"message", "Unauthorized"}})
+            ElseIf metodo = "GET" AndAlso partes.Length = 3 AndAlso partes(0) = "pagos" AndAlso partes(1) = "paypertic" Then
+                If partes(2) = "search" Then
+                    Buscar(ctx, ctx.Request.QueryString)
+                Else
+                    Dim n = notificaciones.LastOrDefault(Function(x) CStr(x("plataforma")) = "PAYPERTIC" AndAlso CStr(x("clave")) = partes(2))
+                    If n Is Nothing Then
+                        Http.Json(ctx, 404, New JObject From {{"message", $"no notification of payment {partes(2)}"}})
+                    Else
+                        Http.Json(ctx, 200, n)
+                    End If
+                End If
             ElseIf metodo = "GET" AndAlso partes.Length = 3 AndAlso partes(0) = "pagos" Then
                 Listar(ctx, partes(1), partes(2), ctx.Request.QueryString)
             ElseIf metodo = "PUT" AndAlso partes.Length = 3 AndAlso partes(0) = "pagos" Then
@@ -73,6 +94,43 @@ Namespace Stubs
                 {"usuario", If(CStr(aviso("user_id")), "")}, {"dispositivo", dispositivo}, {"updated_at", Fecha(DateTime.Now)}}
             notificaciones.Add(n)
             Http.Json(ctx, 201, New JObject From {{"id", ultimoId}})
+        End Sub
+
+        ''' <summary>A PagoTIC payment (a notice or a request of the library): new, or the update of its notification.</summary>
+        Private Sub RecibirPagoTic(ctx As HttpListenerContext, cuerpo As String)
+            Dim pago As JObject
+            Try
+                pago = JObject.Parse(cuerpo)
+            Catch
+                Http.Json(ctx, 400, New JObject From {{"message", "the body is not JSON"}})
+                Return
+            End Try
+            If String.IsNullOrEmpty(CStr(pago("id"))) Then
+                Http.Json(ctx, 400, New JObject From {{"message", "the payment has no id"}})
+                Return
+            End If
+            Dim n = notificaciones.LastOrDefault(Function(x) CStr(x("plataforma")) = "PAYPERTIC" AndAlso CStr(x("clave")) = CStr(pago("id")))
+            If n Is Nothing Then
+                ultimoId += 1
+                n = New JObject From {{"id", ultimoId}, {"plataforma", "PAYPERTIC"}, {"clave", CStr(pago("id"))}, {"procesado", 0}, {"usuario", If(CStr(pago("collector_id")), "")}}
+                notificaciones.Add(n)
+            End If
+            n("respuesta") = pago
+            n("estado") = If(CStr(pago("status")), "")
+            n("cliente") = If(CStr(pago.SelectToken("payer.name")), "")
+            n("dispositivo") = If(CStr(pago.SelectToken("metadata.clover.merchant_id")), If(CStr(pago.SelectToken("details[0].external_reference")), ""))
+            n("updated_at") = Fecha(DateTime.Now)
+            Http.Json(ctx, 201, New JObject From {{"id", n("id")}})
+        End Sub
+
+        Private Sub Buscar(ctx As HttpListenerContext, q As Specialized.NameValueCollection)
+            Dim desde = FechaLocal(q("updated_at"))
+            Dim lista = notificaciones.Where(Function(n) CStr(n("plataforma")) = "PAYPERTIC" AndAlso
+                                                 (q("dispositivo") Is Nothing OrElse CStr(n("dispositivo")) = q("dispositivo")) AndAlso
+                                                 (String.IsNullOrEmpty(q("estado")) OrElse String.Equals(CStr(n("estado")), q("estado"), StringComparison.OrdinalIgnoreCase)) AndAlso
+                                                 (String.IsNullOrEmpty(q("procesado")) OrElse CInt(n("procesado")) = CInt(q("procesado"))) AndAlso
+                                                 (Not desde.HasValue OrElse DateTime.Parse(CStr(n("updated_at")), Nothing, Globalization.DateTimeStyles.AdjustToUniversal) >= desde.Value))
+            Http.Json(ctx, 200, New JArray(lista))
         End Sub
 
         Private Sub Listar(ctx As HttpListenerContext, plataforma As String, usuario As String, q As Specialized.NameValueCollection)

@@ -228,6 +228,33 @@ Namespace My
                 Return CType(Me("modWebServices_mp_Url"),String)
             End Get
         End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://a.paypertic.com")>  _
+        Public ReadOnly Property modWebServices_paypertic_UrlToken() As String
+            Get
+                Return CType(Me("modWebServices_paypertic_UrlToken"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://api.paypertic.com")>  _
+        Public ReadOnly Property modWebServices_paypertic_Url() As String
+            Get
+                Return CType(Me("modWebServices_paypertic_Url"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://retiros.paypertic.com")>  _
+        Public ReadOnly Property modWebServices_paypertic_UrlRetiros() As String
+            Get
+                Return CType(Me("modWebServices_paypertic_UrlRetiros"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 

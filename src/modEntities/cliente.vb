@@ -35,6 +35,27 @@ Namespace modEntities
             End Get
         End Property
 
+        Public ReadOnly Property nro_documento As String
+            Get
+                Return If(Entidad Is Nothing, "", Entidad.nro_documento)
+            End Get
+        End Property
+
+        Public ReadOnly Property v_FirstMail As String
+            Get
+                Return If(Entidad Is Nothing, "", Entidad.v_FirstMail)
+            End Get
+        End Property
+
+        ''' <summary>The client of that person, or Nothing.</summary>
+        Public Shared Function FillByEntidadId(entidad_id As Integer, conn As MySqlConnection, trn As MySqlTransaction) As cliente
+            Return ClsBaseDatos.Lista(Of cliente)("SELECT id, entidad_id FROM cliente WHERE entidad_id = @p0 ORDER BY id LIMIT 1", conn, trn,
+                                                  Sub(o, dr)
+                                                      o.id = CInt(dr("id"))
+                                                      o.entidad_id = CInt(dr("entidad_id"))
+                                                  End Sub, entidad_id).FirstOrDefault
+        End Function
+
         ''' <summary>The client of that id, or Nothing.</summary>
         Public Shared Function FillById(id As Integer, conn As MySqlConnection, trn As MySqlTransaction) As cliente
             Using cmd As New MySqlCommand("SELECT id, entidad_id FROM cliente WHERE id = @id", conn, trn)

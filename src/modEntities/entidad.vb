@@ -8,14 +8,17 @@ Namespace modEntities
         Public Property iva As String = ""
         ''' <summary>The tax id (CUIT/CUIL).</summary>
         Public Property cuil As String = ""
+        ''' <summary>The identity document (DNI) number.</summary>
+        Public Property nro_documento As String = ""
 
-        Private Const COLUMNAS As String = "id, apellido, nombre, iva"
+        Private Const COLUMNAS As String = "id, apellido, nombre, iva, nro_documento"
 
         Private Sub Cargar(dr As IDataRecord)
             id = CInt(dr("id"))
             apellido = CStr(dr("apellido"))
             nombre = CStr(dr("nombre"))
             iva = CStr(dr("iva"))
+            nro_documento = CStr(dr("nro_documento"))
         End Sub
 
         ''' <summary>The person of that id, or Nothing.</summary>
@@ -32,6 +35,45 @@ Namespace modEntities
         Public ReadOnly Property ApeyNom As String
             Get
                 Return (apellido & " " & nombre).Trim
+            End Get
+        End Property
+
+        ''' <summary>Surname and name, as the payment concepts show it (the same as ApeyNom).</summary>
+        Public ReadOnly Property AyN As String
+            Get
+                Return ApeyNom
+            End Get
+        End Property
+
+        ''' <summary>The first of its mail addresses, or an empty one.</summary>
+        Public ReadOnly Property vFirstMail As mail
+            Get
+                Dim m As New mail With {.entidad_id = id}
+                ClsBaseDatos.Leer("SELECT id, direccion, dominio FROM mail WHERE entidad_id = @p0 ORDER BY id LIMIT 1", ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn,
+                                  Sub(dr)
+                                      m.id = CInt(dr("id"))
+                                      m.direccion = CStr(dr("direccion"))
+                                      m.dominio = CStr(dr("dominio"))
+                                  End Sub, id)
+                Return m
+            End Get
+        End Property
+
+        Private _Cliente As cliente
+        ''' <summary>The person as a client, or Nothing.</summary>
+        Public ReadOnly Property Cliente As cliente
+            Get
+                If _Cliente Is Nothing Then _Cliente = cliente.FillByEntidadId(id, ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
+                Return _Cliente
+            End Get
+        End Property
+
+        Private _lst_Telefono As List(Of telefono)
+        ''' <summary>Its phones (table telefono), read on first use.</summary>
+        Public ReadOnly Property lst_Telefono As List(Of telefono)
+            Get
+                If _lst_Telefono Is Nothing Then _lst_Telefono = telefono.FillListByEntidad(id, ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
+                Return _lst_Telefono
             End Get
         End Property
 

@@ -37,6 +37,21 @@ Namespace modEntities
             End Get
         End Property
 
+        ''' <summary>The id of the till's Clover terminal at PagoTIC (its payments carry it as merchant_id).</summary>
+        Public Property vAdicPagoticCloverId As String
+            Get
+                Return getAdicional("PAGOTIC_CLOVER_ID")
+            End Get
+            Set(value As String)
+                setAdicional("PAGOTIC_CLOVER_ID", value)
+            End Set
+        End Property
+
+        Public Sub Update(conn As MySqlConnection, trn As MySqlTransaction)
+            ClsBaseDatos.Ejecutar("UPDATE pto_vta SET nro = @p0, descripcion = @p1 WHERE id = @p2", conn, trn, nro, descripcion, id)
+            GuardarAdicionales(conn, trn)
+        End Sub
+
         ''' <summary>The point of sale of that id, or Nothing.</summary>
         Public Shared Function FillById(id As Integer, conn As MySqlConnection, trn As MySqlTransaction) As pto_vta
             Using cmd As New MySqlCommand("SELECT id, nro, descripcion FROM pto_vta WHERE id = @id", conn, trn)

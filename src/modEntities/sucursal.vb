@@ -36,6 +36,13 @@ Namespace modEntities
             End Get
         End Property
 
+        ''' <summary>The name of the company that the branch belongs to.</summary>
+        Public ReadOnly Property v_EmpresaNombre As String
+            Get
+                Return Empresa.nombre
+            End Get
+        End Property
+
         ''' <summary>The number of the branch as shown on screens, e.g. 001.</summary>
         Public ReadOnly Property vNro As String
             Get

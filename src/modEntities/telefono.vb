@@ -29,6 +29,18 @@ Namespace modEntities
             End Get
         End Property
 
+        ''' <summary>The phones of the person, in their order.</summary>
+        Public Shared Function FillListByEntidad(entidad_id As Integer, conn As MySqlConnection, trn As MySqlTransaction) As List(Of telefono)
+            Return ClsBaseDatos.Lista(Of telefono)("SELECT id, entidad_id, cod_area, numero, tipo FROM telefono WHERE entidad_id = @p0 ORDER BY id", conn, trn,
+                                                   Sub(o, dr)
+                                                       o.id = CInt(dr("id"))
+                                                       o.entidad_id = CInt(dr("entidad_id"))
+                                                       o.cod_area = CStr(dr("cod_area"))
+                                                       o.numero = CStr(dr("numero"))
+                                                       o.tipo = CStr(dr("tipo"))
+                                                   End Sub, entidad_id)
+        End Function
+
         Private Sub CargarParametros(cmd As MySqlCommand)
             cmd.Parameters.AddWithValue("@entidad_id", entidad_id)
             cmd.Parameters.AddWithValue("@cod_area", If(cod_area, ""))

@@ -190,10 +190,6 @@ Public Class FrmPagoPagotic
             generarLinkdePago()
 
         End If
-        SettearPagoJson()
-        PagoOnline.estadoPago = PagoTicJson.vEstadoPago
-        MostrarEstadoPago(PagoTicJson.vEstadoPago)
-
         ' If the point of sale has no Clover merchant id, one is generated and saved using the
         ' session connection and transaction.
         If String.IsNullOrWhiteSpace(PagoOnline.PtoVta.vAdicPagoticCloverId) Then
@@ -204,6 +200,10 @@ Public Class FrmPagoPagotic
             PagoOnline.PtoVta.Update(ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
 
         End If
+
+        SettearPagoJson()
+        PagoOnline.estadoPago = PagoTicJson.vEstadoPago
+        MostrarEstadoPago(PagoTicJson.vEstadoPago)
 
     End Sub
     Private Sub btnCopiar_Click(sender As Object, e As EventArgs) Handles btnCopiar.Click

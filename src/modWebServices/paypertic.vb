@@ -579,9 +579,9 @@ Namespace modWebServices
         End Function
 
         Public Class jstoken
-            Private Shared _vPrefijoUrlToken As String = "https://a.paypertic.com"
-            Private Shared _vPrefijoUrl As String = "https://api.paypertic.com"
-            Private Shared _vPrefijoRetiroUrl As String = "https://retiros.paypertic.com"
+            Private Shared _vPrefijoUrlToken As String = My.Settings.modWebServices_paypertic_UrlToken
+            Private Shared _vPrefijoUrl As String = My.Settings.modWebServices_paypertic_Url
+            Private Shared _vPrefijoRetiroUrl As String = My.Settings.modWebServices_paypertic_UrlRetiros
             Private Shared _vUrlApiToken As String = "/auth/realms/entidades/protocol/openid-connect/token"
 
             Public Property access_token As String
@@ -636,13 +636,13 @@ Namespace modWebServices
             Public Shared ReadOnly Property vUrlApiPago As String
                 Get
                     Return modEntities.parametro.GetValor(
-                    "URL API PAGO", "/pagos", "Prefijo de la direccion URL del servicio web.", tipoDato.TEXTO, "PAYPERTIC")
+                    "URL API PAGO", "/pagos", "Prefijo de la direccion URL del servicio web.", Acceso.Lectura, "PAYPERTIC")
                 End Get
             End Property
             Public Shared ReadOnly Property vUrlApiSuscripcion As String
                 Get
                     Return modEntities.parametro.GetValor(
-                    "URL API SUSCRIPCION", "/suscripciones", "Prefijo de la direccion URL del servicio web.", tipoDato.TEXTO, "PAYPERTIC")
+                    "URL API SUSCRIPCION", "/suscripciones", "Prefijo de la direccion URL del servicio web.", Acceso.Lectura, "PAYPERTIC")
                 End Get
             End Property
             ''' <summary>
@@ -654,7 +654,7 @@ Namespace modWebServices
                    "URL NOTIFICATION",
                    "https://www.zentanix.com.ar/paypertic.php",
                    "URL a la cual se estarán enviado las notificaciones del pago",
-                   tipoDato.TEXTO,
+                   Acceso.Lectura,
                    "PAYPERTIC")
 
                 End Get
