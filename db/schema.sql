@@ -322,7 +322,9 @@ CREATE TABLE factura (
     sucursal_id INT NOT NULL DEFAULT 0,
     pagado TINYINT(1) NOT NULL DEFAULT 0,
     conciliado TINYINT(1) NOT NULL DEFAULT 0,
-    id_web INT NOT NULL DEFAULT 0
+    id_web INT NOT NULL DEFAULT 0,
+    tipo_factura VARCHAR(30) NOT NULL DEFAULT '',
+    proceso_id INT NOT NULL DEFAULT 0
 );
 
 CREATE TABLE recibo (
@@ -340,6 +342,8 @@ CREATE TABLE recibo (
     proceso_id INT NOT NULL DEFAULT 0
 );
 
+-- The payments of invoices and receipts; those made through a payment platform have a
+-- pago_digital, whose nro_cupon is the platform's payment id.
 CREATE TABLE pago (
     id INT AUTO_INCREMENT PRIMARY KEY,
     factura_id INT NOT NULL DEFAULT 0,
@@ -347,7 +351,8 @@ CREATE TABLE pago (
     forma_pago_id INT NOT NULL DEFAULT 0,
     importe DECIMAL(18,4) NOT NULL DEFAULT 0,
     proceso_id INT NOT NULL DEFAULT 0,
-    response TEXT NOT NULL DEFAULT ''
+    response TEXT NOT NULL DEFAULT '',
+    cotizacion DECIMAL(18,6) NOT NULL DEFAULT 1
 );
 
 CREATE TABLE recibo_linea (
@@ -404,4 +409,40 @@ CREATE TABLE salutacion (
     asunto VARCHAR(250) NOT NULL DEFAULT '',
     mensaje TEXT NOT NULL DEFAULT '',
     mail_id INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE proceso (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    proceso_cat_id INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE factura_linea (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    factura_id INT NOT NULL DEFAULT 0,
+    descripcion VARCHAR(200) NOT NULL DEFAULT '',
+    cantidad DECIMAL(18,4) NOT NULL DEFAULT 0,
+    precio_unitario DECIMAL(18,4) NOT NULL DEFAULT 0
+);
+
+CREATE TABLE pago_digital (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    pago_id INT NOT NULL DEFAULT 0,
+    importe_bruto DECIMAL(18,4) NOT NULL DEFAULT 0,
+    importe_comision DECIMAL(18,4) NOT NULL DEFAULT 0,
+    fecha_pago DATETIME NOT NULL DEFAULT '1900-01-01',
+    nro_cupon VARCHAR(100) NOT NULL DEFAULT '',
+    json TEXT NOT NULL DEFAULT ''
+);
+
+-- The contracts of the clients and their services (paid by PagoTIC subscription).
+CREATE TABLE contrato (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    cliente_id INT NOT NULL DEFAULT 0
+);
+
+CREATE TABLE contrato_servicio (
+    id INT AUTO_INCREMENT PRIMARY KEY,
+    contrato_id INT NOT NULL DEFAULT 0,
+    descripcion VARCHAR(200) NOT NULL DEFAULT '',
+    importe DECIMAL(18,4) NOT NULL DEFAULT 0
 );

@@ -141,5 +141,35 @@ Namespace modEntities
                 vIdWebAdic = value
             End Set
         End Property
+
+        ''' <summary>Surname and name, as the payment concepts show it (the same as ApeyNom).</summary>
+        Public ReadOnly Property AyN As String
+            Get
+                Return ApeyNom
+            End Get
+        End Property
+
+        ''' <summary>The first of its mail addresses, or an empty one.</summary>
+        Public ReadOnly Property vFirstMail As mail
+            Get
+                Dim m As New mail With {.entidad_id = id}
+                ClsBaseDatos.Leer("SELECT id, direccion, dominio FROM mail WHERE entidad_id = @p0 ORDER BY id LIMIT 1", ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn,
+                                  Sub(dr)
+                                      m.id = CInt(dr("id"))
+                                      m.direccion = CStr(dr("direccion"))
+                                      m.dominio = CStr(dr("dominio"))
+                                  End Sub, id)
+                Return m
+            End Get
+        End Property
+
+        Private _Cliente As cliente
+        ''' <summary>The person as a client, or Nothing.</summary>
+        Public ReadOnly Property Cliente As cliente
+            Get
+                If _Cliente Is Nothing Then _Cliente = cliente.FillByEntidadId(id, ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
+                Return _Cliente
+            End Get
+        End Property
     End Class
 End Namespace

@@ -19,6 +19,9 @@ Namespace modEntities
         Public Property conciliado As Boolean
         ''' <summary>The id of the invoice's order in the web store (0: not a web sale).</summary>
         Public Property id_web As Integer
+        ''' <summary>"VENTA" for a sale.</summary>
+        Public Property tipo_factura As String = ""
+        Public Property proceso_id As Integer
 
         Public Property pto_vta_id As Integer
         Public Property cliente_id As Integer
@@ -45,7 +48,7 @@ Namespace modEntities
             End Get
         End Property
 
-        Private Const COLUMNAS As String = "id, tipo, nro_factura, fecha, vencimiento, entidad_id, sucursal_id, pagado, conciliado, id_web, pto_vta_id, cliente_id"
+        Private Const COLUMNAS As String = "id, tipo, nro_factura, fecha, vencimiento, entidad_id, sucursal_id, pagado, conciliado, id_web, pto_vta_id, cliente_id, tipo_factura, proceso_id"
 
         Private Sub Cargar(dr As IDataRecord)
             id = CInt(dr("id"))
@@ -60,6 +63,8 @@ Namespace modEntities
             id_web = CInt(dr("id_web"))
             pto_vta_id = CInt(dr("pto_vta_id"))
             cliente_id = CInt(dr("cliente_id"))
+            tipo_factura = CStr(dr("tipo_factura"))
+            proceso_id = CInt(dr("proceso_id"))
             _lst_Pago = Nothing
         End Sub
 
@@ -70,6 +75,11 @@ Namespace modEntities
                                                   conn, ClsVariablesSesion.Instancia.getTrn, Sub(o, dr) o.Cargar(dr))
         End Function
 
+        ''' <summary>The invoice of that id, or Nothing.</summary>
+        Public Shared Function FillById(id As Integer, conn As MySqlConnection, trn As MySqlTransaction) As factura
+            Return ClsBaseDatos.Lista(Of factura)("SELECT " & COLUMNAS & " FROM factura WHERE id = @p0", conn, trn, Sub(o, dr) o.Cargar(dr), id).FirstOrDefault
+        End Function
+
         ''' <summary>Reads the row again, on the session's connection and transaction.</summary>
         Public Sub Refresh()
             ClsBaseDatos.Leer("SELECT " & COLUMNAS & " FROM factura WHERE id = @p0", ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn, AddressOf Cargar, id)
@@ -77,8 +87,8 @@ Namespace modEntities
 
         Public Sub Update(conn As MySqlConnection, Optional trn As MySqlTransaction = Nothing)
             ClsBaseDatos.Ejecutar("UPDATE factura SET tipo = @p0, nro_factura = @p1, fecha = @p2, vencimiento = @p3, entidad_id = @p4, sucursal_id = @p5, " &
-                                  "pagado = @p6, conciliado = @p7, id_web = @p8, pto_vta_id = @p9, cliente_id = @p10 WHERE id = @p11", conn, trn,
-                                  tipo, nro_factura, fecha, vencimiento, entidad_id, sucursal_id, pagado, conciliado, id_web, pto_vta_id, cliente_id, id)
+                                  "pagado = @p6, conciliado = @p7, id_web = @p8, pto_vta_id = @p9, cliente_id = @p10, tipo_factura = @p11, proceso_id = @p12 WHERE id = @p13", conn, trn,
+                                  tipo, nro_factura, fecha, vencimiento, entidad_id, sucursal_id, pagado, conciliado, id_web, pto_vta_id, cliente_id, tipo_factura, proceso_id, id)
             GuardarAdicionales(conn, trn)
         End Sub
 
@@ -100,11 +110,72 @@ Namespace modEntities
         End Property
 
         Private _lst_Pago As List(Of pago)
-        ''' <summary>The payments of the invoice.</summary>
-        Public ReadOnly Property lst_Pago As List(Of pago)
+        ''' <summary>The payments of the invoice: read from the database on first use, or as the caller builds them.</summary>
+        Public Property lst_Pago As List(Of pago)
             Get
-                If _lst_Pago Is Nothing Then _lst_Pago = pago.FillListByFacturaIds(New List(Of Integer) From {id}, ClsVariablesSesion.Instancia.getConn)
+                If _lst_Pago Is Nothing Then
+                    _lst_Pago = If(id > 0, pago.FillListByFacturaIds(New List(Of Integer) From {id}, ClsVariablesSesion.Instancia.getConn), New List(Of pago))
+                End If
                 Return _lst_Pago
+            End Get
+            Set(value As List(Of pago))
+                _lst_Pago = value
+            End Set
+        End Property
+
+        Private _entidad As entidad
+        Private _proceso As proceso
+        Private _lstFacturaLinea As List(Of factura_linea)
+
+        ''' <summary>The person that the invoice is made out to.</summary>
+        Public ReadOnly Property Entidad As entidad
+            Get
+                If _entidad Is Nothing Then
+                    _entidad = modEntities.entidad.FillById(entidad_id, ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
+                End If
+                Return _entidad
+            End Get
+        End Property
+
+        Public ReadOnly Property Proceso As proceso
+            Get
+                If _proceso Is Nothing Then
+                    _proceso = modEntities.proceso.FillById(proceso_id, ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
+                End If
+                Return _proceso
+            End Get
+        End Property
+
+        ''' <summary>The number with its letter, as printed: e.g. "A 0003-00000012".</summary>
+        Public ReadOnly Property vNroComprobante As String
+            Get
+                Return String.Format("{0} {1}", tipo, nro_factura).Trim
+            End Get
+        End Property
+
+        ''' <summary>Its lines; read from the database on first use.</summary>
+        Public Property lst_FacturaLinea As List(Of factura_linea)
+            Get
+                If _lstFacturaLinea Is Nothing Then
+                    _lstFacturaLinea = factura_linea.FillListByFactura(id, ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
+                End If
+                Return _lstFacturaLinea
+            End Get
+            Set(value As List(Of factura_linea))
+                _lstFacturaLinea = value
+            End Set
+        End Property
+
+        ''' <summary>What was sold: the descriptions of its lines.</summary>
+        Public ReadOnly Property vDetalleLineas As String
+            Get
+                Return String.Join(", ", lst_FacturaLinea.Select(Function(l) l.descripcion))
+            End Get
+        End Property
+
+        Public ReadOnly Property v_TotalFactura As Decimal
+            Get
+                Return lst_FacturaLinea.Sum(Function(l) l.v_Subtotal)
             End Get
         End Property
     End Class

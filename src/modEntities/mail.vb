@@ -39,8 +39,10 @@ Namespace modEntities
             Return id
         End Function
 
+        ''' <summary>The whole address, or "" where it has none.</summary>
         Public ReadOnly Property v_email As String
             Get
+                If direccion = "" Then Return ""
                 Return direccion & "@" & dominio
             End Get
         End Property

@@ -14,8 +14,12 @@ Namespace modEntities
         Public Property importe As Decimal
         Public Property proceso_id As Integer
         Public Property response As String = ""
+        ''' <summary>Pesos per unit of the payment's currency (1 for pesos).</summary>
+        Public Property cotizacion As Decimal = 1
+        ''' <summary>The platform's record of a payment made through it.</summary>
+        Public Property PagoDigital As pago_digital
 
-        Private Const COLUMNAS As String = "id, factura_id, recibo_id, forma_pago_id, importe, proceso_id, response"
+        Private Const COLUMNAS As String = "id, factura_id, recibo_id, forma_pago_id, importe, proceso_id, response, cotizacion"
 
         Private Sub Cargar(dr As IDataRecord)
             id = CInt(dr("id"))
@@ -25,7 +29,13 @@ Namespace modEntities
             importe = CDec(dr("importe"))
             proceso_id = CInt(dr("proceso_id"))
             response = CStr(dr("response"))
+            cotizacion = CDec(dr("cotizacion"))
         End Sub
+
+        ''' <summary>The payment of that id, or Nothing.</summary>
+        Public Shared Function FillById(id As Integer, conn As MySqlConnection, trn As MySqlTransaction) As pago
+            Return ClsBaseDatos.Lista(Of pago)("SELECT " & COLUMNAS & " FROM pago WHERE id = @p0", conn, trn, Sub(o, dr) o.Cargar(dr), id).FirstOrDefault
+        End Function
 
         Public Shared Function FillListByFacturaIds(factura_ids As List(Of Integer), conn As MySqlConnection) As List(Of pago)
             Return ClsBaseDatos.Lista(Of pago)("SELECT " & COLUMNAS & " FROM pago WHERE FIND_IN_SET(factura_id, @p0) ORDER BY id", conn, ClsVariablesSesion.Instancia.getTrn,
@@ -43,8 +53,31 @@ Namespace modEntities
             End Get
         End Property
 
-        ''' <summary>The receipt that the payment belongs to.</summary>
+        Private _Recibo As recibo
+        ''' <summary>The receipt that the payment belongs to: the one the caller sets, else the one of recibo_id.</summary>
         Public Property Recibo As recibo
+            Get
+                If _Recibo Is Nothing AndAlso recibo_id > 0 Then
+                    _Recibo = recibo.FillById(recibo_id, ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
+                End If
+                Return _Recibo
+            End Get
+            Set(value As recibo)
+                _Recibo = value
+            End Set
+        End Property
+
+        ''' <summary>The amount in pesos.</summary>
+        Public ReadOnly Property vImportePeso As Decimal
+            Get
+                Return importe * cotizacion
+            End Get
+        End Property
+
+        ''' <summary>A copy of the payment (same document, currency and data), to be changed and added as another payment.</summary>
+        Public Function Clone() As pago
+            Return CType(MemberwiseClone(), pago)
+        End Function
 
         Public ReadOnly Property Forma_pago As forma_pago
             Get

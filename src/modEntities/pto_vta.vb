@@ -69,5 +69,21 @@ Namespace modEntities
                 Return getAdicional("external_pos_id")
             End Get
         End Property
+
+        ''' <summary>The id of the till's Clover terminal at PagoTIC (its payments carry it as merchant_id).</summary>
+        Public Property vAdicPagoticCloverId As String
+            Get
+                Return getAdicional("PAGOTIC_CLOVER_ID")
+            End Get
+            Set(value As String)
+                setAdicional("PAGOTIC_CLOVER_ID", value)
+            End Set
+        End Property
+
+        Public Sub Update(conn As MySqlConnection, trn As MySqlTransaction)
+            ClsBaseDatos.Ejecutar("UPDATE pto_vta SET sucursal_id = @p0, nro = @p1, descripcion = @p2, orden = @p3, conciliado = @p4, es_fiscal = @p5, fe_webservice = @p6 WHERE id = @p7",
+                                  conn, trn, sucursal_id, nro, descripcion, orden, conciliado, vEsFiscal, v_FEWebService, id)
+            GuardarAdicionales(conn, trn)
+        End Sub
     End Class
 End Namespace

@@ -25,8 +25,29 @@ Namespace modEntities
         Public Property lst_ReciboLinea As New List(Of recibo_linea)
         Public Property lst_Pago As New List(Of pago)
 
+        ''' <summary>The receipt of that id, or Nothing.</summary>
+        Public Shared Function FillById(id As Integer, conn As MySqlConnection, trn As MySqlTransaction) As recibo
+            Return ClsBaseDatos.Lista(Of recibo)("SELECT id, cliente_id, conciliado, fechahora, pto_vta_id, sucursal_id, tipo, tipo_recibo, nro_recibo, usuario_id, observaciones, proceso_id " &
+                                                 "FROM recibo WHERE id = @p0", conn, trn,
+                                                 Sub(o, dr)
+                                                     o.id = CInt(dr("id"))
+                                                     o.cliente_id = CInt(dr("cliente_id"))
+                                                     o.conciliado = CBool(dr("conciliado"))
+                                                     o.fechahora = CDate(dr("fechahora"))
+                                                     o.pto_vta_id = CInt(dr("pto_vta_id"))
+                                                     o.sucursal_id = CInt(dr("sucursal_id"))
+                                                     o.tipo = CStr(dr("tipo"))
+                                                     o.tipo_recibo = CStr(dr("tipo_recibo"))
+                                                     o.nro_recibo = CStr(dr("nro_recibo"))
+                                                     o.usuario_id = CInt(dr("usuario_id"))
+                                                     o.observaciones = CStr(dr("observaciones"))
+                                                     o.proceso_id = CInt(dr("proceso_id"))
+                                                 End Sub, id).FirstOrDefault
+        End Function
+
         Private _ptoVta As pto_vta
         Private _cliente As cliente
+        Private _proceso As proceso
 
         ''' <summary> The point of sale that issued it.</summary>
         Public ReadOnly Property PtoVta As pto_vta
@@ -57,5 +78,14 @@ Namespace modEntities
                               ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn, Sub(dr) nro = CInt(dr(0)), pto_vta_id, tipo)
             Return nro + 1
         End Function
+
+        Public ReadOnly Property Proceso As proceso
+            Get
+                If _proceso Is Nothing OrElse _proceso.id <> proceso_id Then
+                    _proceso = modEntities.proceso.FillById(proceso_id, ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
+                End If
+                Return _proceso
+            End Get
+        End Property
     End Class
 End Namespace
