@@ -96,6 +96,7 @@ Public Class PedidosWebTests
         Dim puntos = Tienda("tordatias-user")
         Assert.Equal({-150D, 200D}, puntos.Select(Function(p) CDec(p("yc"))))
         Assert.All(puntos, Sub(p) Assert.Equal($"POR CANCELACIÓN DE ORDER {o2}", p("descripcion").ToString))
+        Assert.All(puntos, Sub(p) Assert.Equal(o2, CInt(p("orderId"))))
     End Sub
 
     <Fact>

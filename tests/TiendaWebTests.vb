@@ -439,6 +439,13 @@ Public Class TiendaWebTests
 
         api_zalritix.SendPromociones(New List(Of promocion) From {pl.Promocion}, errores)
         Assert.Equal($"PUT /api/promociones/{p("id")}", Pedidos().Last)
+
+        ' A promotion whose lines are all disabled goes with no discount.
+        Db.Valor("UPDATE promocion_linea SET dada_de_baja = 1")
+        Dim sinLineas As New promocion With {.id = promo}
+        sinLineas.Refresh()
+        api_zalritix.SendPromocion(sinLineas, errores)
+        Assert.Equal(0D, CDec(Recurso("promociones").Single()("discountAmount")))
     End Sub
 
     <Fact>

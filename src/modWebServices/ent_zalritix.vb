@@ -2418,8 +2418,8 @@ Public Class ent_zalritix
             Me.endOn = FuncUtiles.FechaHoraHastaFin(CType(o, promocion).fecha_fin)
 
             Dim tipo As String = “"
-            Dim descuento As String = “"
-            Dim tope As String = “"
+            Dim descuento As String = “0"
+            Dim tope As String = “0"
             Dim cantCada As String = “"
             Dim cantDesde As String = “"
             Dim cantPromocionados As String = “"
@@ -2435,8 +2435,8 @@ Public Class ent_zalritix
                 cantPromocionados = CType(CType(o, promocion).lstPromocionLinea.First(Function(x) Not x.vDadaDeBaja).vPLCantPromocionAdic, String)
                 promocion_categoria_id = CType(o, promocion).lstPromocionLinea.First(Function(x) Not x.vDadaDeBaja).Promocion_Categoria.id_web
             End If
-            ' With no active line, tipo stays empty, so discountType becomes importe and
-            ' promocionCategoriaId stays 0.
+            ' With no active line, tipo stays empty, so discountType becomes importe, the amounts
+            ' and promocionCategoriaId stay 0.
             Me.discountType = If(tipo = “PORCENTAJE”, PORCENTAJE_DE_DESCUENTO, IMPORTE_FIJO)
             Me.discountAmount = descuento
             Me.maxDiscountAmount = tope
@@ -3154,15 +3154,16 @@ Public Class ent_zalritix
         End Function
 
         ''' <summary>
-        ''' The body carries userId, yc, descripcion and habilitado. tordatiasUser and the
-        ''' order fields are not part of it.
+        ''' The body carries userId, yc, descripcion, habilitado and the order's id. tordatiasUser
+        ''' and the order's totals are not part of it.
         ''' </summary>
         Public Function GetWebObject() As Object Implements IWebObject.GetWebObject
             Return New With {
                 Me.userId,
                 Me.yc,
                 Me.descripcion,
-                Me.habilitado
+                Me.habilitado,
+                Me.orderId
             }
         End Function
 
