@@ -65,7 +65,7 @@ Public Class PedidosWebTests
 
     ''' <summary>A customer's order on the store, in state 1 unless told; gives its id.</summary>
     Private Shared Function Orden(cliente As Integer, Optional estado As String = "1") As Integer
-        Return CInt(Enviar("/store/_orders", $"{{""customerId"": {cliente}, ""CustomerName"": ""Ana Pérez"", ""orderStatus"": ""{estado}"", ""orderTotal"": 30,
+        Return CInt(Enviar("/store/_orders", $"{{""customerId"": {cliente}, ""CustomerName"": ""Ana Pérez"", ""orderStatus"": ""{estado}"", ""orderTotal"": 30, ""coupon"": ""VERANO"",
             ""tordatiasSumados"": 150, ""tordatiasUsados"": -200,
             ""orderItems"": [{{""productId"": 901, ""productName"": ""Yerba"", ""quantity"": 2, ""productPrice"": 10, ""total"": 20}},
                              {{""productId"": 902, ""productName"": ""Mate"", ""quantity"": 1, ""productPrice"": 10, ""total"": 10}}]}}")("id"))
@@ -124,6 +124,8 @@ Public Class PedidosWebTests
             Assert.Equal({o2}, ordenes.Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells("ColId").Value))
             Assert.Equal({"Yerba", "Mate"}, lineas.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("colLinProductName").Value)))
             Assert.Equal("# 3", frm.Controls.Find("lblCantLineas", True).Single().Text)
+            Assert.Equal("VERANO", ordenes.Rows(0).Cells("colCoupon").Value)
+            Assert.Equal({14, 7}, {ordenes.Columns.Count, lineas.Columns.Count})
 
             CType(frm.Controls.Find("cbxEstado", True).Single(), ComboBox).SelectedValue = 1
             CType(frm.Controls.Find("flpFiltros", True).Single().Controls("btnBuscar"), Button).PerformClick()

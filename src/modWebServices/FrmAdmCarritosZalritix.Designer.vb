@@ -540,6 +540,7 @@ Partial Class FrmAdmCarritosZalritix
         '
         'colCoupon
         '
+        Me.colCoupon.DataPropertyName = "coupon"
         Me.colCoupon.HeaderText = "Cupón"
         Me.colCoupon.Name = "colCoupon"
         Me.colCoupon.ReadOnly = True

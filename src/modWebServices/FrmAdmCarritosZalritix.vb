@@ -104,6 +104,7 @@ Public Class FrmAdmCarritosZalritix
                 Throw t.Exception
             End If
         Loop
+        dgvCarrito.AutoGenerateColumns = False
         dgvCarrito.DataSource = New SortList(Of ent_zalritix.order)(Cls.lstOrder)
         ' Called directly so Cls.Order and the item grid follow the new list. An empty list clears
         ' both.
@@ -125,6 +126,7 @@ Public Class FrmAdmCarritosZalritix
             lblCantLineas.Text = "# 0"
         End If
         If Cls.Order IsNot Nothing Then
+            dgvLineas.AutoGenerateColumns = False
             dgvLineas.DataSource = Cls.Order.orderItems
         Else
             dgvLineas.DataSource = Nothing
