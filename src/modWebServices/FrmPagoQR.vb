@@ -139,6 +139,8 @@ Public Class FrmPagoQR
         ' Manejo del estado del pago
         Select Case estadoPago
             Case "pending"
+                ' A payment back to pending (the customer retries after a rejection) keeps polling.
+                flag_consultar_api = True
                 ClsEstilo.AplicarPropiedad(lblColor, "BackColor", "SEMAFORO_AMARILLO")
                 lblDetalle.Text = "Pago Pendiente. Esperando la confirmación del pago."
                 lblEstadoPago.Text = "Pendiente"
