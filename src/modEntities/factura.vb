@@ -29,7 +29,7 @@ Namespace modEntities
         Private _ptoVta As pto_vta
         Private _cliente As cliente
 
-        ''' <summary> The point of sale that issued it.</summary>
+        ''' <summary>The point of sale that issued it.</summary>
         Public ReadOnly Property Pto_vta As pto_vta
             Get
                 If _ptoVta Is Nothing OrElse _ptoVta.id <> pto_vta_id Then

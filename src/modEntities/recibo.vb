@@ -49,7 +49,7 @@ Namespace modEntities
         Private _cliente As cliente
         Private _proceso As proceso
 
-        ''' <summary> The point of sale that issued it.</summary>
+        ''' <summary>The point of sale that issued it.</summary>
         Public ReadOnly Property PtoVta As pto_vta
             Get
                 If _ptoVta Is Nothing OrElse _ptoVta.id <> pto_vta_id Then

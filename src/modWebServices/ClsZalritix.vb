@@ -316,23 +316,43 @@ Public Class ClsZalritix
         If Not String.IsNullOrWhiteSpace(mensajeError) Then
             Throw New Exception("No se pudo cambiar el estado de la venta Web.")
         End If
-        ' The state change comes first. If it throws, no points are moved and no products are
-        ' re-sent. The points that the order earned are taken back (150 earned sends -150), and
-        ' the points it used are given back as a positive amount, whatever their stored sign.
-        Dim tordatiasOrden = api_zalritix.getTordatiasOrderId(Ord.Id)
-        Dim sumados As Decimal? = tordatiasOrden.tordatiasUser.tordatiaSumados
-        Dim usados As Decimal? = tordatiasOrden.tordatiasUser.tordatiaUsados
-        For Each yc In {If(sumados.HasValue, -sumados.Value, 0D), If(usados.HasValue, Math.Abs(usados.Value), 0D)}
-            If yc <> 0 Then
-                Dim t As New ent_zalritix.tordatias
-                t.userId = tordatiasOrden.tordatiasUser.userId
-                t.orderId = tordatiasOrden.orderId
-                t.yc = yc
-                t.descripcion = $"POR CANCELACIÓN DE ORDER {Ord.Id}"
-                t.habilitado = True
-                api_zalritix.SendTordatiaUser(t, mensajeError)
-            End If
-        Next
+        ' The state change comes first. If it throws, no coins are moved and no products are
+        ' re-sent.
+        Dim dcTordatiasSumados As Decimal? = 0
+        Dim dcTordatiasUsados As Decimal? = 0
+
+        Dim c = api_zalritix.getTordatiasOrderId(Ord.Id)
+
+        dcTordatiasSumados = c.tordatiasUser.tordatiaSumados
+        dcTordatiasUsados = c.tordatiasUser.tordatiaUsados
+
+        ' Coins earned with the order are taken back by sending the negated amount: 150 earned
+        ' sends -150.
+        If dcTordatiasSumados.HasValue AndAlso dcTordatiasSumados <> 0 Then
+
+            Dim dcs As New ent_zalritix.tordatias
+            dcs.userId = c.tordatiasUser.userId
+            dcs.orderId = c.orderId
+            dcs.yc = (-1) * dcTordatiasSumados.Value
+            dcs.descripcion = $"POR CANCELACIÓN DE ORDER {Ord.Id}"
+            dcs.habilitado = True
+            api_zalritix.SendTordatiaUser(dcs, mensajeError)
+
+        End If
+
+        ' Coins spent on the order are given back as a positive amount, whatever the stored
+        ' sign: -200 or 200 used both send 200.
+        If dcTordatiasUsados.HasValue AndAlso dcTordatiasUsados <> 0 Then
+
+            Dim dcu As New ent_zalritix.tordatias
+            dcu.userId = c.tordatiasUser.userId
+            dcu.orderId = c.orderId
+            dcu.yc = Math.Abs(dcTordatiasUsados.Value)
+            dcu.descripcion = $"POR CANCELACIÓN DE ORDER {Ord.Id}"
+            dcu.habilitado = True
+            api_zalritix.SendTordatiaUser(dcu, mensajeError)
+
+        End If
 
         Dim lstProd = producto.FillListByWebIds((From i In Ord.orderItems Select i.productId).ToList, ClsVariablesSesion.Instancia.getConn, Nothing)
         ReenviarProductos(lstProd)
