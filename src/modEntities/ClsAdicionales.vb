@@ -15,16 +15,9 @@ Namespace modEntities
                 If _adicionales Is Nothing Then
                     _adicionales = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
                     If id > 0 Then
-                        Using cmd As New MySqlCommand("SELECT clave, valor FROM adicional WHERE tabla = @tabla AND registro_id = @id",
-                                                      ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
-                            cmd.Parameters.AddWithValue("@tabla", Me.GetType.Name)
-                            cmd.Parameters.AddWithValue("@id", id)
-                            Using dr = cmd.ExecuteReader()
-                                While dr.Read()
-                                    _adicionales(dr.GetString(0)) = dr.GetString(1)
-                                End While
-                            End Using
-                        End Using
+                        ClsBaseDatos.Leer("SELECT clave, valor FROM adicional WHERE tabla = @p0 AND registro_id = @p1",
+                                          ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn,
+                                          Sub(dr) _adicionales(CStr(dr(0))) = CStr(dr(1)), Me.GetType.Name, id)
                     End If
                 End If
                 Return _adicionales
@@ -50,16 +43,21 @@ Namespace modEntities
             Adicionales(clave) = CStr(If(valor, ""))
         End Sub
 
+        ''' <summary>The row's id in the web store (extra value ID WEB; 0: not sent yet).</summary>
+        Public Property vIdWebAdic As Integer
+            Get
+                Return CInt(Val(getAdicional("ID WEB")))
+            End Get
+            Set(value As Integer)
+                setAdicional("ID WEB", value)
+            End Set
+        End Property
+
         Protected Sub GuardarAdicionales(conn As MySqlConnection, trn As MySqlTransaction)
             If _adicionales Is Nothing Then Return
             For Each kv In _adicionales
-                Using cmd As New MySqlCommand("REPLACE INTO adicional (tabla, registro_id, clave, valor) VALUES (@tabla, @id, @clave, @valor)", conn, trn)
-                    cmd.Parameters.AddWithValue("@tabla", Me.GetType.Name)
-                    cmd.Parameters.AddWithValue("@id", id)
-                    cmd.Parameters.AddWithValue("@clave", kv.Key)
-                    cmd.Parameters.AddWithValue("@valor", kv.Value)
-                    cmd.ExecuteNonQuery()
-                End Using
+                ClsBaseDatos.Ejecutar("REPLACE INTO adicional (tabla, registro_id, clave, valor) VALUES (@p0, @p1, @p2, @p3)", conn, trn,
+                                      Me.GetType.Name, id, kv.Key, kv.Value)
             Next
         End Sub
     End Class

@@ -73,24 +73,13 @@ Namespace modEntities
             End Get
         End Property
 
-        ''' <summary>The client's id in the web store (0: none).</summary>
-        Public Property vIdWebAdic As Integer
-            Get
-                Return CInt(Val(getAdicional("ID WEB")))
-            End Get
-            Set(value As Integer)
-                setAdicional("ID WEB", value)
-            End Set
-        End Property
-
         ''' <summary>The first phone of the client's person, area code and number together, or "".</summary>
         Public ReadOnly Property v_FirstTelefono As String
             Get
-                Using cmd As New MySqlCommand("SELECT CONCAT(cod_area, numero) FROM telefono WHERE entidad_id = @entidad_id ORDER BY id LIMIT 1",
-                                              ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
-                    cmd.Parameters.AddWithValue("@entidad_id", entidad_id)
-                    Return CStr(If(cmd.ExecuteScalar(), ""))
-                End Using
+                Dim s As String = ""
+                ClsBaseDatos.Leer("SELECT CONCAT(cod_area, numero) FROM telefono WHERE entidad_id = @p0 ORDER BY id LIMIT 1", ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn,
+                                  Sub(dr) s = CStr(dr(0)), entidad_id)
+                Return s
             End Get
         End Property
 

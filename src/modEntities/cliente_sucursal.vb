@@ -39,29 +39,21 @@ Namespace modEntities
             End Set
         End Property
 
-        ''' <summary>The branch's address id in the web store (0: none).</summary>
-        Public Property vIdWebAdic As Integer
-            Get
-                Return CInt(Val(getAdicional("ID WEB")))
-            End Get
-            Set(value As Integer)
-                setAdicional("ID WEB", value)
-            End Set
-        End Property
+        Private Const COLUMNAS As String = "id, cliente_id, nombre, direccion, latitud, longitud, localidad_id, observaciones, zona_id"
+
+        Private Sub Cargar(dr As IDataRecord)
+            id = CInt(dr("id"))
+            cliente_id = CInt(dr("cliente_id"))
+            nombre = CStr(dr("nombre"))
+            direccion = CStr(dr("direccion"))
+            punto = New punto(CDbl(dr("latitud")), CDbl(dr("longitud")))
+            localidad_id = CInt(dr("localidad_id"))
+            observaciones = CStr(dr("observaciones"))
+            zona_id = CInt(dr("zona_id"))
+        End Sub
 
         Public Shared Function FillListByCliente(cliente_id As Integer, conn As MySqlConnection, Optional trn As MySqlTransaction = Nothing) As List(Of cliente_sucursal)
-            Return ClsBaseDatos.Lista(Of cliente_sucursal)("SELECT id, cliente_id, nombre, direccion, latitud, longitud, localidad_id, observaciones, zona_id FROM cliente_sucursal " &
-                                                           "WHERE cliente_id = @p0 ORDER BY id", conn, trn,
-                                                           Sub(o, dr)
-                                                               o.id = CInt(dr("id"))
-                                                               o.cliente_id = CInt(dr("cliente_id"))
-                                                               o.nombre = CStr(dr("nombre"))
-                                                               o.direccion = CStr(dr("direccion"))
-                                                               o.punto = New punto(CDbl(dr("latitud")), CDbl(dr("longitud")))
-                                                               o.localidad_id = CInt(dr("localidad_id"))
-                                                               o.observaciones = CStr(dr("observaciones"))
-                                                               o.zona_id = CInt(dr("zona_id"))
-                                                           End Sub, cliente_id)
+            Return ClsBaseDatos.Lista(Of cliente_sucursal)("SELECT " & COLUMNAS & " FROM cliente_sucursal WHERE cliente_id = @p0 ORDER BY id", conn, trn, Sub(o, dr) o.Cargar(dr), cliente_id)
         End Function
 
         ''' <summary>Inserts the branch where it has no id yet, else updates it; then its extra values.</summary>
@@ -78,31 +70,13 @@ Namespace modEntities
 
         ''' <summary>The branch of that id, or Nothing.</summary>
         Public Shared Function FillById(id As Integer, conn As MySqlConnection, trn As MySqlTransaction) As cliente_sucursal
-            Using cmd As New MySqlCommand("SELECT id, cliente_id, nombre, direccion, latitud, longitud, localidad_id, observaciones, zona_id FROM cliente_sucursal WHERE id = @id", conn, trn)
-                cmd.Parameters.AddWithValue("@id", id)
-                Using dr = cmd.ExecuteReader()
-                    If Not dr.Read() Then Return Nothing
-                    Return New cliente_sucursal With {.id = dr.GetInt32("id"), .cliente_id = dr.GetInt32("cliente_id"), .nombre = dr.GetString("nombre"),
-                        .direccion = dr.GetString("direccion"), .punto = New punto With {.latitud = dr.GetDouble("latitud"), .longitud = dr.GetDouble("longitud")},
-                        .localidad_id = dr.GetInt32("localidad_id"), .observaciones = dr.GetString("observaciones"), .zona_id = dr.GetInt32("zona_id")}
-                End Using
-            End Using
+            Return ClsBaseDatos.Lista(Of cliente_sucursal)("SELECT " & COLUMNAS & " FROM cliente_sucursal WHERE id = @p0", conn, trn, Sub(o, dr) o.Cargar(dr), id).FirstOrDefault
         End Function
 
         Public Sub Update(conn As MySqlConnection, trn As MySqlTransaction)
-            Using cmd As New MySqlCommand("UPDATE cliente_sucursal SET cliente_id = @cliente_id, nombre = @nombre, direccion = @direccion, " &
-                                          "latitud = @latitud, longitud = @longitud, localidad_id = @localidad_id, observaciones = @observaciones, zona_id = @zona_id WHERE id = @id", conn, trn)
-                cmd.Parameters.AddWithValue("@localidad_id", localidad_id)
-                cmd.Parameters.AddWithValue("@observaciones", If(observaciones, ""))
-                cmd.Parameters.AddWithValue("@zona_id", zona_id)
-                cmd.Parameters.AddWithValue("@cliente_id", cliente_id)
-                cmd.Parameters.AddWithValue("@nombre", If(nombre, ""))
-                cmd.Parameters.AddWithValue("@direccion", If(direccion, ""))
-                cmd.Parameters.AddWithValue("@latitud", punto.latitud)
-                cmd.Parameters.AddWithValue("@longitud", punto.longitud)
-                cmd.Parameters.AddWithValue("@id", id)
-                cmd.ExecuteNonQuery()
-            End Using
+            ClsBaseDatos.Ejecutar("UPDATE cliente_sucursal SET cliente_id = @p0, nombre = @p1, direccion = @p2, latitud = @p3, longitud = @p4, " &
+                                  "localidad_id = @p5, observaciones = @p6, zona_id = @p7 WHERE id = @p8", conn, trn,
+                                  cliente_id, If(nombre, ""), If(direccion, ""), punto.latitud, punto.longitud, localidad_id, If(observaciones, ""), zona_id, id)
             GuardarAdicionales(conn, trn)
         End Sub
     End Class

@@ -40,16 +40,6 @@ Namespace modEntities
             End Get
         End Property
 
-        ''' <summary>The warehouse's id in the web store (0: not sent yet).</summary>
-        Public Property vIdWebAdic As Integer
-            Get
-                Return CInt(Val(getAdicional("ID WEB")))
-            End Get
-            Set(value As Integer)
-                setAdicional("ID WEB", value)
-            End Set
-        End Property
-
         ''' <summary>The warehouse's stock is offered in the web store.</summary>
         Public Property vEsWebAdic As Boolean
             Get

@@ -122,16 +122,6 @@ Namespace modEntities
             End Get
         End Property
 
-        ''' <summary>The entity's id in the web store (0: none).</summary>
-        Public Property vIdWebAdic As Integer
-            Get
-                Return CInt(Val(getAdicional("ID WEB")))
-            End Get
-            Set(value As Integer)
-                setAdicional("ID WEB", value)
-            End Set
-        End Property
-
         ''' <summary>The same web id as vIdWebAdic, under the name that the web objects read.</summary>
         Public Property id_web As Integer
             Get

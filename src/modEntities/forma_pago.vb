@@ -15,7 +15,7 @@ Namespace modEntities
         End Function
 
         ''' <summary>The web payment platform of the form ("Mobbex", "MercadoPago" ...), as the invoices name it in id_pago_web.</summary>
-        Public Property vIdWebAdic As String
+        Public Shadows Property vIdWebAdic As String
             Get
                 Return getAdicional("ID WEB")
             End Get

@@ -73,15 +73,5 @@ Namespace modEntities
             End Using
             Return bmp
         End Function
-
-        ''' <summary>The photo's id in the web store (0: not uploaded yet).</summary>
-        Public Property vIdWebAdic As Integer
-            Get
-                Return CInt(Val(getAdicional("ID WEB")))
-            End Get
-            Set(value As Integer)
-                setAdicional("ID WEB", value)
-            End Set
-        End Property
     End Class
 End Namespace

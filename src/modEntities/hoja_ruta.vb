@@ -22,12 +22,7 @@ Namespace modEntities
         End Property
 
         Public Sub Update(conn As MySqlConnection, trn As MySqlTransaction)
-            Using cmd As New MySqlCommand("UPDATE hoja_ruta SET nro = @nro, fechahora = @fechahora WHERE id = @id", conn, trn)
-                cmd.Parameters.AddWithValue("@nro", nro)
-                cmd.Parameters.AddWithValue("@fechahora", fechahora)
-                cmd.Parameters.AddWithValue("@id", id)
-                cmd.ExecuteNonQuery()
-            End Using
+            ClsBaseDatos.Ejecutar("UPDATE hoja_ruta SET nro = @p0, fechahora = @p1 WHERE id = @p2", conn, trn, nro, fechahora, id)
             GuardarAdicionales(conn, trn)
         End Sub
     End Class

@@ -19,17 +19,12 @@ Namespace modEntities
         End Property
 
         Public Shared Function FillList(hoja_ruta_id As Integer, conn As MySqlConnection, trn As MySqlTransaction) As List(Of hoja_ruta_comprobante)
-            Dim lst As New List(Of hoja_ruta_comprobante)
-            Using cmd As New MySqlCommand("SELECT id, hoja_ruta_id, cliente_sucursal_id FROM hoja_ruta_comprobante WHERE hoja_ruta_id = @hoja_ruta_id ORDER BY id", conn, trn)
-                cmd.Parameters.AddWithValue("@hoja_ruta_id", hoja_ruta_id)
-                Using dr = cmd.ExecuteReader()
-                    While dr.Read()
-                        lst.Add(New hoja_ruta_comprobante With {.id = dr.GetInt32("id"), .hoja_ruta_id = dr.GetInt32("hoja_ruta_id"),
-                                                                .cliente_sucursal_id = dr.GetInt32("cliente_sucursal_id")})
-                    End While
-                End Using
-            End Using
-            Return lst
+            Return ClsBaseDatos.Lista(Of hoja_ruta_comprobante)("SELECT id, hoja_ruta_id, cliente_sucursal_id FROM hoja_ruta_comprobante WHERE hoja_ruta_id = @p0 ORDER BY id", conn, trn,
+                                                             Sub(o, dr)
+                                                                 o.id = CInt(dr("id"))
+                                                                 o.hoja_ruta_id = CInt(dr("hoja_ruta_id"))
+                                                                 o.cliente_sucursal_id = CInt(dr("cliente_sucursal_id"))
+                                                             End Sub, hoja_ruta_id)
         End Function
     End Class
 End Namespace

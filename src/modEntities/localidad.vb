@@ -54,15 +54,5 @@ Namespace modEntities
                 Return _Provincia
             End Get
         End Property
-
-        ''' <summary>The town's id in the web store (0: not sent yet).</summary>
-        Public Property vIdWebAdic As Integer
-            Get
-                Return CInt(Val(getAdicional("ID WEB")))
-            End Get
-            Set(value As Integer)
-                setAdicional("ID WEB", value)
-            End Set
-        End Property
     End Class
 End Namespace

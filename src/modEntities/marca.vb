@@ -29,15 +29,5 @@ Namespace modEntities
             ClsBaseDatos.Ejecutar("UPDATE marca SET descripcion = @p0, baja = @p1 WHERE id = @p2", conn, trn, descripcion, v_Baja, id)
             GuardarAdicionales(conn, trn)
         End Sub
-
-        ''' <summary>The brand's id in the web store (0: not sent yet).</summary>
-        Public Property vIdWebAdic As Integer
-            Get
-                Return CInt(Val(getAdicional("ID WEB")))
-            End Get
-            Set(value As Integer)
-                setAdicional("ID WEB", value)
-            End Set
-        End Property
     End Class
 End Namespace

@@ -41,7 +41,7 @@ Namespace modEntities
         End Sub
 
         ''' <summary>The country's id in the web store, as text ("": not sent yet).</summary>
-        Public Property vIdWebAdic As String
+        Public Shadows Property vIdWebAdic As String
             Get
                 Return getAdicional("ID WEB")
             End Get

@@ -16,23 +16,19 @@ Namespace modEntities
 
         Private Const COLUMNAS As String = "id, nombre, valor, descripcion, tipo, acceso, grupo, sucursal_id"
 
-        Private Shared Function Leer(dr As MySqlDataReader) As parametro
-            Return New parametro With {.id = dr.GetInt32("id"), .nombre = dr.GetString("nombre"), .valor = dr.GetString("valor"),
-                .descripcion = dr.GetString("descripcion"), .tipo = CType(dr.GetInt32("tipo"), ClsEnumerados.tipoDato),
-                .acceso = CType(dr.GetInt32("acceso"), ClsEnumerados.Acceso), .grupo = dr.GetString("grupo"),
-                .sucursal_id = dr.GetInt32("sucursal_id")}
-        End Function
+        Private Sub Cargar(dr As IDataRecord)
+            id = CInt(dr("id"))
+            nombre = CStr(dr("nombre"))
+            valor = CStr(dr("valor"))
+            descripcion = CStr(dr("descripcion"))
+            tipo = CType(CInt(dr("tipo")), ClsEnumerados.tipoDato)
+            acceso = CType(CInt(dr("acceso")), ClsEnumerados.Acceso)
+            grupo = CStr(dr("grupo"))
+            sucursal_id = CInt(dr("sucursal_id"))
+        End Sub
 
         Public Shared Function FillList(conn As MySqlConnection, trn As MySqlTransaction) As List(Of parametro)
-            Dim lst As New List(Of parametro)
-            Using cmd As New MySqlCommand("SELECT " & COLUMNAS & " FROM parametro ORDER BY id", conn, trn)
-                Using dr = cmd.ExecuteReader()
-                    While dr.Read()
-                        lst.Add(Leer(dr))
-                    End While
-                End Using
-            End Using
-            Return lst
+            Return ClsBaseDatos.Lista(Of parametro)("SELECT " & COLUMNAS & " FROM parametro ORDER BY id", conn, trn, Sub(o, dr) o.Cargar(dr))
         End Function
 
         ''' <summary>The parameter of that name and branch (0: every branch), or Nothing.</summary>
@@ -65,33 +61,15 @@ Namespace modEntities
             p.Update(ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
         End Sub
 
-        Private Sub CargarParametros(cmd As MySqlCommand)
-            cmd.Parameters.AddWithValue("@nombre", nombre)
-            cmd.Parameters.AddWithValue("@valor", If(valor, ""))
-            cmd.Parameters.AddWithValue("@descripcion", If(descripcion, ""))
-            cmd.Parameters.AddWithValue("@tipo", CInt(tipo))
-            cmd.Parameters.AddWithValue("@acceso", CInt(acceso))
-            cmd.Parameters.AddWithValue("@grupo", If(grupo, ""))
-            cmd.Parameters.AddWithValue("@sucursal_id", sucursal_id)
-        End Sub
-
         Public Function Insert(conn As MySqlConnection, trn As MySqlTransaction) As Integer
-            Using cmd As New MySqlCommand("INSERT INTO parametro (nombre, valor, descripcion, tipo, acceso, grupo, sucursal_id) " &
-                                          "VALUES (@nombre, @valor, @descripcion, @tipo, @acceso, @grupo, @sucursal_id)", conn, trn)
-                CargarParametros(cmd)
-                cmd.ExecuteNonQuery()
-                id = CInt(cmd.LastInsertedId)
-            End Using
+            id = ClsBaseDatos.Ejecutar("INSERT INTO parametro (nombre, valor, descripcion, tipo, acceso, grupo, sucursal_id) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6)",
+                                       conn, trn, nombre, If(valor, ""), If(descripcion, ""), CInt(tipo), CInt(acceso), If(grupo, ""), sucursal_id)
             Return id
         End Function
 
         Public Sub Update(conn As MySqlConnection, Optional trn As MySqlTransaction = Nothing)
-            Using cmd As New MySqlCommand("UPDATE parametro SET nombre = @nombre, valor = @valor, descripcion = @descripcion, tipo = @tipo, " &
-                                          "acceso = @acceso, grupo = @grupo, sucursal_id = @sucursal_id WHERE id = @id", conn, trn)
-                CargarParametros(cmd)
-                cmd.Parameters.AddWithValue("@id", id)
-                cmd.ExecuteNonQuery()
-            End Using
+            ClsBaseDatos.Ejecutar("UPDATE parametro SET nombre = @p0, valor = @p1, descripcion = @p2, tipo = @p3, acceso = @p4, grupo = @p5, sucursal_id = @p6 WHERE id = @p7",
+                                  conn, trn, nombre, If(valor, ""), If(descripcion, ""), CInt(tipo), CInt(acceso), If(grupo, ""), sucursal_id, id)
         End Sub
     End Class
 End Namespace

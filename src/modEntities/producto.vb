@@ -223,16 +223,6 @@ Namespace modEntities
             End Get
         End Property
 
-        ''' <summary>The product's id in the web store (0: not sent yet).</summary>
-        Public Property vIdWebAdic As Integer
-            Get
-                Return CInt(Val(getAdicional("ID WEB")))
-            End Get
-            Set(value As Integer)
-                setAdicional("ID WEB", value)
-            End Set
-        End Property
-
         ''' <summary>The same web id as vIdWebAdic, under the name that the prices, stock and promotions read.</summary>
         Public Property id_web As Integer
             Get

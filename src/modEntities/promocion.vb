@@ -45,15 +45,5 @@ Namespace modEntities
                 Return _lstPromocionLinea
             End Get
         End Property
-
-        ''' <summary>The promotion's id in the web store (0: not sent yet).</summary>
-        Public Property vIdWebAdic As Integer
-            Get
-                Return CInt(Val(getAdicional("ID WEB")))
-            End Get
-            Set(value As Integer)
-                setAdicional("ID WEB", value)
-            End Set
-        End Property
     End Class
 End Namespace

@@ -136,16 +136,6 @@ Namespace modEntities
             End Get
         End Property
 
-        ''' <summary>The id in the web store of the coupon rule that the line belongs to (0: not sent yet).</summary>
-        Public Property vIdWebAdic As Integer
-            Get
-                Return CInt(Val(getAdicional("ID WEB")))
-            End Get
-            Set(value As Integer)
-                setAdicional("ID WEB", value)
-            End Set
-        End Property
-
         ''' <summary>How many times the coupon may be used in all (Nothing: no limit).</summary>
         Public Property vLimiteUsoTotalAdic As Integer?
             Get

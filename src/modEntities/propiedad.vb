@@ -49,16 +49,6 @@ Namespace modEntities
             End If
         End Sub
 
-        ''' <summary>The property's id in the web store, as an attribute (0: not sent yet).</summary>
-        Public Property vIdWebAdic As Integer
-            Get
-                Return CInt(Val(getAdicional("ID WEB")))
-            End Get
-            Set(value As Integer)
-                setAdicional("ID WEB", value)
-            End Set
-        End Property
-
         ''' <summary>The web store's id of the property's group, the part of its name before " | " (0: not sent yet).</summary>
         Public Property vGrupoIdWebAdic As Integer
             Get

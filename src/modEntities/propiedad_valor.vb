@@ -24,15 +24,5 @@ Namespace modEntities
             ClsBaseDatos.Ejecutar("UPDATE propiedad_valor SET propiedad_id = @p0, nombre = @p1 WHERE id = @p2", conn, trn, propiedad_id, nombre, id)
             GuardarAdicionales(conn, trn)
         End Sub
-
-        ''' <summary>The value's id in the web store, as a product option (0: not sent yet).</summary>
-        Public Property vIdWebAdic As Integer
-            Get
-                Return CInt(Val(getAdicional("ID WEB")))
-            End Get
-            Set(value As Integer)
-                setAdicional("ID WEB", value)
-            End Set
-        End Property
     End Class
 End Namespace

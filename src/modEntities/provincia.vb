@@ -52,15 +52,5 @@ Namespace modEntities
                 Return _Pais
             End Get
         End Property
-
-        ''' <summary>The province's id in the web store (0: not sent yet).</summary>
-        Public Property vIdWebAdic As Integer
-            Get
-                Return CInt(Val(getAdicional("ID WEB")))
-            End Get
-            Set(value As Integer)
-                setAdicional("ID WEB", value)
-            End Set
-        End Property
     End Class
 End Namespace

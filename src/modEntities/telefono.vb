@@ -59,30 +59,16 @@ Namespace modEntities
             End Get
         End Property
 
-        Private Sub CargarParametros(cmd As MySqlCommand)
-            cmd.Parameters.AddWithValue("@entidad_id", entidad_id)
-            cmd.Parameters.AddWithValue("@cod_area", If(cod_area, ""))
-            cmd.Parameters.AddWithValue("@numero", If(numero, ""))
-            cmd.Parameters.AddWithValue("@tipo", If(tipo, ""))
-            cmd.Parameters.AddWithValue("@observaciones", If(observaciones, ""))
-        End Sub
-
         Public Function Insert(conn As MySqlConnection, trn As MySqlTransaction) As Integer
-            Using cmd As New MySqlCommand("INSERT INTO telefono (entidad_id, cod_area, numero, tipo, observaciones) VALUES (@entidad_id, @cod_area, @numero, @tipo, @observaciones)", conn, trn)
-                CargarParametros(cmd)
-                cmd.ExecuteNonQuery()
-                id = CInt(cmd.LastInsertedId)
-            End Using
+            id = ClsBaseDatos.Ejecutar("INSERT INTO telefono (entidad_id, cod_area, numero, tipo, observaciones) VALUES (@p0, @p1, @p2, @p3, @p4)", conn, trn,
+                                       entidad_id, If(cod_area, ""), If(numero, ""), If(tipo, ""), If(observaciones, ""))
             GuardarAdicionales(conn, trn)
             Return id
         End Function
 
         Public Sub Update(conn As MySqlConnection, trn As MySqlTransaction)
-            Using cmd As New MySqlCommand("UPDATE telefono SET entidad_id = @entidad_id, cod_area = @cod_area, numero = @numero, tipo = @tipo, observaciones = @observaciones WHERE id = @id", conn, trn)
-                CargarParametros(cmd)
-                cmd.Parameters.AddWithValue("@id", id)
-                cmd.ExecuteNonQuery()
-            End Using
+            ClsBaseDatos.Ejecutar("UPDATE telefono SET entidad_id = @p0, cod_area = @p1, numero = @p2, tipo = @p3, observaciones = @p4 WHERE id = @p5", conn, trn,
+                                  entidad_id, If(cod_area, ""), If(numero, ""), If(tipo, ""), If(observaciones, ""), id)
             GuardarAdicionales(conn, trn)
         End Sub
     End Class
