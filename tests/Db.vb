@@ -33,6 +33,21 @@ Public Module Db
         End Using
     End Function
 
+    ''' <summary>Inserts a row and gives its id.</summary>
+    Public Function Fila(sql As String, ParamArray valores() As Object) As Integer
+        Return CInt(Valor(sql & "; SELECT LAST_INSERT_ID()", valores))
+    End Function
+
+    ''' <summary>Stores an extra value of a row.</summary>
+    Public Sub Adic(tabla As String, id As Integer, clave As String, valor As Object)
+        Db.Valor("REPLACE INTO adicional (tabla, registro_id, clave, valor) VALUES (@p0, @p1, @p2, @p3)", tabla, id, clave, CStr(valor))
+    End Sub
+
+    ''' <summary>An extra value of a row, or Nothing.</summary>
+    Public Function AdicDe(tabla As String, id As Integer, clave As String) As String
+        Return CStr(Valor("SELECT valor FROM adicional WHERE tabla = @p0 AND registro_id = @p1 AND clave = @p2", tabla, id, clave))
+    End Function
+
     ''' <summary>Empties the tables and the parameters kept in memory.</summary>
     Public Sub Limpiar(ParamArray tablas() As String)
         For Each t In tablas

@@ -5,6 +5,11 @@ Imports System.Windows.Forms
 ''' ticks inside their message loop and closes each one with the given answer.
 ''' </summary>
 Public Module Dialogos
+    ''' <summary>The control of that name on the form, wherever it sits.</summary>
+    Public Function Buscar(Of T As Control)(frm As Form, nombre As String) As T
+        Return CType(frm.Controls.Find(nombre, True).Single, T)
+    End Function
+
     ''' <summary>Runs the call, answering every box it opens; returns the titles of the boxes.</summary>
     Public Function Responder(llamada As Action, Optional respuesta As DialogResult = DialogResult.OK) As List(Of String)
         Dim titulos As New List(Of String)

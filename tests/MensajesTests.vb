@@ -100,10 +100,6 @@ Public Class MensajesTests
         Assert.Equal("Nro. de Teléfono inválido", Assert.ThrowsAny(Of Exception)(Function() sms_zentanix.EnviarMensaje("4555-1234", "x", puerto, 7)).Message)
     End Sub
 
-    Private Shared Function Buscar(Of T As Control)(frm As Form, nombre As String) As T
-        Return CType(frm.Controls.Find(nombre, True).Single, T)
-    End Function
-
     ''' <summary>Clicks a cell of the grid, as the mouse does.</summary>
     Private Shared Sub Clic(dgv As DataGridView, fila As Integer, columna As String)
         dgv.CurrentCell = dgv.Rows(fila).Cells(columna)

@@ -65,10 +65,6 @@ Public Class MercadoPagoTests
         End SyncLock
     End Function
 
-    Private Shared Function Control(Of T As Control)(frm As Form, nombre As String) As T
-        Return CType(frm.Controls.Find(nombre, True).Single, T)
-    End Function
-
     <Fact>
     Public Sub InvoiceChargedByQrEndsApprovedWithThePaymentReadBack()
         Dim fc = Factura("A-0003-")
@@ -103,7 +99,7 @@ Public Class MercadoPagoTests
         Assert.Equal(HttpStatusCode.NoContent, New mp_pago().newOrders(rc, 99.9D).StatusCode)
         Dim frm As New FrmPagoQR(rc.PtoVta, rc.Cliente, 99.9D, rc.nro_recibo)
         Dim estados As New List(Of String)
-        Dim lblEstado = Control(Of Label)(frm, "lblEstadoPago")
+        Dim lblEstado = Buscar(Of Label)(frm, "lblEstadoPago")
         AddHandler lblEstado.TextChanged, Sub()
                                               SyncLock estados
                                                   estados.Add(lblEstado.Text)
@@ -119,8 +115,8 @@ Public Class MercadoPagoTests
                                  End Sub)
 
         frm.Show()
-        Assert.Equal("Gomez, Ana", Control(Of Label)(frm, "lblCliente").Text)
-        Assert.NotNull(Control(Of PictureBox)(frm, "pbxCodQR").Image)
+        Assert.Equal("Gomez, Ana", Buscar(Of Label)(frm, "lblCliente").Text)
+        Assert.NotNull(Buscar(Of PictureBox)(frm, "pbxCodQR").Image)
         Esperar(Function() frm.IsDisposed)
 
         comprador.Wait()
@@ -189,13 +185,13 @@ Public Class MercadoPagoTests
         Cobrar(fc, 30D)
         Dim frm As New FrmConsultaNotificacionPago
         frm.Show()
-        Dim grilla = Control(Of DataGridView)(frm, "dgvNotificaciones")
-        Dim lblCantidad = Control(Of Label)(frm, "lblCantidad")
-        Assert.Equal(USUARIO_MP, Control(Of TextBox)(frm, "txtUserId").Text)
-        Control(Of TextBox)(frm, "txtPosId").Text = posId.ToString
+        Dim grilla = Buscar(Of DataGridView)(frm, "dgvNotificaciones")
+        Dim lblCantidad = Buscar(Of Label)(frm, "lblCantidad")
+        Assert.Equal(USUARIO_MP, Buscar(Of TextBox)(frm, "txtUserId").Text)
+        Buscar(Of TextBox)(frm, "txtPosId").Text = posId.ToString
 
-        Control(Of ComboBox)(frm, "cboEstado").SelectedValue = "approved"
-        Control(Of Button)(frm, "btnConsultar").PerformClick()
+        Buscar(Of ComboBox)(frm, "cboEstado").SelectedValue = "approved"
+        Buscar(Of Button)(frm, "btnConsultar").PerformClick()
         Esperar(Function() lblCantidad.Text.Contains("encontrada"))
 
         Assert.Equal(1, grilla.Rows.Count)
@@ -205,8 +201,8 @@ Public Class MercadoPagoTests
         Assert.Equal("MERCADOPAGO", fila.Cells(4).Value)
 
         lblCantidad.Text = ""
-        Control(Of ComboBox)(frm, "cboEstado").SelectedValue = ""
-        Control(Of Button)(frm, "btnConsultar").PerformClick()
+        Buscar(Of ComboBox)(frm, "cboEstado").SelectedValue = ""
+        Buscar(Of Button)(frm, "btnConsultar").PerformClick()
         Esperar(Function() lblCantidad.Text.Contains("encontrada"))
 
         Assert.Equal(2, grilla.Rows.Count)
@@ -224,10 +220,10 @@ Public Class MercadoPagoTests
 
         Dim frm As New FrmConsultaLogsPago("", aviso.id)
         frm.Show()
-        Dim lblCantidad = Control(Of Label)(frm, "lblCantidad")
+        Dim lblCantidad = Buscar(Of Label)(frm, "lblCantidad")
         Esperar(Function() lblCantidad.Text.Contains("encontrado"))
 
-        Dim logs = Control(Of DataGridView)(frm, "dgvLogs").Rows.Cast(Of DataGridViewRow).Select(Function(r) CType(r.DataBoundItem, log_pago)).ToList
+        Dim logs = Buscar(Of DataGridView)(frm, "dgvLogs").Rows.Cast(Of DataGridViewRow).Select(Function(r) CType(r.DataBoundItem, log_pago)).ToList
         Assert.Equal({"PUT_OK", "EXTERNAL_REF_MISMATCH"}, logs.Select(Function(l) l.evento))
         Assert.All(logs, Sub(l) Assert.Equal(aviso.id, l.notificacion_id))
         Assert.Equal($"{aviso.id}:PUT_OK", logs(0).clave)

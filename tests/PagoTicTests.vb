@@ -45,10 +45,6 @@ Public Class PagoTicTests
         Return paypertic.GetPagosByFilter(DateTime.Now.AddMinutes(-5), procesado, clover, "approved")
     End Function
 
-    Private Shared Function Control(Of T As Control)(frm As Form, nombre As String) As T
-        Return CType(frm.Controls.Find(nombre, True).Single, T)
-    End Function
-
     Private Shared Sub Clic(lnk As LinkLabel)
         GetType(LinkLabel).GetMethod("OnLinkClicked", BindingFlags.NonPublic Or BindingFlags.Instance).
             Invoke(lnk, {New LinkLabelLinkClickedEventArgs(If(lnk.Links.Count > 0, lnk.Links(0), New LinkLabel.Link))})
@@ -88,8 +84,8 @@ Public Class PagoTicTests
             AddHandler reloj.Tick, Sub()
                                        Dim frm = Application.OpenForms.OfType(Of modFunciones.FrmIngresar).FirstOrDefault
                                        If frm Is Nothing Then Return
-                                       Control(Of TextBox)(frm, "txtValor").Text = texto
-                                       Control(Of Button)(frm, "btnAceptar").PerformClick()
+                                       Buscar(Of TextBox)(frm, "txtValor").Text = texto
+                                       Buscar(Of Button)(frm, "btnAceptar").PerformClick()
                                    End Sub
             reloj.Start()
             Return llamada()
@@ -108,8 +104,8 @@ Public Class PagoTicTests
                                        Dim frm = Application.OpenForms.OfType(Of FrmPagoPagotic).FirstOrDefault
                                        If frm Is Nothing Then Return
                                        reloj.Stop()
-                                       codigo = Control(Of Telerik.WinControls.UI.RadBarcode)(frm, "CodigoQR")
-                                       Clic(Control(Of LinkLabel)(frm, "lklLinkPago"))
+                                       codigo = Buscar(Of Telerik.WinControls.UI.RadBarcode)(frm, "CodigoQR")
+                                       Clic(Buscar(Of LinkLabel)(frm, "lklLinkPago"))
                                        ' Back here once the payment is approved: the window counts down to close.
                                        qr = codigo.Value
                                        Using bmp As New Bitmap(codigo.Width, codigo.Height)
@@ -148,7 +144,7 @@ Public Class PagoTicTests
         Dim fc = Factura()
         Dim frm As New FrmPagoPagotic(fc, 800D)
         Dim estados As New List(Of String)
-        Dim lblEstado = Control(Of Label)(frm, "lblEstadoPago")
+        Dim lblEstado = Buscar(Of Label)(frm, "lblEstadoPago")
         AddHandler lblEstado.TextChanged, Sub() estados.Add(lblEstado.Text)
 
         ' The terminal is paid for less; the window, which polls while it is shown, finds that payment.
@@ -184,8 +180,8 @@ Public Class PagoTicTests
                  "INSERT INTO pago_digital (pago_id, nro_cupon) VALUES (LAST_INSERT_ID(), @p0)", CStr(vinculado("id")))
         Dim dlg As New DlgPagosPagotic(New npPagosOnline With {.PtoVta = fc.Pto_vta, .montoPago = 1500.5D}, DateTime.Now.AddMinutes(-5))
         dlg.Show()
-        Dim grilla = Control(Of DataGridView)(dlg, "dgvPagosOnline")
-        Dim btnAceptar = Control(Of Button)(dlg, "btnAceptar")
+        Dim grilla = Buscar(Of DataGridView)(dlg, "dgvPagosOnline")
+        Dim btnAceptar = Buscar(Of Button)(dlg, "btnAceptar")
         Assert.Equal({vinculado("id"), p1("id"), p2("id")}.Select(Function(x) CStr(x)), grilla.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("colCodReferencia").Value)))
 
         ' The amount matches, but the payment belongs to another invoice.
@@ -196,7 +192,7 @@ Public Class PagoTicTests
         Marcar(grilla, 0)
         Marcar(grilla, 1)
         btnAceptar.PerformClick()
-        Assert.Contains("500", Control(Of Label)(dlg, "lblImportePendiente").Text.Split(":"c).Last)
+        Assert.Contains("500", Buscar(Of Label)(dlg, "lblImportePendiente").Text.Split(":"c).Last)
         Dim errores = CType(GetType(DlgPagosPagotic).GetProperty("errpPagos", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dlg), ErrorProvider)
         Assert.Contains("debe ser igual", errores.GetError(btnAceptar))
         Assert.Equal(DialogResult.None, dlg.DialogResult)

@@ -22,19 +22,6 @@ Public Class TiendaWebTests
         End Using
     End Sub
 
-    ''' <summary>Inserts a row and gives its id.</summary>
-    Private Shared Function Fila(sql As String, ParamArray valores() As Object) As Integer
-        Return CInt(Db.Valor(sql & "; SELECT LAST_INSERT_ID()", valores))
-    End Function
-
-    Private Shared Sub Adic(tabla As String, id As Integer, clave As String, valor As Object)
-        Db.Valor("REPLACE INTO adicional (tabla, registro_id, clave, valor) VALUES (@p0, @p1, @p2, @p3)", tabla, id, clave, CStr(valor))
-    End Sub
-
-    Private Shared Function AdicDe(tabla As String, id As Integer, clave As String) As String
-        Return CStr(Db.Valor("SELECT valor FROM adicional WHERE tabla = @p0 AND registro_id = @p1 AND clave = @p2", tabla, id, clave))
-    End Function
-
     ''' <summary>What the stand-in holds: recursos, stock, depositoProductos, mails and recibido (every request).</summary>
     Private Shared Function Tienda() As JObject
         Using c As New WebClient With {.Encoding = Text.Encoding.UTF8}
