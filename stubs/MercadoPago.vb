@@ -232,23 +232,7 @@ Namespace Stubs
                 {"id", ultimoId}, {"live_mode", False}, {"type", "payment"}, {"date_created", Fecha(DateTime.Now)},
                 {"user_id", orden("collector_id")}, {"api_version", "v1"}, {"action", "payment.updated"},
                 {"data", New JObject From {{"id", CStr(pago("id"))}}}}
-            Try
-                Dim pedido = CType(WebRequest.Create(url), HttpWebRequest)
-                pedido.Method = "POST"
-                pedido.ContentType = "application/json"
-                pedido.Timeout = 10000
-                Dim bytes = Encoding.UTF8.GetBytes(aviso.ToString(Newtonsoft.Json.Formatting.None))
-                Using s = pedido.GetRequestStream()
-                    s.Write(bytes, 0, bytes.Length)
-                End Using
-                Using resp = CType(pedido.GetResponse(), HttpWebResponse)
-                    Return CInt(resp.StatusCode)
-                End Using
-            Catch ex As WebException When ex.Response IsNot Nothing
-                Return CInt(CType(ex.Response, HttpWebResponse).StatusCode)
-            Catch
-                Return 0
-            End Try
+            Return Http.PostJson(url, aviso)
         End Function
 
         Private Sub Devolver(ctx As HttpListenerContext, pago As JObject, cuerpo As String)

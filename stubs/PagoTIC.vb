@@ -298,23 +298,7 @@ Namespace Stubs
         Private Function Notificar(pago As JObject) As Integer
             Dim url As Uri = Nothing
             If Not Uri.TryCreate(CStr(pago("notification_url")), UriKind.Absolute, url) OrElse Not url.IsLoopback Then Return 0
-            Try
-                Dim pedido = CType(WebRequest.Create(url), HttpWebRequest)
-                pedido.Method = "POST"
-                pedido.ContentType = "application/json"
-                pedido.Timeout = 10000
-                Dim bytes = Encoding.UTF8.GetBytes(pago.ToString(Newtonsoft.Json.Formatting.None))
-                Using s = pedido.GetRequestStream()
-                    s.Write(bytes, 0, bytes.Length)
-                End Using
-                Using resp = CType(pedido.GetResponse(), HttpWebResponse)
-                    Return CInt(resp.StatusCode)
-                End Using
-            Catch ex As WebException When ex.Response IsNot Nothing
-                Return CInt(CType(ex.Response, HttpWebResponse).StatusCode)
-            Catch
-                Return 0
-            End Try
+            Return Http.PostJson(url, pago)
         End Function
 
         ''' <summary>Settles each collector's approved payments that no batch holds yet into a new batch.</summary>

@@ -69,5 +69,26 @@ Namespace Stubs
         Public Sub Json(ctx As HttpListenerContext, estado As Integer, valor As JToken)
             Responder(ctx, estado, "application/json", valor.ToString(Newtonsoft.Json.Formatting.None))
         End Sub
+
+        ''' <summary>POSTs the JSON to the address, as a platform notifies; gives the answer's status (0: not sent).</summary>
+        Public Function PostJson(url As Uri, valor As JToken) As Integer
+            Try
+                Dim pedido = CType(WebRequest.Create(url), HttpWebRequest)
+                pedido.Method = "POST"
+                pedido.ContentType = "application/json"
+                pedido.Timeout = 10000
+                Dim bytes = Encoding.UTF8.GetBytes(valor.ToString(Newtonsoft.Json.Formatting.None))
+                Using s = pedido.GetRequestStream()
+                    s.Write(bytes, 0, bytes.Length)
+                End Using
+                Using resp = CType(pedido.GetResponse(), HttpWebResponse)
+                    Return CInt(resp.StatusCode)
+                End Using
+            Catch ex As WebException When ex.Response IsNot Nothing
+                Return CInt(CType(ex.Response, HttpWebResponse).StatusCode)
+            Catch
+                Return 0
+            End Try
+        End Function
     End Module
 End Namespace
