@@ -20,7 +20,7 @@ Public Class PedidosWebTests
     Public Sub New()
         Db.Limpiar("adicional", "parametro", "entidad", "mail", "telefono", "usuario", "cliente", "cliente_sucursal", "pais", "provincia", "localidad",
                    "sucursal", "sector", "deposito", "producto", "producto_cantidad", "factura", "pago", "PagoTarjeta", "tarjeta_banco", "recibo",
-                   "pto_vta", "forma_pago", "salutacion")
+                   "pto_vta", "forma_pago", "salutacion", "zona")
         Dim e = ClsEnumerados.Instancia
         e.lst_SucursalActivas = Nothing : e.lst_Deposito = Nothing : e.lstTarjetaBanco = Nothing : e.lstPtoVtaSucursal = Nothing : e.Formas_Pago = Nothing
         ClsVariablesSesion.Instancia.Sucursal = New sucursal
@@ -114,6 +114,10 @@ Public Class PedidosWebTests
             Assert.Equal("# 3", frm.Controls.Find("lblCantLineas", True).Single().Text)
             Assert.Equal("VERANO", ordenes.Rows(0).Cells("colCoupon").Value)
             Assert.Equal({14, 7}, {ordenes.Columns.Count, lineas.Columns.Count})
+            Dim buscadores = {frm.Controls.Find("gfOrdenes", True).Single(), frm.Controls.Find("gfDetalle", True).Single()}
+            Assert.All(buscadores, Sub(g) Assert.False(g.Visible))
+            GetType(Form).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frm, {New KeyEventArgs(Keys.F4)})
+            Assert.All(buscadores, Sub(g) Assert.True(g.Visible))
 
             CType(frm.Controls.Find("cbxEstado", True).Single(), ComboBox).SelectedValue = 1
             CType(frm.Controls.Find("flpFiltros", True).Single().Controls("btnBuscar"), Button).PerformClick()
@@ -181,6 +185,7 @@ Public Class PedidosWebTests
     Public Sub S18_WebUserBecomesAClientWithEntityMailPhoneAndBranchesOnceOnly()
         Dim suc = Fila("INSERT INTO sucursal (nombre) VALUES ('Centro')")
         Adic("sucursal", suc, "VENTAS", "1")
+        Dim reparto = Fila("INSERT INTO zona (latitud_min, latitud_max, longitud_min, longitud_max) VALUES (-33, -32, -61, -60)")
         Dim id = UsuarioWeb("ana@example.com")
         Dim errores = ""
 
@@ -194,10 +199,15 @@ Public Class PedidosWebTests
                      Db.Valor("SELECT CONCAT_WS('|', apellido, nombre, iva, nro_documento, domicilio) FROM entidad WHERE id = @p0", ent))
         Assert.Equal("ana@example.com", Db.Valor("SELECT GROUP_CONCAT(CONCAT(direccion, '@', dominio)) FROM mail WHERE entidad_id = @p0", ent))
         Assert.Equal("011 45678901,341 5550000", Db.Valor("SELECT GROUP_CONCAT(CONCAT(cod_area, ' ', numero) ORDER BY id) FROM telefono WHERE entidad_id = @p0", ent))
-        Assert.Equal("Belgrano 123|341-5550000 | Timbre B,Córdoba 900|",
-                     Db.Valor("SELECT GROUP_CONCAT(CONCAT(direccion, '|', observaciones) ORDER BY id) FROM cliente_sucursal WHERE cliente_id = @p0", ent))
+        Assert.Equal($"Belgrano 123|341-5550000 | Timbre B|{reparto},Córdoba 900||0",
+                     Db.Valor("SELECT GROUP_CONCAT(CONCAT_WS('|', direccion, observaciones, zona_id) ORDER BY id) FROM cliente_sucursal WHERE cliente_id = @p0", ent))
         Assert.Equal(CInt(ClsEnumerados.Acceso.PROFESIONAL), CInt(Db.Valor("SELECT acceso FROM usuario WHERE entidad_id = @p0", ent)))
         Assert.Equal("Argentina|AR", Db.Valor("SELECT CONCAT(p.nombre, '|', a.valor) FROM pais p JOIN adicional a ON a.tabla = 'pais' AND a.registro_id = p.id"))
+
+        ' A user with no name and no address comes in with empty ones.
+        Enviar("/store/api/users", "{""email"": ""beto@example.com"", ""address"": []}")
+        ClsZalritix.ImportarClientesNuevos(errores)
+        Assert.Equal("|", Db.Valor("SELECT CONCAT(e.apellido, '|', e.domicilio) FROM entidad e JOIN mail m ON m.entidad_id = e.id AND m.direccion = 'beto' JOIN cliente c ON c.entidad_id = e.id"))
     End Sub
 
     <Fact>
@@ -251,6 +261,11 @@ Public Class PedidosWebTests
         Dim linea = rc.lst_ReciboLinea.Single()
         Assert.Equal($"0001-00000030|{f1}|2500|41", $"{linea.comprobante}|{linea.factura_id}|{linea.importe:0}|{linea.cuenta_id}")
         Assert.Equal($"{fp}|2500", $"{rc.lst_Pago.Single().forma_pago_id}|{rc.lst_Pago.Single().importe:0}")
+
+        Dim carpeta = Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString("N"))
+        parametro.SetValor("RUTA LOG PAGOS ZALRITIX", carpeta, "", 0, ClsEnumerados.Acceso.ADMINISTRADOR, "IMPORTACION")
+        GetType(ClsZalritix).GetMethod("GuardarLogPagos", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing)
+        Assert.Single(Directory.GetFiles(carpeta & "\LOG Pagos Zalritix", "*logPagosZalritix.txt", SearchOption.AllDirectories))
     End Sub
 
     <Fact>

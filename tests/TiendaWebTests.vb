@@ -227,6 +227,8 @@ Public Class TiendaWebTests
         Assert.Single(p("productDocuments"))
         Assert.Equal({"Rojo", "Azul"}, p("options").Single()("values").Select(Function(v) v("key").ToString))
         Assert.Equal({"Rojo", "Azul"}, p("variations").Select(Function(v) v("normalizedName").ToString))
+        Dim opcion = AdicDe("propiedad_valor", rojo, "ID WEB")
+        Assert.Equal({opcion, opcion}, p("variations").Select(Function(v) v("optionCombinations").Single()("optionId").ToString))
         Assert.Equal({"Alto", "70 cm"}, {p("attributes").Single()("name").ToString, p("attributes").Single()("value").ToString})
         Assert.Equal(p("productImages").Single()("id").ToString, AdicDe("foto", imagen, "ID WEB"))
         Assert.Equal(Recurso("product-attribute-groups").Single()("id").ToString, AdicDe("propiedad", alto, "ID WEB GRUPO"))
@@ -253,7 +255,7 @@ Public Class TiendaWebTests
         Assert.Contains("Se crearon 1 y se modificaron 2 registros.", res)
         Assert.Equal({"POST /api/products", "GET /api/products/1", "POST /api/products", "GET /api/products/2", "PUT /api/product-prices"}, Pedidos())
         Dim cuerpo = Tienda()("recibido").Last()("json")
-        Assert.Equal({"Yerba", "Mate"}, cuerpo.Select(Function(x) x("name").ToString))
+        Assert.Equal({$"Yerba {lst(0).id_web}", $"Mate {lst(1).id_web}"}, cuerpo.Select(Function(x) $"{x("name")} {x("id")}"))
         Assert.Equal(1500D, api_zalritix.Instance.getProductPrices("").Single(Function(x) x.Id = lst(0).id_web).newPrice)
         Assert.Equal(300D, CDec(Recurso("products").Single(Function(x) x("name").ToString = "Mate")("price")))
     End Sub
@@ -262,7 +264,7 @@ Public Class TiendaWebTests
     Public Sub S9_AttributeSendsItsGroupFirstAndOptionsGoAlone()
         Dim alto = Fila("INSERT INTO propiedad (nombre, visibilidad) VALUES ('Medidas | Alto', 'HOME')")
         Fila("INSERT INTO propiedad (nombre) VALUES ('Color')")
-        Fila("INSERT INTO propiedad (nombre, activo) VALUES ('Vieja | Talle', 0)")
+        Dim vieja = Fila("INSERT INTO propiedad (nombre, activo) VALUES ('Vieja | Talle', 0)")
         Dim rojo = Fila("INSERT INTO propiedad_valor (propiedad_id, nombre) VALUES (0, 'Rojo')")
         Dim errores = ""
         Dim lst = ClsEnumerados.Instancia.lst_PropiedadActivas.Where(Function(p) p.nombre.Contains(ent_zalritix.product_attribute_group.Separador)).ToList
@@ -278,6 +280,14 @@ Public Class TiendaWebTests
 
         api_zalritix.SendProductAttribute(lst.Single, errores)
         Assert.Equal($"PUT /api/product-attributes/{atributo.id}", Pedidos().Last)
+
+        ' A group sent again, with no attribute sent, is put.
+        Dim talle As New propiedad With {.id = vieja}
+        talle.Refresh()
+        api_zalritix.SendProductAttributeGroup(talle, errores)
+        api_zalritix.SendProductAttributeGroup(talle, errores)
+        Assert.Equal($"PUT /api/product-attribute-groups/{talle.vGrupoIdWebAdic}", Pedidos().Last)
+        Assert.Equal(2, Recurso("product-attribute-groups").Count)
 
         Dim valor As New propiedad_valor With {.id = rojo}
         valor.Refresh()
@@ -314,7 +324,8 @@ Public Class TiendaWebTests
         Assert.Equal({"POST /api/countries", "POST /api/states-provinces", "POST /api/districts", "POST /api/warehouses"}, Pedidos())
         Dim w = Recurso("warehouses").Single
         Assert.Equal({"Salon", "Centro", "Calle 7 nro 1000", "La Plata", "1900"}, {w("name"), w("contactName"), w("addressLine1"), w("city"), w("zipCode")}.Select(Function(x) x.ToString))
-        Assert.Equal(Recurso("districts").Single()("id"), w("districtId"))
+        Assert.Equal({Recurso("districts").Single()("id"), Recurso("states-provinces").Single()("id"), Recurso("countries").Single()("id")}.Select(Function(x) x.ToString),
+                     {w("districtId"), w("stateOrProvinceId"), w("countryId")}.Select(Function(x) x.ToString))
         Assert.Equal(w("id").ToString, AdicDe("deposito", dep, "ID WEB"))
 
         Dim p = producto.FillListByFilter(ClsVariablesSesion.Instancia.getConn, New List(Of Integer) From {0})
@@ -466,6 +477,15 @@ Public Class TiendaWebTests
         Assert.Equal("", errores)
         Dim m = Tienda()("mails").Single
         Assert.Equal({"luis@example.com", "Para vos", "Yerba"}, {m("to"), m("subject"), m("products")(0)}.Select(Function(x) x.ToString))
+    End Sub
+
+    <Fact>
+    Public Sub S14_CartIsSentToTheStatusChangeOfItsOrder()
+        Adic("carrito", 1, "ID WEB", 5)
+
+        api_zalritix.SendOrder(New carrito With {.id = 1}, "")
+
+        Assert.Equal("PUT /api/orders/change-order-status/5", Pedidos().Last)
     End Sub
 
 End Class

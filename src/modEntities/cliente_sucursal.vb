@@ -31,7 +31,7 @@ Namespace modEntities
         ''' <summary>The delivery zone of the branch.</summary>
         Public Property Zona As zona
             Get
-                If _Zona Is Nothing OrElse _Zona.id <> zona_id Then _Zona = New zona With {.id = zona_id}
+                If _Zona Is Nothing Then _Zona = New zona With {.id = zona_id}
                 Return _Zona
             End Get
             Set(value As zona)

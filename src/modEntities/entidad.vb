@@ -49,7 +49,7 @@ Namespace modEntities
 
         ''' <summary>Inserts the entity where it has no id yet, else updates it; then its extra values.</summary>
         Public Sub InsertUpdate(conn As MySqlConnection, trn As MySqlTransaction)
-            Dim valores As Object() = {apellido, nombre, iva, tipo_documento, nro_documento, cuil, tienemail, tienetelefono, domicilio, localidad_id, id}
+            Dim valores As Object() = {If(apellido, ""), If(nombre, ""), iva, tipo_documento, nro_documento, cuil, tienemail, tienetelefono, If(domicilio, ""), localidad_id, id}
             If id = 0 Then
                 id = ClsBaseDatos.Ejecutar("INSERT INTO entidad (apellido, nombre, iva, tipo_documento, nro_documento, cuil, tienemail, tienetelefono, domicilio, localidad_id) " &
                                            "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9)", conn, trn, valores)

@@ -163,7 +163,7 @@ Namespace modFunciones
                 If crearCarpeta Then Directory.CreateDirectory(carpeta)
                 If Not Directory.Exists(carpeta) Then Return $"No existe la carpeta {carpeta}."
                 If Not String.IsNullOrEmpty(extension) AndAlso Not nombreArchivo.EndsWith(extension, StringComparison.OrdinalIgnoreCase) Then nombreArchivo &= extension
-                Dim ruta = Path.Combine(carpeta, nombreArchivo)
+                Dim ruta = Path.Combine(carpeta, nombreArchivo.TrimStart(Path.DirectorySeparatorChar))
                 File.WriteAllText(ruta, If(encabezado, "") & If(texto, ""), If(codificacion, Encoding.UTF8))
                 If mostrarMensaje Then MessageBox.Show(mensaje & vbCrLf & ruta)
                 If abrirArchivo Then Process.Start(ruta)

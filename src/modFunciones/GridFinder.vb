@@ -11,6 +11,7 @@ Namespace modFunciones
         Public Property Grilla As DataGridView
 
         Public Sub New()
+            Visible = False
             Controls.Add(New Label With {.Text = "Buscar:", .Location = New Point(3, 3), .AutoSize = True})
             Controls.Add(txtBuscar)
             Controls.Add(btnBuscar)

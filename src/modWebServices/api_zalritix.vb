@@ -1716,6 +1716,9 @@ Public Class api_zalritix
                 opcion.id = opcion.PropiedadValor.vIdWebAdic
                 ClsZalritix.EscribirLinea($"--- Se envió la Opción: {opcion.PropiedadValor.nombre}")
             Next
+            ' The children are read again so that the variations take the options' new ids.
+            o.producto.vLstProductosHijosActivos.ForEach(Sub(h) h.Refresh())
+            o.variations = product_variation.getVariationsFromProducto(o.producto)
 
             For Each attrib In o.attributes
                 SendProductAttribute(attrib.Propiedad, strErrores)
@@ -2067,6 +2070,7 @@ Public Class api_zalritix
                 ClsZalritix.EscribirLinea($"---- Enviar a la web el nuevo producto.")
                 cCreate += 1
                 SendProduct(erpO, strErrores)
+                webO.Id = erpO.id_web
             End If
 
             lstWebUpdate.Add(webO)
@@ -2227,7 +2231,7 @@ Public Class api_zalritix
             ClsZalritix.EscribirLinea($"*** Enviar datos de grupo de propiedades: {product_attribute_group.getName(erpO)}")
             Dim webO As New product_attribute_group
             webO.LoadFromErpObject(erpO)
-            If erpO.vIdWebAdic > 0 Then
+            If erpO.vGrupoIdWebAdic > 0 Then
                 lstWebUpdate.Add(webO)
                 ClsZalritix.EscribirLinea($"---- Enviar a la web las modificaciones del grupo de propiedades.")
                 cUpdate += If(postPutProductAttributeGroup(webO, False, strErrores), 1, 0)
@@ -3010,7 +3014,7 @@ Public Class api_zalritix
                 o.Deposito.Sector.Sucursal.Localidad.Refresh()
 
                 SendDistrict(o.Deposito.Sector.Sucursal.Localidad, strErrores)
-                o.districtId = o.Deposito.Sector.Sucursal.Localidad.vIdWebAdic
+                o.LoadFromErpObject(o.Deposito)
             End If
 
             If post Then

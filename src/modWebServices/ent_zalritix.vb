@@ -825,6 +825,8 @@ Public Class ent_zalritix
         End Property
 
         Public Sub LoadFromErpObject(o As Object) Implements IWebObject.LoadFromErpObject
+            carrito = CType(o, carrito)
+            Me.Id = carrito.vIdWebAdic
         End Sub
 
         Public Function LoadParameters() As Dictionary(Of String, Object) Implements IWebObject.LoadParameters
