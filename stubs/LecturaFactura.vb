@@ -35,7 +35,7 @@ Namespace Stubs
                 ' PNG: chunks of length, type, data and CRC; tEXt is "keyword", 0, text.
                 Dim p = 8
                 While p + 8 <= bytes.Length
-                    Dim largo = (bytes(p) << 24) Or (bytes(p + 1) << 16) Or (bytes(p + 2) << 8) Or bytes(p + 3)
+                    Dim largo = (CInt(bytes(p)) << 24) Or (CInt(bytes(p + 1)) << 16) Or (CInt(bytes(p + 2)) << 8) Or bytes(p + 3)
                     If latin.GetString(bytes, p + 4, 4) = "tEXt" Then
                         Dim dato = latin.GetString(bytes, p + 8, largo)
                         partes.Add(dato.Substring(dato.IndexOf(ChrW(0)) + 1))

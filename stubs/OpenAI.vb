@@ -57,7 +57,7 @@ Namespace Stubs
                 If url IsNot Nothing Then
                     textos.Add(LecturaFactura.Texto(Convert.FromBase64String(url.Substring(url.IndexOf(",") + 1))))
                 ElseIf parte("text") IsNot Nothing Then
-                    textos.Add(CStr(parte("text")))
+                    textos.Add(LecturaFactura.Texto(Encoding.UTF8.GetBytes(CStr(parte("text")))))
                 End If
             Next
             Dim cuit As String = Nothing

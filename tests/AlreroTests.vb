@@ -88,4 +88,17 @@ Public Class AlreroTests
         Assert.Equal("San Martin 120", CStr(Db.Valor("SELECT direccion FROM cliente_sucursal WHERE id = @p0", cs.id)))
     End Sub
 
+    <Fact>
+    Public Sub EveryBranchOfTheClientTakesItsPointOfInterest()
+        Dim id = NuevaHojaRuta()
+        Dialogos.Responder(Sub() ClsAlrero.SubirHojaRutaAlrero(New hoja_ruta With {.id = id, .nro = nro}))
+        Dim lst = New hoja_ruta With {.id = id}.lstHojaRutaComprobante
+        Servicio($"/prueba/visita?code={lst(0).Cliente_sucursal.id}&lat=-26.83&lng=-65.21")
+        Servicio($"/prueba/visita?code={lst(1).Cliente_sucursal.id}&lat=-26.84&lng=-65.2")
+
+        ClsAlrero.ActualizarPuntos(lst(0).Cliente_sucursal)
+
+        Assert.Equal("-26.83 -65.21,-26.84 -65.2", CStr(Db.Valor("SELECT GROUP_CONCAT(latitud, ' ', longitud ORDER BY id) FROM cliente_sucursal")))
+    End Sub
+
 End Class

@@ -36,6 +36,13 @@ Public Class IATests
         End Using
     End Function
 
+    ''' <summary>A PNG of the invoice's text in a tEXt chunk, after a large image chunk.</summary>
+    Private Function Png(texto As String) As List(Of String)
+        Dim trozo = Function(tipo As String, dato As Byte()) BitConverter.GetBytes(dato.Length).Reverse().Concat(Text.Encoding.ASCII.GetBytes(tipo)).Concat(dato).Concat(New Byte(3) {})
+        Dim bytes = New Byte() {&H89, &H50, &H4E, &H47, 13, 10, 26, 10}.Concat(trozo("IDAT", New Byte(4999) {})).Concat(trozo("tEXt", Text.Encoding.ASCII.GetBytes("Comment" & ChrW(0) & texto)))
+        Return New List(Of String) From {Convert.ToBase64String(bytes.ToArray())}
+    End Function
+
     Private Sub AssertFactura(fc As fc_compra_json)
         Assert.Equal({"0651-00061778", "A", "2024-03-05", "2024-04-04"}, {fc.nro_factura, fc.tipo, fc.fecha, fc.vencimiento})
         Assert.Equal(18240D, CDec(fc.total))
@@ -62,12 +69,15 @@ Public Class IATests
 
     <Fact>
     Public Sub InvoiceImageIsReadByOpenAIIntoAnFcCompraJson()
-        Dim strError = "", strAdvertencia = ""
-        Dim fc = api_openai.ExtraerFacturaCompra(Imagen(FACTURA), proveedor, "21,10.5,27", "A,B,C", strError, strAdvertencia)
+        Dim html = Convert.ToBase64String(Text.Encoding.UTF8.GetBytes("<html><body><p>" & FACTURA.Replace(vbLf, "</p><p>") & "</p></body></html>"))
+        For Each archivos In {Imagen(FACTURA), Png(FACTURA), New List(Of String) From {html}}
+            Dim strError = "", strAdvertencia = ""
+            Dim fc = api_openai.ExtraerFacturaCompra(archivos, proveedor, "21,10.5,27", "A,B,C", strError, strAdvertencia)
 
-        Assert.Equal("", strError)
-        Assert.Equal("", strAdvertencia)
-        AssertFactura(fc)
+            Assert.Equal("", strError)
+            Assert.Equal("", strAdvertencia)
+            AssertFactura(fc)
+        Next
     End Sub
 
     <Fact>

@@ -22,6 +22,7 @@ Public Class MensajesTests
     Private Shared Function NuevaCuentaSms() As ClsMensajes
         Db.Limpiar("parametro")
         Param("SMS_USUARIO", "cuenta" & Guid.NewGuid.ToString("N"))
+        Param("SMS_URL", Db.Stubs & "/smsmasivos/")
         Return New ClsMensajes
     End Function
 

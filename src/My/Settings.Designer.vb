@@ -177,15 +177,6 @@ Namespace My
         
         <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("https://servicio.smsmasivos.com.ar/")>  _
-        Public ReadOnly Property modWebServices_SMSMasivos_Url() As String
-            Get
-                Return CType(Me("modWebServices_SMSMasivos_Url"),String)
-            End Get
-        End Property
-        
-        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
-         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.DefaultSettingValueAttribute("https://slack.com/api/files.upload")>  _
         Public ReadOnly Property modWebServices_SlackApi_FilesUpload() As String
             Get

@@ -30,7 +30,7 @@ Namespace modEntities
 
         Public ReadOnly Property FechaHora As DateTime
             Get
-                Return DateTime.Now
+                Return CDate(New MySqlCommand("SELECT NOW()", getConn(), _trn).ExecuteScalar())
             End Get
         End Property
 

@@ -113,7 +113,7 @@ Public Class ClsMensajes
     ''' </summary>
     Public Function ConsutlarSaldoSMS() As String
         Dim WR As WebRequest
-        WR = WebRequest.Create(My.Settings.modWebServices_SMSMasivos_Url & "obtener_saldo.asp?usuario=" & _UsuarioSMS & "&clave=" & _ClaveSMS)
+        WR = WebRequest.Create(_UrlSMS & "obtener_saldo.asp?usuario=" & _UsuarioSMS & "&clave=" & _ClaveSMS)
         ServicePointManager.ServerCertificateValidationCallback = AddressOf CertificateValidationCallBack
         ' Only the first line of the response body is returned.
         Using sr As StreamReader = New StreamReader(WR.GetResponse.GetResponseStream)
@@ -123,7 +123,7 @@ Public Class ClsMensajes
     Public Function ConsultarSMSENviados() As String
         Try
             Dim WR As WebRequest
-            WR = WebRequest.Create(My.Settings.modWebServices_SMSMasivos_Url & "obtener_envios.asp?usuario=" & _UsuarioSMS & "&clave=" & _ClaveSMS)
+            WR = WebRequest.Create(_UrlSMS & "obtener_envios.asp?usuario=" & _UsuarioSMS & "&clave=" & _ClaveSMS)
             ServicePointManager.ServerCertificateValidationCallback = AddressOf CertificateValidationCallBack
             Using sr As StreamReader = New StreamReader(WR.GetResponse.GetResponseStream)
                 Return sr.ReadLine

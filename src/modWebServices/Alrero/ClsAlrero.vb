@@ -35,6 +35,7 @@ Namespace modWebServices.Alrero
             End If
         End Sub
         Public Shared Sub ActualizarPuntos(ClienteSucursal As cliente_sucursal)
+            cliente_sucursal.FillListByCliente(ClienteSucursal.cliente_id, modEntities.ClsVariablesSesion.Instancia.getConn).ForEach(AddressOf ActualizarPunto)
         End Sub
         Public Shared Sub ActualizarPunto(ClienteSucursal As cliente_sucursal)
             Dim dao_Alrero As New api_alrero
