@@ -116,6 +116,7 @@ Public Class MercadoPagoTests
 
         frm.Show()
         Assert.Equal("Gomez, Ana", Buscar(Of Label)(frm, "lblCliente").Text)
+        Assert.Equal(String.Format("{0:C2}", 99.9D), Buscar(Of Label)(frm, "lblMontoFactura").Text)
         Assert.NotNull(Buscar(Of PictureBox)(frm, "pbxCodQR").Image)
         Esperar(Function() frm.IsDisposed)
 
@@ -123,6 +124,33 @@ Public Class MercadoPagoTests
         Assert.Equal({"Rechazado", "Aprobado"}, estados.Where(Function(e) e <> "").Distinct)
         Assert.Equal(DialogResult.OK, frm.DialogResult)
         Assert.Equal("approved", CType(frm.Tag, notificacion_pago).estado)
+    End Sub
+
+    <Fact>
+    Public Sub QrWindowAsksToRetryOnANoticeWithoutDataAndAYesToClosingCancelsTheOrder()
+        Dim fc = Factura("A-0003-")
+        ' A notice checked while its payment was pending: it holds the payment, not its data.
+        Using wc As New WebClient
+            wc.UploadString($"{Db.Stubs}/notificaciones/pagos/mercadopago/{posId}", $"{{""user_id"": ""{USUARIO_MP}"", ""status"": ""pending""}}")
+        End Using
+        Dim titulos As New List(Of String), fin = DateTime.Now.AddSeconds(40)
+        Using reloj As New Timer With {.Interval = 200}
+            AddHandler reloj.Tick, Sub()
+                                       If DateTime.Now > fin Then Throw New TimeoutException()
+                                       For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Text = "Atención").ToList()
+                                           titulos.Add(f.Text)
+                                           f.BeginInvoke(Sub() f.DialogResult = DialogResult.Retry)
+                                       Next
+                                       If titulos.Contains("Atención") AndAlso Not titulos.Contains("Confirmar") Then titulos.AddRange(Dialogos.Responder(Sub() Application.OpenForms.OfType(Of FrmPagoQR).Single.Close(), DialogResult.Yes))
+                                   End Sub
+            reloj.Start()
+
+            Dim respuesta = mp_pago.GenerarOrdenPago(fc, 75D)
+
+            Assert.Null(respuesta.Status)
+        End Using
+        Assert.Equal({"Atención", "Confirmar"}, titulos.Distinct)
+        Assert.Throws(Of WebException)(Sub() Pagar(fc.nro_factura, True))
     End Sub
 
     <Fact>

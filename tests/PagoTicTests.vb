@@ -162,6 +162,7 @@ Public Class PagoTicTests
         Assert.Equal(clover, fc.Pto_vta.vAdicPagoticCloverId)
         Assert.Equal(clover, Db.Valor("SELECT valor FROM adicional WHERE tabla = 'pto_vta' AND registro_id = @p0 AND clave = 'PAGOTIC_CLOVER_ID'", fc.pto_vta_id))
         Assert.Equal({"Atención"}, titulos)
+        Assert.Equal("Pendiente", lblEstado.Text)
         Assert.False(frm.IsDisposed)
         Assert.Equal(CStr(pagado("id")), Aprobados(clover, False).Single.respuesta.id)
         frm.Close()
@@ -294,7 +295,9 @@ Public Class PagoTicTests
         Assert.Equal(CDec(cerrado("balance")), CDec(JObject.Parse(pt.GetMontoARetirar(lote))("total")))
 
         Assert.True(pt.SolicitarRetiroLote(lote, "0170099220000067797370"))
-        Assert.False(pt.SolicitarRetiroLote(lote, "0170099220000067797370"))
+        Dim strError As String = ""
+        Assert.False(pt.SolicitarRetiroLote(lote, "0170099220000067797370", strError))
+        Assert.Contains("WIT-001", strError)
         Assert.NotNull(pt.RetirosLotes(DateTime.Today.AddDays(-1), DateTime.Today.AddDays(1)).rows.Single(Function(r) r.id = lote.id).withdrawal_id)
         Assert.Equal(0D, CDec(JObject.Parse(pt.GetMontoARetirar(lote))("total")))
     End Sub

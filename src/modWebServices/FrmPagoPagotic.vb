@@ -253,6 +253,7 @@ Public Class FrmPagoPagotic
                         Me.TopMost = False
                         MessageBox.Show($"Se encontró un pago aprobado, pero el monto del mimso {String.Format("{0:C2}", Monto)} no coincide con el de la operación realizada {String.Format("{0:C2}", MontoOperacion)}.{vbCrLf}Realice la devolución del mismo y vuelva a realizar el pago por el importe correcto.{vbCrLf}Cod. Pago: {PagoTicJson.id}", "Atención", MessageBoxButtons.OK, MessageBoxIcon.Information)
                         ' The status is reset to pending and the request is registered again.
+                        lblEstadoPago.Text = ""
                         PagoOnline.estadoPago = "pending"
                         MostrarEstadoPago(PagoOnline.vEstadoPago)
                         Dim ptic As New paypertic

@@ -27,7 +27,7 @@ Public Class FrmPagoQR
         PosId = PtoVta.vPosIdAdic
 
         UserId = cfg_Configuracion.Param_MP_USER_ID
-        ImportePago = importePago
+        Me.ImportePago = importePago
 
         ' A positive margin in minutes moves the search start back from the session time. For
         ' example, 5 gives FechaHora minus 5 minutes. Zero or a negative value uses the session
@@ -52,8 +52,8 @@ Public Class FrmPagoQR
         ' Iniciar la tarea de actualización de estado de pago
 
         Dim estadoPago As String = "pending"
-        ' Ends on approval, or when a cancel or status change clears the flag.
-        Do While Not estadoPago.ToLower = "approved" And flag_consultar_api
+        ' Ends on approval, when a status change clears the flag, or once a close sets the result.
+        Do While Not estadoPago.ToLower = "approved" And flag_consultar_api And Me.DialogResult = DialogResult.None
             estadoPago = ObtenerActualizacionPago(estadoPago)
             MostrarEstadoPago(estadoPago)
         Loop

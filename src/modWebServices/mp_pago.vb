@@ -484,7 +484,7 @@ Public Class mp_pago
         coincideReferencia = False
         ' The payment is looked up in Mercado Pago by the id carried inside the stored
         ' notification, not by the notification's own id.
-        Dim request_mp = ObtenerPagoMP(notificacionPago.vNotificacionMercadopago.data.id)
+        Dim request_mp = ObtenerPagoMP(notificacionPago.vNotificacionMercadopago.data?.id)
         Dim registraLogs As Boolean = cfg_Configuracion.Param_REGISTRA_LOG_PAGO_QR_MERCADOPAGO
         If request_mp.StatusCode() = HttpStatusCode.OK OrElse request_mp.StatusCode() = HttpStatusCode.Accepted Then
             Try

@@ -870,7 +870,7 @@ Namespace modWebServices
         ''' <summary>
         ''' The withdrawal is sent to a CBU destination. Both 200 and 202 count as accepted.
         ''' </summary>
-        Public Function SolicitarRetiroLote(ByRef lote As lotesJson.Row, cbuDestino As String, Optional strError As String = "") As Boolean
+        Public Function SolicitarRetiroLote(ByRef lote As lotesJson.Row, cbuDestino As String, Optional ByRef strError As String = "") As Boolean
             Dim client = New RestClient(jstoken.vPrefijoRetiroUrl)
             client.AddDefaultHeader("Authorization", String.Format("{0} {1}", Token.token_type, Token.access_token))
             Dim strURL As String
