@@ -78,14 +78,19 @@ Namespace Stubs
             Return Nothing
         End Function
 
-        Private Sub Recibir(ctx As HttpListenerContext, plataforma As String, dispositivo As String, cuerpo As String)
-            Dim aviso As JObject
+        ''' <summary>The body as a JSON object; Nothing, answered with 400, when it is not one.</summary>
+        Private Shared Function Objeto(ctx As HttpListenerContext, cuerpo As String) As JObject
             Try
-                aviso = JObject.Parse(cuerpo)
+                Return JObject.Parse(cuerpo)
             Catch
                 Http.Json(ctx, 400, New JObject From {{"message", "the body is not JSON"}})
-                Return
+                Return Nothing
             End Try
+        End Function
+
+        Private Sub Recibir(ctx As HttpListenerContext, plataforma As String, dispositivo As String, cuerpo As String)
+            Dim aviso = Objeto(ctx, cuerpo)
+            If aviso Is Nothing Then Return
             ultimoId += 1
             Dim clave = If(aviso.SelectToken("data.id"), aviso("id"))
             Dim n As New JObject From {
@@ -98,13 +103,8 @@ Namespace Stubs
 
         ''' <summary>A PagoTIC payment (a notice or a request of the library): new, or the update of its notification.</summary>
         Private Sub RecibirPagoTic(ctx As HttpListenerContext, cuerpo As String)
-            Dim pago As JObject
-            Try
-                pago = JObject.Parse(cuerpo)
-            Catch
-                Http.Json(ctx, 400, New JObject From {{"message", "the body is not JSON"}})
-                Return
-            End Try
+            Dim pago = Objeto(ctx, cuerpo)
+            If pago Is Nothing Then Return
             If String.IsNullOrEmpty(CStr(pago("id"))) Then
                 Http.Json(ctx, 400, New JObject From {{"message", "the payment has no id"}})
                 Return
@@ -150,13 +150,8 @@ Namespace Stubs
                 Http.Json(ctx, 404, New JObject From {{"message", $"notification {id} not found"}})
                 Return
             End If
-            Dim datos As JObject
-            Try
-                datos = JObject.Parse(cuerpo)
-            Catch
-                Http.Json(ctx, 400, New JObject From {{"message", "the body is not JSON"}})
-                Return
-            End Try
+            Dim datos = Objeto(ctx, cuerpo)
+            If datos Is Nothing Then Return
             If datos("status") IsNot Nothing Then
                 ' The payment as the platform gives it: its state and buyer go to the notification.
                 n("respuesta") = cuerpo

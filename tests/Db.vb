@@ -1,6 +1,8 @@
 Imports modEntities
 Imports MySql.Data.MySqlClient
 Imports System.Configuration
+Imports System.Net
+Imports Newtonsoft.Json.Linq
 
 ''' <summary>The tests that use the database run one at a time, in this collection.</summary>
 <CollectionDefinition("db", DisableParallelization:=True)>
@@ -22,6 +24,18 @@ Public Module Db
 
     ''' <summary>Where the stand-ins of stubs/ answer (stubs/run.sh).</summary>
     Public ReadOnly Property Stubs As String = "http://127.0.0.1:" & If(Environment.GetEnvironmentVariable("STUBS_PORT"), "18080")
+
+    ''' <summary>What the web store's stand-in holds: recursos, stock, depositoProductos, mails and recibido (every request).</summary>
+    Public Function Tienda() As JObject
+        Using c As New WebClient With {.Encoding = Text.Encoding.UTF8}
+            Return JObject.Parse(c.DownloadString(Stubs & "/store/_estado"))
+        End Using
+    End Function
+
+    Public Function Recurso(nombre As String) As List(Of JObject)
+        Dim r = Tienda()("recursos")(nombre)
+        Return If(r Is Nothing, New List(Of JObject), r.Cast(Of JObject).ToList)
+    End Function
 
     ''' <summary>Runs SQL on the session's connection and returns the first value.</summary>
     Public Function Valor(sql As String, ParamArray valores() As Object) As Object

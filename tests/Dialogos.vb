@@ -28,4 +28,14 @@ Public Module Dialogos
         End Using
         Return titulos
     End Function
+
+    ''' <summary>Pumps the window messages until the condition holds.</summary>
+    Public Sub Esperar(condicion As Func(Of Boolean), Optional segundos As Integer = 40)
+        Dim fin = DateTime.Now.AddSeconds(segundos)
+        While Not condicion() AndAlso DateTime.Now < fin
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+        Assert.True(condicion(), "timed out")
+    End Sub
 End Module

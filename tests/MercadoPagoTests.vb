@@ -49,16 +49,6 @@ Public Class MercadoPagoTests
         Return mp_pago.ConsultarEstadoPago(USUARIO_MP, "pending", posId, DateTime.Now.AddMinutes(-5))
     End Function
 
-    ''' <summary>Pumps the window messages until the condition holds.</summary>
-    Private Shared Sub Esperar(condicion As Func(Of Boolean), Optional segundos As Integer = 40)
-        Dim fin = DateTime.Now.AddSeconds(segundos)
-        While Not condicion() AndAlso DateTime.Now < fin
-            Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        End While
-        Assert.True(condicion(), "timed out")
-    End Sub
-
     Private Shared Function Visto(estados As List(Of String), estado As String) As Boolean
         SyncLock estados
             Return estados.Contains(estado)

@@ -56,16 +56,6 @@ Public Class PagoTicTests
             Invoke(grilla, {New DataGridViewCellEventArgs(grilla.Columns("colSelecPago").Index, fila)})
     End Sub
 
-    ''' <summary>Pumps the window messages until the condition holds.</summary>
-    Private Shared Sub Esperar(condicion As Func(Of Boolean), Optional segundos As Integer = 40)
-        Dim fin = DateTime.Now.AddSeconds(segundos)
-        While Not condicion() AndAlso DateTime.Now < fin
-            Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        End While
-        Assert.True(condicion(), "timed out")
-    End Sub
-
     ''' <summary>Closes the payment windows still open after that many seconds, so that a failing test does not hang.</summary>
     Private Shared Function Vigia(segundos As Integer) As Timer
         Dim reloj As New Timer With {.Interval = segundos * 1000}

@@ -44,13 +44,6 @@ Public Class PedidosWebTests
         End Using
     End Function
 
-    Private Shared Function Tienda(recurso As String) As List(Of JObject)
-        Using c As New WebClient With {.Encoding = Text.Encoding.UTF8}
-            Dim r = JObject.Parse(c.DownloadString(Db.Stubs & "/store/_estado"))("recursos")(recurso)
-            Return If(r Is Nothing, New List(Of JObject), r.Cast(Of JObject).ToList)
-        End Using
-    End Function
-
     ''' <summary>A customer's order on the store, in state 1 unless told; gives its id.</summary>
     Private Shared Function Orden(cliente As Integer, Optional estado As String = "1") As Integer
         Return CInt(Enviar("/store/_orders", $"{{""customerId"": {cliente}, ""CustomerName"": ""Ana Pérez"", ""orderStatus"": ""{estado}"", ""orderTotal"": 30, ""coupon"": ""VERANO"",
@@ -72,16 +65,16 @@ Public Class PedidosWebTests
         Assert.Equal(o1, cls.lstOrder.Single().Id)
         Dim fc As New factura With {.tipo = "B", .nro_factura = "0001-00000015", .id_web = o1}
         ClsZalritix.CambiarEstadoOrderFacturada(cls.lstOrder.Single(), fc)
-        Assert.Equal("40", Tienda("orders").First(Function(o) CInt(o("id")) = o1)("orderStatus").ToString)
+        Assert.Equal("40", Recurso("orders").First(Function(o) CInt(o("id")) = o1)("orderStatus").ToString)
         ClsZalritix.CambiarEstadoOrderDespachada(fc)
         Dialogos.Responder(Sub() ClsZalritix.CambiarEstadoOrderCancelada(nuevas(1), False))
 
-        Dim ordenes = Tienda("orders")
+        Dim ordenes = Recurso("orders")
         Dim historia = ordenes.First(Function(o) CInt(o("id")) = o1)("statusHistory")
         Assert.Equal({"20", "40", "60"}, historia.Select(Function(h) h("statusId").ToString))
         Assert.Equal("Factura Nro FC B 0001-00000015", historia(2)("note").ToString)
         Assert.Equal("80", ordenes.First(Function(o) CInt(o("id")) = o2)("orderStatus").ToString)
-        Dim puntos = Tienda("tordatias-user")
+        Dim puntos = Recurso("tordatias-user")
         Assert.Equal({-150D, 200D}, puntos.Select(Function(p) CDec(p("yc"))))
         Assert.All(puntos, Sub(p) Assert.Equal($"POR CANCELACIÓN DE ORDER {o2}", p("descripcion").ToString))
         Assert.All(puntos, Sub(p) Assert.Equal(o2, CInt(p("orderId"))))
@@ -97,7 +90,7 @@ Public Class PedidosWebTests
         Dim desconocida As New ent_zalritix.order With {.Id = 999, .orderItems = New List(Of ent_zalritix.orderItem)}
         Assert.Throws(Of Exception)(Sub() ClsZalritix.CambiarEstadoOrderPagoPendiente(desconocida, False))
         Assert.Throws(Of Exception)(Sub() ClsZalritix.CambiarEstadoOrderCancelada(desconocida, False))
-        Assert.Empty(Tienda("tordatias-user"))
+        Assert.Empty(Recurso("tordatias-user"))
     End Sub
 
     <Fact>

@@ -22,18 +22,6 @@ Public Class TiendaWebTests
         End Using
     End Sub
 
-    ''' <summary>What the stand-in holds: recursos, stock, depositoProductos, mails and recibido (every request).</summary>
-    Private Shared Function Tienda() As JObject
-        Using c As New WebClient With {.Encoding = Text.Encoding.UTF8}
-            Return JObject.Parse(c.DownloadString(Db.Stubs & "/store/_estado"))
-        End Using
-    End Function
-
-    Private Shared Function Recurso(nombre As String) As List(Of JObject)
-        Dim r = Tienda()("recursos")(nombre)
-        Return If(r Is Nothing, New List(Of JObject), r.Cast(Of JObject).ToList)
-    End Function
-
     ''' <summary>The requests that the stand-in got but the logins, "METHOD /path?query", in order.</summary>
     Private Shared Function Pedidos() As List(Of String)
         Return Tienda()("recibido").Select(Function(x) x("metodo").ToString & " " & x("ruta").ToString).Where(Function(x) x <> "POST /connect/token").ToList
