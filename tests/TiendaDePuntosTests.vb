@@ -79,7 +79,7 @@ Public Class TiendaDePuntosTests
         Assert.True(api.EnviarPuntosViaEmail(NuevoEmail(), 10D))
 
         Dim ex = Assert.ThrowsAny(Of Exception)(Function() api.AsignarPuntosQRActivo("999999", 45D))
-        Assert.Equal(404, CType(ex.InnerException, modWebServices.tienda_de_puntos_json.ApiException).StatusCode)
+        Assert.Equal(404, CType(ex.InnerException, tienda_de_puntos_json.ApiException).StatusCode)
         ex = Assert.ThrowsAny(Of Exception)(Function() api.EnviarPuntosViaEmail("sin-puntos@clientes.example", 0D))
         Assert.IsType(Of ArgumentException)(ex.InnerException)
     End Sub
