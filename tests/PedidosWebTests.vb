@@ -164,14 +164,14 @@ Public Class PedidosWebTests
         Assert.Equal(2, filas.Length)
     End Sub
 
-    ''' <summary>A user of the store with two addresses; gives its id.</summary>
+    ''' <summary>A user of the store with two addresses, the second with no contact name; gives its id.</summary>
     Private Shared Function UsuarioWeb(email As String) As Integer
         Return CInt(Enviar("/store/api/users", $"{{""email"": ""{email}"", ""fullName"": ""Ana Pérez"", ""name"": ""Ana"", ""surname"": ""Pérez"",
             ""numeroDocumento"": 30111222, ""tipoDocumento"": ""DNI"", ""phoneNumber"": ""011-45678901"", ""ivaCondition"": 2, ""defaultShippingAddressId"": 9,
             ""address"": [{{""userAddressId"": 9, ""contactName"": ""Ana"", ""addressLine1"": ""Belgrano 123"", ""districtId"": 500, ""districtName"": ""Rosario"",
                           ""stateOrProvinceId"": 21, ""stateOrProvinceName"": ""Santa Fe"", ""countryId"": ""AR"", ""countryName"": ""Argentina"",
                           ""isDefaultShippingAddress"": true, ""latitud"": -32.95, ""longitud"": -60.65, ""phone"": ""341-5550000"", ""referencia"": ""Timbre B""}},
-                         {{""userAddressId"": 10, ""contactName"": ""Oficina"", ""addressLine1"": ""Córdoba 900"", ""districtId"": 500, ""isDefaultShippingAddress"": false}}]}}")("id"))
+                         {{""userAddressId"": 10, ""addressLine1"": ""Córdoba 900"", ""districtId"": 500, ""isDefaultShippingAddress"": false}}]}}")("id"))
     End Function
 
     <Fact>

@@ -61,7 +61,7 @@ Namespace modEntities
             If id = 0 Then
                 id = ClsBaseDatos.Ejecutar("INSERT INTO cliente_sucursal (cliente_id, nombre, direccion, latitud, longitud, localidad_id, observaciones, zona_id) " &
                                            "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7)", conn, trn,
-                                           cliente_id, nombre, direccion, punto.latitud, punto.longitud, localidad_id, observaciones, zona_id)
+                                           cliente_id, If(nombre, ""), If(direccion, ""), punto.latitud, punto.longitud, localidad_id, If(observaciones, ""), zona_id)
                 GuardarAdicionales(conn, trn)
             Else
                 Update(conn, trn)
