@@ -3,7 +3,8 @@
 ' prices, warehouse products, status changes, loyalty points (tordatias) and recommendation mails.
 ' It replaces the real store: what it is sent is kept in memory and the answers are computed from
 ' it (ids, Location headers, stock, prices, checks of the parents a row refers to).
-' Test-only routes: GET /store/_estado (all it holds and every request it got), POST
+' Test-only routes: GET /store/_estado (all it holds and every request it got, with the status of
+' the answer to each /api/ call), POST
 ' /store/_reiniciar (forgets it all but the tokens), POST /store/_orders (a customer's order, as the
 ' store's shop would make it).
 Namespace Stubs
@@ -103,7 +104,7 @@ Namespace Stubs
                     AgregarProductos(ctx, CInt(Val(partes(1))), partes(2), p.Json)
                 Case ruta = "/api/product-prices"
                     Precios(ctx, p)
-                Case p.Metodo = "POST" AndAlso (ruta2 = "products/change-status" OrElse ruta2 = "orders/change-order-status")
+                Case (p.Metodo = "POST" OrElse (p.Metodo = "PUT" AndAlso partes(0) = "orders")) AndAlso (ruta2 = "products/change-status" OrElse ruta2 = "orders/change-order-status")
                     CambiarEstado(ctx, partes(0), CInt(Val(If(partes.Length > 2, partes(2), ""))), p)
                 Case p.Metodo = "PUT" AndAlso partes(0) = "products" AndAlso partes.Length = 3 AndAlso partes(1).StartsWith("editar-")
                     EditarProducto(ctx, partes(1).Substring(7), CInt(Val(partes(2))), p.Json)
@@ -120,6 +121,7 @@ Namespace Stubs
                 Case Else
                     Http.Json(ctx, 404, New JObject From {{"error", "not found"}})
             End Select
+            recibido.Last()("estado") = ctx.Response.StatusCode
         End Sub
 
 #Region "Reading requests"
@@ -351,7 +353,7 @@ Namespace Stubs
             Http.Json(ctx, 200, Tabla("products")(id))
         End Sub
 
-        ''' <summary>POST products/change-status/{id} (the published flag sent) and orders/change-order-status/{id} ({statusId, note}).</summary>
+        ''' <summary>POST products/change-status/{id} (the published flag sent) and POST or PUT orders/change-order-status/{id} ({statusId, note}).</summary>
         Private Sub CambiarEstado(ctx As HttpListenerContext, nombre As String, id As Integer, p As Pedido)
             If Not Tabla(nombre).ContainsKey(id) Then
                 Http.Json(ctx, 404, New JObject From {{"error", $"{nombre} {id} not found"}})

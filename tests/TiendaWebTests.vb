@@ -469,11 +469,20 @@ Public Class TiendaWebTests
 
     <Fact>
     Public Sub S14_CartIsSentToTheStatusChangeOfItsOrder()
-        Adic("carrito", 1, "ID WEB", 5)
+        Dim orden As JObject
+        Using cl As New WebClient
+            cl.Headers(HttpRequestHeader.ContentType) = "application/json"
+            orden = JObject.Parse(cl.UploadString(Db.Stubs & "/store/_orders", "{}"))
+        End Using
+        Adic("carrito", 1, "ID WEB", CInt(orden("id")))
+        Dim errores = ""
 
-        api_zalritix.SendOrder(New carrito With {.id = 1}, "")
+        api_zalritix.SendOrder(New carrito With {.id = 1}, errores)
 
-        Assert.Equal("PUT /api/orders/change-order-status/5", Pedidos().Last)
+        Assert.Equal($"PUT /api/orders/change-order-status/{orden("id")}", Pedidos().Last)
+        ' The cart carries no status, which the store refuses.
+        Assert.Equal(400, CInt(Tienda()("recibido").Last()("estado")))
+        Assert.Equal("No se pudieron enviar los datos de la orden.", errores)
     End Sub
 
 End Class
