@@ -11,7 +11,8 @@
 '   GET    /v1/payments/{id}                    a payment
 '   POST   /v1/payments/{id}/refunds            refunds an approved payment (all, or {"amount"})
 ' Billing: nobody pays here. A payment stays pending until a test calls
-'   POST   /test/payments/{external_reference}/approve   (or /reject; body {"payer": {...}} optional)
+'   POST   /test/payments/{external_reference}/approve   (or /reject, or /pending: paid, still
+'                                               pending; body {"payer": {...}} optional)
 ' which stands in for the buyer paying with the app (a retry after a rejection is a new payment);
 ' then the stand-in posts the notice {id, user_id, action, api_version, data {id}, date_created,
 ' live_mode, type} to the order's notification_url, as Mercado Pago does (127.0.0.1 only).
@@ -39,9 +40,9 @@ Namespace Stubs
                 ImagenQR(ctx, ruta.Substring(4, ruta.Length - 8))
                 Return
             End If
-            m = Regex.Match(ruta, "^/test/payments/([^/]+)/(approve|reject)$")
+            m = Regex.Match(ruta, "^/test/payments/([^/]+)/(approve|reject|pending)$")
             If metodo = "POST" AndAlso m.Success Then
-                Pagar(ctx, Uri.UnescapeDataString(m.Groups(1).Value), m.Groups(2).Value = "approve", Http.Cuerpo(ctx))
+                Pagar(ctx, Uri.UnescapeDataString(m.Groups(1).Value), m.Groups(2).Value, Http.Cuerpo(ctx))
                 Return
             End If
             If metodo = "POST" AndAlso ruta = "/oauth/token" Then
@@ -199,7 +200,7 @@ Namespace Stubs
             pago("date_last_updated") = Fecha(DateTime.Now)
         End Sub
 
-        Private Sub Pagar(ctx As HttpListenerContext, referencia As String, aprobar As Boolean, cuerpo As String)
+        Private Sub Pagar(ctx As HttpListenerContext, referencia As String, accion As String, cuerpo As String)
             Dim orden = ordenes.Values.LastOrDefault(Function(o) CStr(o("external_reference")) = referencia)
             If orden Is Nothing Then
                 Errar(ctx, 404, "not_found", $"no open order with external_reference {referencia}")
@@ -209,14 +210,14 @@ Namespace Stubs
             If CStr(pago("status")) <> "pending" Then pago = NuevoPago(orden)
             Dim req = If(String.IsNullOrWhiteSpace(cuerpo), New JObject, JObject.Parse(cuerpo))
             pago("payer") = If(req("payer"), New JObject From {{"id", CStr(pago("id"))}, {"email", $"test_user_{pago("id")}@testuser.com"}, {"type", "customer"}})
-            If aprobar Then
+            If accion = "approve" Then
                 Cambiar(pago, "approved", "accredited")
                 pago("date_approved") = pago("date_last_updated")
                 pago("money_release_date") = pago("date_last_updated")
                 pago.SelectToken("transaction_details")("net_received_amount") = pago("transaction_amount")
                 ' A paid order is closed: the till is free again.
                 ordenes.Remove(ordenes.First(Function(kv) kv.Value Is orden).Key)
-            Else
+            ElseIf accion = "reject" Then
                 Cambiar(pago, "rejected", "cc_rejected_insufficient_amount")
             End If
             Dim envio = Notificar(orden, pago)

@@ -31,18 +31,18 @@ Public Class MercadoPagoTests
         Return New factura With {.nro_factura = nro & posId, .pto_vta_id = ptoVta, .cliente_id = cliente}
     End Function
 
-    ''' <summary>The buyer pays (or is refused) in the app: the stand-in's test route.</summary>
-    Private Shared Function Pagar(referencia As String, aprobar As Boolean) As JObject
+    ''' <summary>The buyer pays in the app (approve, reject or pending): the stand-in's test route.</summary>
+    Private Shared Function Pagar(referencia As String, accion As String) As JObject
         Using wc As New WebClient
             wc.Headers(HttpRequestHeader.ContentType) = "application/json"
-            Return JObject.Parse(wc.UploadString($"{Db.Stubs}/mercadopago/test/payments/{referencia}/{If(aprobar, "approve", "reject")}", "{}"))
+            Return JObject.Parse(wc.UploadString($"{Db.Stubs}/mercadopago/test/payments/{referencia}/{accion}", "{}"))
         End Using
     End Function
 
     ''' <summary>Places the order on the till and has the buyer pay it.</summary>
     Private Shared Function Cobrar(fc As factura, importe As Decimal) As JObject
         Assert.Equal(HttpStatusCode.NoContent, New mp_pago().newOrders(fc, importe).StatusCode)
-        Return Pagar(fc.nro_factura, True)
+        Return Pagar(fc.nro_factura, "approve")
     End Function
 
     Private Function Pendientes() As List(Of notificacion_pago)
@@ -61,7 +61,7 @@ Public Class MercadoPagoTests
         Dim pago = Task.Run(Function()
                                 For i = 1 To 100
                                     Try
-                                        Return Pagar(fc.nro_factura, True)
+                                        Return Pagar(fc.nro_factura, "approve")
                                     Catch ex As WebException
                                         Threading.Thread.Sleep(300)
                                     End Try
@@ -83,7 +83,7 @@ Public Class MercadoPagoTests
     End Sub
 
     <Fact>
-    Public Sub ReceiptQrWindowTurnsRedOnARejectionAndClosesApprovedOnTheRetry()
+    Public Sub ReceiptQrWindowWaitsWhilePendingTurnsRedOnARejectionAndClosesApprovedOnTheRetry()
         Dim fc = Factura("A-0003-")
         Dim rc As New recibo With {.nro_recibo = "R-0003-" & posId, .pto_vta_id = fc.pto_vta_id, .cliente_id = fc.cliente_id}
         Assert.Equal(HttpStatusCode.NoContent, New mp_pago().newOrders(rc, 99.9D).StatusCode)
@@ -96,20 +96,35 @@ Public Class MercadoPagoTests
                                               End SyncLock
                                           End Sub
         Dim comprador = Task.Run(Sub()
-                                     Pagar(rc.nro_recibo, False)
+                                     ' Paid but still pending: checked once, then listed again holding the payment.
+                                     Pagar(rc.nro_recibo, "pending")
+                                     Threading.Thread.Sleep(8000)
+                                     Pagar(rc.nro_recibo, "reject")
                                      Dim fin = DateTime.Now.AddSeconds(30)
                                      While DateTime.Now < fin AndAlso Not Visto(estados, "Rechazado")
                                          Threading.Thread.Sleep(100)
                                      End While
-                                     Pagar(rc.nro_recibo, True)
+                                     Pagar(rc.nro_recibo, "approve")
                                  End Sub)
 
-        frm.Show()
-        Assert.Equal("Gomez, Ana", Buscar(Of Label)(frm, "lblCliente").Text)
-        Assert.Equal(String.Format("{0:C2}", 99.9D), Buscar(Of Label)(frm, "lblMontoFactura").Text)
-        Assert.NotNull(Buscar(Of PictureBox)(frm, "pbxCodQR").Image)
-        Esperar(Function() frm.IsDisposed)
+        Dim avisos As New List(Of String)
+        ' A prompt to retry is answered Cancel, which ends the window.
+        Using reloj As New Timer With {.Interval = 200}
+            AddHandler reloj.Tick, Sub()
+                                       For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Text = "Atención").ToList()
+                                           avisos.Add(f.Text)
+                                           f.BeginInvoke(Sub() f.DialogResult = DialogResult.Cancel)
+                                       Next
+                                   End Sub
+            reloj.Start()
+            frm.Show()
+            Assert.Equal("Gomez, Ana", Buscar(Of Label)(frm, "lblCliente").Text)
+            Assert.Equal(String.Format("{0:C2}", 99.9D), Buscar(Of Label)(frm, "lblMontoFactura").Text)
+            Assert.NotNull(Buscar(Of PictureBox)(frm, "pbxCodQR").Image)
+            Esperar(Function() frm.IsDisposed)
+        End Using
 
+        Assert.Empty(avisos)
         comprador.Wait()
         Assert.Equal({"Rechazado", "Aprobado"}, estados.Where(Function(e) e <> "").Distinct)
         Assert.Equal(DialogResult.OK, frm.DialogResult)
@@ -119,7 +134,7 @@ Public Class MercadoPagoTests
     <Fact>
     Public Sub QrWindowAsksToRetryOnANoticeWithoutDataAndAYesToClosingCancelsTheOrder()
         Dim fc = Factura("A-0003-")
-        ' A notice checked while its payment was pending: it holds the payment, not its data.
+        ' A notice checked while its payment was pending holds the payment: here one with no id.
         Using wc As New WebClient
             wc.UploadString($"{Db.Stubs}/notificaciones/pagos/mercadopago/{posId}", $"{{""user_id"": ""{USUARIO_MP}"", ""status"": ""pending""}}")
         End Using
@@ -140,7 +155,7 @@ Public Class MercadoPagoTests
             Assert.Null(respuesta.Status)
         End Using
         Assert.Equal({"Atención", "Confirmar"}, titulos.Distinct)
-        Assert.Throws(Of WebException)(Sub() Pagar(fc.nro_factura, True))
+        Assert.Throws(Of WebException)(Sub() Pagar(fc.nro_factura, "approve"))
     End Sub
 
     <Fact>

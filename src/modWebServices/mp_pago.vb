@@ -483,8 +483,9 @@ Public Class mp_pago
         ' Reset first, so the caller only sees True when the reference matched in this call.
         coincideReferencia = False
         ' The payment is looked up in Mercado Pago by the id carried inside the stored
-        ' notification, not by the notification's own id.
-        Dim request_mp = ObtenerPagoMP(notificacionPago.vNotificacionMercadopago.data?.id)
+        ' notification, not by the notification's own id. A notification already checked holds
+        ' the payment itself, and is looked up by the payment's id.
+        Dim request_mp = ObtenerPagoMP(If(notificacionPago.vNotificacionMercadopago.data?.id, CStr(mercadopago_responseJson.FromJson(notificacionPago.respuesta).Id)))
         Dim registraLogs As Boolean = cfg_Configuracion.Param_REGISTRA_LOG_PAGO_QR_MERCADOPAGO
         If request_mp.StatusCode() = HttpStatusCode.OK OrElse request_mp.StatusCode() = HttpStatusCode.Accepted Then
             Try
