@@ -29,6 +29,17 @@ Public Module Dialogos
         Return titulos
     End Function
 
+    ''' <summary>
+    ''' Answers the boxes of that title that another thread opens (a window's polling); adds their
+    ''' titles to the list.
+    ''' </summary>
+    Public Sub ResponderAvisos(titulo As String, respuesta As DialogResult, titulos As List(Of String))
+        For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Text = titulo).ToList()
+            titulos.Add(f.Text)
+            f.BeginInvoke(Sub() f.DialogResult = respuesta)
+        Next
+    End Sub
+
     ''' <summary>Pumps the window messages until the condition holds.</summary>
     Public Sub Esperar(condicion As Func(Of Boolean), Optional segundos As Integer = 40)
         Dim fin = DateTime.Now.AddSeconds(segundos)

@@ -110,12 +110,7 @@ Public Class MercadoPagoTests
         Dim avisos As New List(Of String)
         ' A prompt to retry is answered Cancel, which ends the window.
         Using reloj As New Timer With {.Interval = 200}
-            AddHandler reloj.Tick, Sub()
-                                       For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Text = "Atención").ToList()
-                                           avisos.Add(f.Text)
-                                           f.BeginInvoke(Sub() f.DialogResult = DialogResult.Cancel)
-                                       Next
-                                   End Sub
+            AddHandler reloj.Tick, Sub() ResponderAvisos("Atención", DialogResult.Cancel, avisos)
             reloj.Start()
             frm.Show()
             Assert.Equal("Gomez, Ana", Buscar(Of Label)(frm, "lblCliente").Text)
@@ -142,10 +137,7 @@ Public Class MercadoPagoTests
         Using reloj As New Timer With {.Interval = 200}
             AddHandler reloj.Tick, Sub()
                                        If DateTime.Now > fin Then Throw New TimeoutException()
-                                       For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Text = "Atención").ToList()
-                                           titulos.Add(f.Text)
-                                           f.BeginInvoke(Sub() f.DialogResult = DialogResult.Retry)
-                                       Next
+                                       ResponderAvisos("Atención", DialogResult.Retry, titulos)
                                        If titulos.Contains("Atención") AndAlso Not titulos.Contains("Confirmar") Then titulos.AddRange(Dialogos.Responder(Sub() Application.OpenForms.OfType(Of FrmPagoQR).Single.Close(), DialogResult.Yes))
                                    End Sub
             reloj.Start()

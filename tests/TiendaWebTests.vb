@@ -23,6 +23,14 @@ Public Class TiendaWebTests
     End Sub
 
     ''' <summary>The requests that the stand-in got but the logins, "METHOD /path?query", in order.</summary>
+    ''' <summary>A customer's order, as the store's shop makes it (the stand-in's test route).</summary>
+    Private Shared Function NuevaOrden(json As String) As JObject
+        Using cl As New WebClient
+            cl.Headers(HttpRequestHeader.ContentType) = "application/json"
+            Return JObject.Parse(cl.UploadString(Db.Stubs & "/store/_orders", json))
+        End Using
+    End Function
+
     Private Shared Function Pedidos() As List(Of String)
         Return Tienda()("recibido").Select(Function(x) x("metodo").ToString & " " & x("ruta").ToString).Where(Function(x) x <> "POST /connect/token").ToList
     End Function
@@ -444,11 +452,7 @@ Public Class TiendaWebTests
         api_zalritix.SendUsers(ClsEnumerados.Instancia.lst_Usuario, False, errores)
         api_zalritix.SendProducts(producto.FillListByFilter(ClsVariablesSesion.Instancia.getConn, New List(Of Integer) From {0}), errores)
         Dim usr = CInt(Recurso("users").Single()("id")), prod = CInt(Recurso("products").Single()("id"))
-        Dim orden As JObject
-        Using cl As New WebClient
-            cl.Headers(HttpRequestHeader.ContentType) = "application/json"
-            orden = JObject.Parse(cl.UploadString(Db.Stubs & "/store/_orders", $"{{""customerId"": {usr}, ""tordatiasSumados"": 150, ""tordatiasUsados"": 200}}"))
-        End Using
+        Dim orden = NuevaOrden($"{{""customerId"": {usr}, ""tordatiasSumados"": 150, ""tordatiasUsados"": 200}}")
 
         Dim t = api_zalritix.getTordatiasOrderId(CInt(orden("id")))
         Assert.Equal({CDec(usr), 150D, 200D}, {CDec(t.tordatiasUser.userId), t.tordatiasUser.tordatiaSumados.Value, t.tordatiasUser.tordatiaUsados.Value})
@@ -469,11 +473,7 @@ Public Class TiendaWebTests
 
     <Fact>
     Public Sub S14_CartIsSentToTheStatusChangeOfItsOrder()
-        Dim orden As JObject
-        Using cl As New WebClient
-            cl.Headers(HttpRequestHeader.ContentType) = "application/json"
-            orden = JObject.Parse(cl.UploadString(Db.Stubs & "/store/_orders", "{}"))
-        End Using
+        Dim orden = NuevaOrden("{}")
         Adic("carrito", 1, "ID WEB", CInt(orden("id")))
         Dim errores = ""
 
