@@ -18,8 +18,8 @@ Namespace modWebServices.Alrero
                         If Not dao_alrero.postRouteSheets(hr) Then Throw New Exception(dao_alrero.StrError)
                         hr.setAdicional("SUBIDO_ALRERO", "SI")
                         hr.Update(modEntities.ClsVariablesSesion.Instancia.getConn, modEntities.ClsVariablesSesion.Instancia.getTrn)
-                        subido = True
                         modEntities.ClsVariablesSesion.Instancia.getTrn.Commit()
+                        subido = True
                     Catch ex As Exception
                         modEntities.ClsVariablesSesion.Instancia.getTrn.Rollback()
                         MessageBox.Show("Ocurrio un error y posiblemente no se subio la hoja de ruta. " & ex.Message, "Atencion")
