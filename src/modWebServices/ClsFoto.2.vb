@@ -116,7 +116,7 @@ Public Class ClsFoto
                 ' The root is stripped and added back so paths stored with or without it end up
                 ' the same, e.g. root "/tmp" and "/tmp/a/x.jpg" give "/tmp/a/x.jpg".
                 If .ubicacion.StartsWith(_rootFolder) Then
-                    .ubicacion = .ubicacion.Replace(_rootFolder, "")
+                    .ubicacion = .ubicacion.Substring(_rootFolder.Length)
                 End If
                 .ubicacion = _rootFolder & .ubicacion
                 ' Collapses the double slash left when the root ends in "/" and the path starts
@@ -212,7 +212,7 @@ Public Class ClsFoto
                 Dim _rootFolder As String = parametro.GetValor("FOLDER_ROOT", "/tmp", "Carpeta raiz de las imagenes", ClsEnumerados.Acceso.PRIVADO, "SISTEMA")
                 .ubicacion = foto.getAdicional("PATH")
                 If .ubicacion.StartsWith(_rootFolder) Then
-                    .ubicacion = .ubicacion.Replace(_rootFolder, "")
+                    .ubicacion = .ubicacion.Substring(_rootFolder.Length)
                 End If
                 .ubicacion = _rootFolder & .ubicacion
                 .extension = FuncUtiles.GetExtensionFromPath(foto.getAdicional("NOMBRE").ToLower)
