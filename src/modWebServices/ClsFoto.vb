@@ -54,8 +54,9 @@ Public Class ClsFoto
             .error = False
             If Not foto.vArchivoAGuardar Is Nothing Then
                 If foto.vEsImagen Then
-                    Dim MyImage As Image = FuncUtiles.Bytes2Image(foto.vArchivoAGuardar)
-                    .contenido = FuncUtiles.ImageToBase64String(MyImage, MyImage.RawFormat)
+                    Using MyImage As Image = FuncUtiles.Bytes2Image(foto.vArchivoAGuardar)
+                        .contenido = FuncUtiles.ImageToBase64String(MyImage, MyImage.RawFormat)
+                    End Using
                 Else
                     .contenido = FuncUtiles.BytesToBase64String(foto.vArchivoAGuardar)
                 End If
