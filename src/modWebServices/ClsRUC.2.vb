@@ -21,6 +21,7 @@ Public Class ClsRUC
         ruc = strRuc
         lstDataPersona = New List(Of datos_persona)
 
+        RemoveHandler Web.DocumentCompleted, AddressOf event_DocumentCompleted
         AddHandler Web.DocumentCompleted, AddressOf event_DocumentCompleted
         Web.Navigate("https://py.tributalo.com")
         ' Pumps the message loop until the page finishes loading; the DocumentCompleted handlers
@@ -44,6 +45,7 @@ Public Class ClsRUC
 
         lstDataPersona = New List(Of datos_persona)
 
+        RemoveHandler Web.DocumentCompleted, AddressOf event_DocumentCompleted
         AddHandler Web.DocumentCompleted, AddressOf event_DocumentCompleted
         Web.Navigate("https://py.tributalo.com")
         While Web.ReadyState <> WebBrowserReadyState.Complete
@@ -74,6 +76,7 @@ Public Class ClsRUC
                         flag_invoke = True
                         ' Attached only after the click, so the results handler does not parse the
                         ' search page.
+                        RemoveHandler Web.DocumentCompleted, AddressOf Web_Resultado
                         AddHandler Web.DocumentCompleted, AddressOf Web_Resultado
                         Exit For
                     End If
@@ -103,6 +106,7 @@ Public Class ClsRUC
 
             For Each row As HtmlElement In lstTR
                 Dim dataPersona As New datos_persona
+                Dim fila_ruc As Boolean = False
                 Dim lsttd As HtmlElementCollection = row.GetElementsByTagName("td")
                 If lsttd IsNot Nothing Then
                     For Each td As HtmlElement In lsttd
@@ -114,13 +118,14 @@ Public Class ClsRUC
                                 Case "RUC"
                                     dataPersona.ruc = td.InnerText
                                     r_ruc = True
+                                    fila_ruc = True
                                 Case "RAZON SOCIAL"
                                     dataPersona.razon_social = td.InnerText
                             End Select
                         End If
                     Next
 
-                    If r_ruc Then
+                    If fila_ruc Then
                         lstDataPersona.Add(dataPersona)
                     End If
                 End If
@@ -143,8 +148,8 @@ Public Class ClsRUC
                 ' Only Yes overwrites the text boxes; No and Cancel leave them as they are. Cancel
                 ' is the default button.
                 If frm.ShowDialog = DialogResult.Yes Then
-                    txtNombre.Text = lstDataPersona.First.vNombre
-                    txtApellido.Text = lstDataPersona.First.vApellido
+                    If txtNombre IsNot Nothing Then txtNombre.Text = lstDataPersona.First.vNombre
+                    If txtApellido IsNot Nothing Then txtApellido.Text = lstDataPersona.First.vApellido
                 End If
 
 
