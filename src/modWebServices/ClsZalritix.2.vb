@@ -262,7 +262,7 @@ Namespace modWebServices
                     If lstPais.Count = 0 Then
                         Dim pn As New pais
                         pn.nombre = shippingAddress.countryName
-                        pn.vIdWebAdic = shippingAddress.countryId
+                        pn.vIdWebAdic = paisId
                         pn.Insert(ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
                         ClsZalritix.EscribirLinea($"--- Se creó el país: {pn.nombre}.")
                         lstPais.Add(pn)
@@ -271,7 +271,7 @@ Namespace modWebServices
                     Dim pv As New provincia
                     pv.pais_id = lstPais.First.id
                     pv.nombre = shippingAddress.stateOrProvinceName
-                    pv.vIdWebAdic = shippingAddress.stateOrProvinceId
+                    pv.vIdWebAdic = stateOrProvinceId
                     pv.Insert(ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
                     ClsZalritix.EscribirLinea($"--- Se creó la provincia: {pv.nombre}.")
                     lstP.Add(pv)
@@ -503,6 +503,10 @@ Namespace modWebServices
 
             ReenviarProductos(lstProductosEnt)
 
+            If Not String.IsNullOrWhiteSpace(strError) Then
+                Throw New Exception($"No se pudieron revertir los tordatias de la venta Web {Ord.Id}.{vbNewLine}Detalle: {strError}")
+            End If
+
         End Sub
 
         Private Shared Sub ReenviarProductos(lstProd As List(Of producto))
@@ -513,6 +517,7 @@ Namespace modWebServices
 
             Dim mensColor As String = ""
             Dim mensaje As String = ""
+            Dim huboError As Boolean = False
 
             Dim taskGuardarDatos As New Task(Sub()
                                                  api_zalritix.SendProducts(lstProd, mensColor)
@@ -521,6 +526,7 @@ Namespace modWebServices
                                                      mensaje = $"Se enviaron correctamente todos los productos al sistema de Venta Web."
                                                  Else
                                                      mensaje = $"No se pudieron subir al sistema de Venta Web los datos de uno o varios productos. Detalle: {vbNewLine}{vbNewLine}{mensColor}{vbNewLine}{vbNewLine}"
+                                                     huboError = True
                                                  End If
 
 
@@ -537,6 +543,7 @@ Namespace modWebServices
 
                                                          If Not String.IsNullOrWhiteSpace(mensColor) Then
                                                              mensaje += $"No se pudieron subir al sistema de Venta Web los datos del Producto Padre {p.PadreProducto.descripcion}. Detalle: " & vbNewLine & vbNewLine & mensColor
+                                                             huboError = True
                                                          End If
 
                                                      End If
@@ -562,6 +569,7 @@ Namespace modWebServices
 
                 If taskGuardarDatos.IsFaulted Then
 
+                    FuncUtiles.CerrarBarraDeProgreso(frmEspera)
                     Throw taskGuardarDatos.Exception
 
                 End If
@@ -572,9 +580,8 @@ Namespace modWebServices
 
             If Not String.IsNullOrWhiteSpace(mensaje) Then
 
-                ' The icon follows mensColor as left by the last send. That is the last parent
-                ' send when any product has a parent, otherwise the batch send.
-                Dim iconMje As Object = IIf(Not String.IsNullOrWhiteSpace(mensColor), MessageBoxIcon.Warning, MessageBoxIcon.Information)
+                ' The icon is a warning when the batch send or any parent send failed.
+                Dim iconMje As Object = IIf(huboError, MessageBoxIcon.Warning, MessageBoxIcon.Information)
 
                 MessageBox.Show($"{mensaje}.", "Atención", MessageBoxButtons.OK, iconMje)
 
@@ -785,15 +792,15 @@ Namespace modWebServices
                 producttxt += $"{p.name.Replace(vbNewLine, " ")}{vbTab}"
                 producttxt += $"{p.producto.detalles.Replace(vbNewLine, " ")}{vbTab}"
                 producttxt += $"{api_zalritix.vPrefijoUrl}/{p.slug}{vbTab}"
-                ' Prices use the current culture and get " ARS" appended; under a culture with a
-                ' decimal comma, 1234.5 prints as "1234,5 ARS".
-                producttxt += $"{p.price} ARS{vbTab}"
+                ' Prices use the invariant culture and get " ARS" appended: 1234.5 prints as
+                ' "1234.5 ARS".
+                producttxt += String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0} ARS{1}", p.price, vbTab)
                 ' The sale price is filled only when both special dates are set, the special price
                 ' is above 0, and now lies between the dates, ends included. Date.Parse throws on
                 ' an unparsable date. Otherwise the column stays, empty.
                 If (Not p.specialPriceStart = Nothing AndAlso Not p.specialPriceEnd = Nothing AndAlso p.specialPrice > 0) AndAlso (Date.Parse(p.specialPriceStart) <= Now And Date.Parse(p.specialPriceEnd) >= Now) Then
 
-                    producttxt += $"{p.specialPrice} ARS{vbTab}"
+                    producttxt += String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0} ARS{1}", p.specialPrice, vbTab)
 
                 Else
 
@@ -852,7 +859,7 @@ Namespace modWebServices
                                                     ClsEnumerados.Acceso.ADMINISTRACION,
                                                     "SFTP")
 
-            FuncUtiles.SubirArchivoSFTP(host, user, passw, CInt(port), pathTemp, nmeArch)
+            FuncUtiles.SubirArchivoSFTP(host, user, passw, If(String.IsNullOrWhiteSpace(port), 22, CInt(port)), pathTemp, nmeArch)
 
 
         End Sub
@@ -914,7 +921,10 @@ Namespace modWebServices
 
                     ' ObtenerSucursalCliente has already logged the reason and moved the next date
                     ' back for this user.
-                    If suc Is Nothing OrElse suc.id = 0 Then Continue For
+                    If suc Is Nothing OrElse suc.id = 0 Then
+                        ClsVariablesSesion.Instancia.getTrn.Rollback()
+                        Continue For
+                    End If
 
                     ImportarCliente(usu, mjeError, fechaUltimaImportacion, fechaNuevaProxima)
 
