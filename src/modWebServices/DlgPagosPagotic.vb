@@ -63,7 +63,7 @@ Public Class DlgPagosPagotic
     End Sub
 
     Private Sub dgvPagosOnline_CellContentClick(sender As Object, e As DataGridViewCellEventArgs) Handles dgvPagosOnline.CellContentClick
-        If e.ColumnIndex = colSelecPago.Index Then
+        If e.ColumnIndex = colSelecPago.Index AndAlso e.RowIndex >= 0 Then
             ' The checkbox column is read-only, so the click handler toggles the value itself and
             ' recomputes the pending amount.
             dgvPagosOnline.Rows(e.RowIndex).Cells(colSelecPago.Index).Value = Not dgvPagosOnline.Rows(e.RowIndex).Cells(colSelecPago.Index).Value
