@@ -101,11 +101,14 @@ Public Class FrmAdmCarritosZalritix
                              Cls.BuscarOrders(vEstado, vFechaDesde, vFechaHasta)
                          End Sub)
         t.Start()
-        ' Pumps UI messages until the search finishes; a failed search is rethrown here, before
-        ' the grids and labels are refreshed.
+        ' Pumps UI messages until the search finishes; a failed search closes the progress form
+        ' and is rethrown here, before the grids and labels are refreshed.
         While t.Status <> TaskStatus.RanToCompletion
             Application.DoEvents()
-            If t.IsFaulted Then Throw t.Exception
+            If t.IsFaulted Then
+                CerrarBarraDeProgreso(frmBar)
+                Throw t.Exception
+            End If
         End While
 
         ' Wrapped in SortList so the grid can sort by column header.
@@ -153,7 +156,7 @@ Public Class FrmAdmCarritosZalritix
             btnFacturarPrueba.Visible = vVisibilidadFacturarPermitido
 
             ' The separator shows only when both a state change and invoicing are offered.
-            tsSeparador.Visible = If(btnCambiarEstado.Visible, vVisibilidadFacturarPermitido, False)
+            tsSeparador.Visible = If(TransicionAnuladaPermitida Or TransicionConfirmadaPermitida, vVisibilidadFacturarPermitido, False)
         End If
     End Sub
 
