@@ -101,6 +101,7 @@ Public Class FrmAdmCarritosZalritix
         Do Until t.Status = TaskStatus.RanToCompletion
             Application.DoEvents()
             If t.IsFaulted Then
+                CerrarBarraDeProgreso(frmProg)
                 Throw t.Exception
             End If
         Loop
@@ -152,7 +153,7 @@ Public Class FrmAdmCarritosZalritix
         btnFacturar.Visible = EsOrdenFacturable
         btnFacturarPrueba.Visible = EsOrdenFacturable
         ' The separator shows only when the status submenu and the invoice items are both visible.
-        tsSeparador.Visible = If(btnCambiarEstado.Visible = False, False, EsOrdenFacturable)
+        tsSeparador.Visible = If((MostrarCancelado Or MostrarPagoPendiente) = False, False, EsOrdenFacturable)
     End Sub
 
     Private Sub btnCambiarAPagoPendiente_Click(sender As Object, e As EventArgs) Handles btnCambiarAPagoPendiente.Click
