@@ -11,6 +11,7 @@ Public Class FrmPagoPagotic
     Private timerCount As Object = 3
     Private TipoPago As String
     Private ContinuarConsultandoApi As Boolean = True
+    Private ConsultaActual As Integer = 0
     Private FechaDesde As DateTime
 
     Private SoloGenerarLinkPago As Boolean = False
@@ -106,17 +107,18 @@ Public Class FrmPagoPagotic
     End Sub
     Private Function ActualizarEstadoPago(EstadoPagoAnterior As String) As String
         Dim estadoPago As String = EstadoPagoAnterior
+        Dim consulta As Integer = ConsultaActual
         ' This runs on a background task. It stops when the status differs from the previous one,
         ' when it is approved, or when the UI thread clears ContinuarConsultandoApi. Otherwise it
         ' polls every three seconds.
-        While ContinuarConsultandoApi
+        While ContinuarConsultandoApi AndAlso consulta = ConsultaActual
             NotificacionPago = paypertic.ConsultarEstadoPago(PagoTicJson, FechaDesde)
             ' An id of 0 or less means no notification was found yet, so polling continues.
             If NotificacionPago.id > 0 Then
                 estadoPago = NotificacionPago.respuesta.vEstadoPago
                 If EstadoPagoAnterior.ToUpper <> estadoPago.ToUpper OrElse estadoPago.ToUpper = "APROBADO" Then
                     PagoTicJson = NotificacionPago.respuesta
-                    ContinuarConsultandoApi = False
+                    If estadoPago.ToUpper = "APROBADO" Then ContinuarConsultandoApi = False
                     Return estadoPago
                 End If
             End If
@@ -169,6 +171,7 @@ Public Class FrmPagoPagotic
         If String.IsNullOrWhiteSpace(PagoOnline.PtoVta.vAdicPagoticCloverId) Then
             Dim clover_id As Object = paypertic.GenerarCloverIdFicticio(PagoOnline.PtoVta)
             PagoOnline.PtoVta.vAdicPagoticCloverId = clover_id
+            If TipoPago = "CLOVER" Then PagoTicJson.metadata.clover.merchant_id = PagoOnline.PtoVta.vAdicPagoticCloverId
             PagoOnline.PtoVta.Update(modEntities.ClsVariablesSesion.Instancia.getConn, modEntities.ClsVariablesSesion.Instancia.getTrn)
         End If
 
@@ -215,6 +218,7 @@ Public Class FrmPagoPagotic
                         ' On an amount mismatch the payment stays pending, the request is
                         ' registered again and polling stops.
                         PagoOnline.estadoPago = "pending"
+                        lblEstadoPago.Text = ""
                         MostrarEstadoPago(PagoOnline.vEstadoPago)
                         Dim pagotic As New paypertic
                         Dim json As String = Newtonsoft.Json.JsonConvert.SerializeObject(PagoTicJson)
@@ -277,6 +281,7 @@ Public Class FrmPagoPagotic
             ' Polling stops before the request so the loop for the previous payment ends. Polling
             ' is restarted further down for the new link.
             ContinuarConsultandoApi = False
+            ConsultaActual += 1
             lklLinkPago.Enabled = False
             Dim GenerarSolicitudPago = paypertic.GenerarSolicitudPago(PagoOnline, errorMessage)
             lklLinkPago.Enabled = True
