@@ -68,6 +68,7 @@ Public Class FrmPagoPagotic
     Private TipoPago As String
     Private ContinuarConsultandoApi As Boolean = True
     Private FechaDesde As Date
+    Private TareaConsulta As Task
     Private SoloGenerarLinkPago As Boolean = False 'Esta variable se realizó para poder utilizar este formulario desde el formulario de pagos 
                                                    'solo para generar un link 
     Private Sub MostrarEstadoPago(estadoPago As String)
@@ -137,7 +138,7 @@ Public Class FrmPagoPagotic
                 If Not EstadoPagoAnterior.ToUpper = EstadoPago.ToUpper OrElse EstadoPago.ToUpper = "APROBADO" Then
 
                     PagoTicJson = NotificacionPago.respuesta
-                    ContinuarConsultandoApi = False
+                    If EstadoPago.ToUpper = "APROBADO" Then ContinuarConsultandoApi = False
                     Return EstadoPago
 
                 End If
@@ -157,6 +158,7 @@ Public Class FrmPagoPagotic
         ' Polling runs on a separate task while this thread pumps messages with DoEvents. That
         ' keeps the form responsive without returning control to the caller.
         Dim tarea As New Task(Sub() resultado = ActualizarEstadoPago(estadoPagoAnterior))
+        TareaConsulta = tarea
 
         tarea.Start()
 
@@ -317,11 +319,12 @@ Public Class FrmPagoPagotic
     Private Sub generarLinkdePago()
         Dim mensajeErrorLink As String = ""
         If TipoPago = "CLOVER" OrElse SoloGenerarLinkPago Then
-            ' The Clover poll is stopped first, so the running loop exits before the link request
-            ' is made.
+            ' The Clover poll is stopped first, and its running task is awaited before the link
+            ' state is applied.
             ContinuarConsultandoApi = False
             lklLinkPago.Enabled = False
             Dim jsonLInkPago As payperticJson = paypertic.GenerarSolicitudPago(PagoOnline, mensajeErrorLink)
+            If TareaConsulta IsNot Nothing Then Task.WaitAny(TareaConsulta)
             lklLinkPago.Enabled = True
             ' The QR is cleared so a failed request does not leave an earlier value on screen.
             Me.CodigoQR.Value = ""
@@ -396,6 +399,7 @@ Public Class FrmPagoPagotic
         Else
 
             'vuelvo a actualizar la consulta al api
+            If TareaConsulta IsNot Nothing Then Task.WaitAny(TareaConsulta)
             ContinuarConsultandoApi = True
             PagoOnline.vincularPagoManuealmente = False
             ' When manual linking is abandoned, polling resumes with the current session time as
@@ -405,6 +409,7 @@ Public Class FrmPagoPagotic
 
         End If
 
+        dlgPagos.Dispose()
         Me.TopMost = True
 
     End Sub
