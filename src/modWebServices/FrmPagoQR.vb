@@ -96,12 +96,12 @@ Public Class FrmPagoQR
                     Else
                         Dim mensaje2 = $"Ha ocurrido un error al intentar consultar el estado del pago.{vbCrLf}Error: {mensaje}{vbCrLf}¿Desea reintentar nuevamente o cancelar la operación?"
                         Dim result = MessageBox.Show(mensaje2, "Atención", MessageBoxButtons.RetryCancel, MessageBoxIcon.Information)
-                        ' Retry keeps polling. Cancel also ends the loop, after the remaining
-                        ' payments in this batch and one more pause.
+                        ' Retry keeps polling. Cancel ends polling at once.
                         If result = DialogResult.Cancel Then
                             flag_consultar_api = False
                             estadoPago = "Cancelado"
                             NotificacionPago.estado = estadoPago
+                            Return estadoPago
                         End If
 
                     End If
