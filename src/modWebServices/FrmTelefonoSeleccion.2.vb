@@ -36,6 +36,11 @@ Public Class FrmTelefonoSeleccion
                     For Each t As telefono In TelefonoSeleccionado()
                         If Not IsNothing(t) Then
                             If t.id > 0 Then
+                                If Depurar(t.cod_area + t.numero).Length = 0 Then
+                                    MessageBox.Show("El Número de Télefono Debe tener 10 (Diez) Dígitos en Total." & vbCrLf &
+                                                    "Si desea enviar a este Número, por favor carguelo como Nuevo Télefono ", "Mas Dígitos", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                                    Exit Sub
+                                End If
                                 lstFrmSelTel.Add(Depurar(t.cod_area + t.numero))
                             End If
                         End If
@@ -144,6 +149,7 @@ Public Class FrmTelefonoSeleccion
     End Sub
 
     Private Sub dgvTelefonos_CellClick(sender As Object, e As DataGridViewCellEventArgs) Handles dgvTelefonos.CellClick
+        If e.RowIndex < 0 Then Exit Sub
         If e.ColumnIndex = colSeleccionEnviar.Index Then
             ' The grid is read-only, so the tick is toggled here.
             dgvTelefonos.CurrentRow.Cells(colSeleccionEnviar.Name).Value = Not dgvTelefonos.CurrentRow.Cells(colSeleccionEnviar.Name).Value
