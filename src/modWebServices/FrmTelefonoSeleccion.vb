@@ -43,6 +43,12 @@ Public Class FrmTelefonoSeleccion
                         For Each Tel As Telefono In TelefonoSeleccionado()
                             If Tel IsNot Nothing Then
                                 If Tel.Id > 0 Then
+                                    If Depurar(Tel.Cod_Area & Tel.Numero).Length = 0 Then
+                                        MessageBox.Show("El Número de Télefono Debe tener 10 (Diez) Dígitos en Total." & vbCrLf &
+                                                        "Si desea enviar a este Número, por favor carguelo como Nuevo Télefono ", "Mas Dígitos",
+                                                        MessageBoxButtons.OK, MessageBoxIcon.Information)
+                                        Exit Sub
+                                    End If
                                     Lista.Add(Depurar(Tel.Cod_Area & Tel.Numero))
                                 End If
                             End If
@@ -156,6 +162,7 @@ Public Class FrmTelefonoSeleccion
     End Sub
 
     Private Sub dgvTelefonos_CellClick(sender As Object, e As DataGridViewCellEventArgs) Handles dgvTelefonos.CellClick
+        If e.RowIndex < 0 OrElse dgvTelefonos.CurrentRow Is Nothing Then Exit Sub
         If e.ColumnIndex = colSeleccionEnviar.Index Then
             dgvTelefonos.CurrentRow.Cells(colSeleccionEnviar.Name).Value = Not dgvTelefonos.CurrentRow.Cells(colSeleccionEnviar.Name).Value
         End If
