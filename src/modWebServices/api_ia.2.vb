@@ -47,13 +47,14 @@ Public Class api_ia
         request.AddParameter("application/json", bodyJson, ParameterType.RequestBody)
         Dim response As IRestResponse = restClient.Execute(request)
 
-        ' Only 200 counts as success here. On any other status the trimmed body is both returned
-        ' and put in strError, so callers tell failure apart through strError, not the return
-        ' value.
+        ' Only 200 counts as success here. On any other status the trimmed body is returned and
+        ' put in strError, or a fixed message when the body is blank, so callers tell failure
+        ' apart through strError, not the return value.
         If response.StatusCode = Net.HttpStatusCode.OK Then
             Return response.Content
         Else
             strError = response.Content.Trim
+            If strError = "" Then strError = If(String.IsNullOrWhiteSpace(response.ErrorMessage), ObtenerMensajeError(response.Content), $"Error de conexión: {response.ErrorMessage}")
             Return response.Content.Trim
         End If
 
@@ -96,6 +97,7 @@ Public Class api_ia
             Return response.Content
         Else
             strError = response.Content.Trim
+            If strError = "" Then strError = If(String.IsNullOrWhiteSpace(response.ErrorMessage), ObtenerMensajeError(response.Content), $"Error de conexión: {response.ErrorMessage}")
             Return response.Content.Trim
         End If
     End Function
