@@ -12,7 +12,8 @@ Public Class api_ia
 
     ''' <summary>
     ''' Sends the invoice files and waits for the extraction. On 200 it returns the body as is. On
-    ''' any other status it returns the trimmed body and copies it into strError. strError is left
+    ''' any other status it returns the trimmed body and copies it into strError, or a connection
+    ''' message when no response was received. strError is left
     ''' untouched on success, so callers can pass an empty string and test it afterwards.
     ''' </summary>
     Public Shared Function ExtractDataFromFcCompra(lstFileBase64 As List(Of String), Proveedor As proveedor,
@@ -63,7 +64,7 @@ Public Class api_ia
         If response.StatusCode = System.Net.HttpStatusCode.OK Then
             Return response.Content
         Else
-            strError = response.Content.Trim
+            strError = If(response.ErrorException IsNot Nothing, $"Error de conexión: {response.ErrorMessage}", response.Content.Trim)
             Return response.Content.Trim
         End If
 
@@ -113,7 +114,7 @@ Public Class api_ia
         If response.StatusCode = System.Net.HttpStatusCode.OK OrElse response.StatusCode = System.Net.HttpStatusCode.Accepted Then
             Return response.Content
         Else
-            strError = response.Content.Trim
+            strError = If(response.ErrorException IsNot Nothing, $"Error de conexión: {response.ErrorMessage}", response.Content.Trim)
             Return response.Content.Trim
         End If
 
@@ -136,7 +137,7 @@ Public Class api_ia
         If response.StatusCode = System.Net.HttpStatusCode.OK OrElse response.StatusCode = System.Net.HttpStatusCode.Accepted Then
             Return response.Content
         Else
-            strError = response.Content.Trim
+            strError = If(response.ErrorException IsNot Nothing, $"Error de conexión: {response.ErrorMessage}", response.Content.Trim)
             Return response.Content.Trim
         End If
 
