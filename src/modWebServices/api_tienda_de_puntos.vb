@@ -419,14 +419,21 @@ Public Class api_tienda_de_puntos
     Public Function ObtenerCanjeById(idCanje As Integer, desde As DateTime) As tienda_de_puntos_json.ObtenerCanjesResponse
         ' The range always ends at the session's current date.
         Dim hasta = ClsVariablesSesion.Instancia.FechaHoy
-        ' Only the first page of 15 results is searched. If 20 redemptions fall in the range, the
-        ' 5 not on that page return 404 even though they exist.
-        Dim response As tienda_de_puntos_json.ObtenerCanjesResponse = ObtenerDatosCanjes(desde, hasta, 1, 15, 15, "DESC")
+        ' Pages of 15 results are searched in turn until the redemption is found or a page with
+        ' fewer than 15 results is reached.
+        Dim pagina As Integer = 1
+        Dim response As tienda_de_puntos_json.ObtenerCanjesResponse = ObtenerDatosCanjes(desde, hasta, pagina, 15, 15, "DESC")
+        Dim canje As tienda_de_puntos_json.CanjeItem = Nothing
+        Do While response.Success AndAlso response.Data IsNot Nothing
+            canje = response.Data.FirstOrDefault(Function(c) c.Id = idCanje)
+            If canje IsNot Nothing OrElse response.Data.Count() < 15 Then Exit Do
+            pagina += 1
+            response = ObtenerDatosCanjes(desde, hasta, pagina, 15, 15, "DESC")
+        Loop
 
         ' A failed listing is passed through unchanged, so its Status reflects the listing call,
         ' not the lookup.
         If response.Success AndAlso response.Data IsNot Nothing Then
-            Dim canje As tienda_de_puntos_json.CanjeItem = response.Data.FirstOrDefault(Function(c) c.Id = idCanje)
             If canje IsNot Nothing Then
                 Return New tienda_de_puntos_json.ObtenerCanjesResponse() With {
                         .Success = True,
