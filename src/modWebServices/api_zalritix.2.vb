@@ -148,7 +148,7 @@ Public Class api_zalritix
    ''' </summary>
    Public Shared ReadOnly Property vPrefijoUrl As String
       Get
-         vPrefijoUrl = parametro.GetValor("PREFIJO URL", "https: //demo.simplcommerce.com", "Prefijo de la direccion URL del servicio web.", ClsEnumerados.Acceso.Web, "WEB")
+         vPrefijoUrl = parametro.GetValor("PREFIJO URL", "https://demo.simplcommerce.com", "Prefijo de la direccion URL del servicio web.", ClsEnumerados.Acceso.Web, "WEB")
       End Get
    End Property
    Public Shared ReadOnly Property vUrlApiCategories As String
@@ -276,7 +276,7 @@ Public Class api_zalritix
                Dim lstFields As New List(Of String)
                lstFields.Add("ThumbnailImage")
                Dim lstValues As New List(Of Byte())
-               PostWithFiles(vPrefijoUrl, vUrlApiProducts)
+               PostWithFiles(o, vUrlApiProducts)
             Else
                Dim v As Byte() = wclient.UploadValues(url, nvcParams)
                If v IsNot Nothing Then
@@ -326,7 +326,7 @@ Public Class api_zalritix
          Dim url = vPrefijoUrl & urlApi
          Dim ser = JsonConvert.SerializeObject(o)
          wclient.Headers(HttpRequestHeader.Authorization) = $"{Instance.Token.token_type} {Instance.Token.access_token}"
-         wclient.Headers.Add("Content-Type", "application/json")
+         wclient.Headers(HttpRequestHeader.ContentType) = "application/json"
          Try
             Dim v = wclient.UploadString(url, "POST", ser)
             If v IsNot Nothing Then
@@ -2326,6 +2326,10 @@ Public Class api_zalritix
          ' "Se procesaron", but not in "Se actualizaron".
          If erpO.Producto.id_web <> 0 Then
             Dim stkWeb = getStock(erpO.Deposito.vIdWebAdic, erpO.Producto.id_web)
+            If stkWeb Is Nothing Then
+               strErrores &= $"No se pudo leer el stock de la Web del producto: {erpO.Producto.descripcion}."
+               Continue For
+            End If
             Dim productoSucursal = erpO.Producto.lstProductoSucursal.Find(Function(x) x.sucursal_id = erpO.Deposito.Sector.sucursal_id)
             Dim stkReserva As Decimal = 0
             If productoSucursal IsNot Nothing Then stkReserva = productoSucursal.stock_reserva
@@ -2335,8 +2339,7 @@ Public Class api_zalritix
 
             ' Worked examples: ERP 20, reserve 3 and web 12 give 20 - 3 - 12 = 5. ERP 10, reserve
             ' 0 and web 12 give -2, which lowers the web stock. If the web quantity could not be
-            ' read, getStock returns an empty stock object, and the ERP amount minus the reserve
-            ' is sent whole.
+            ' read, the product is skipped above and no adjustment is sent.
             o.adjustedQuantity = adjustedQuantity - stkWeb.quantity
             ' The warehouse is created on the web only when there is stock to add and it has no
             ' web id yet.
@@ -2395,8 +2398,8 @@ Public Class api_zalritix
       Return result
    End Function
    ''' <summary>
-   ''' Reads the current web stock of one product in one warehouse. It returns the first match, or a
-   ''' new empty stock object when there is no match, a non-200 answer or an error.
+   ''' Reads the current web stock of one product in one warehouse. It returns the first match, a
+   ''' new empty stock object when there is no match, or Nothing on a non-200 answer or an error.
    ''' </summary>
    Private Shared Function getStock(warehouseId As Integer, productId As Integer) As ent_zalritix.stock
       Dim dResult As New List(Of ent_zalritix.stock)
@@ -2414,12 +2417,15 @@ Public Class api_zalritix
          Dim response = client.Execute(request)
          If response.StatusCode = HttpStatusCode.OK Then
             dResult = JsonConvert.DeserializeObject(Of List(Of ent_zalritix.stock))(response.Content)
+         Else
+            Return Nothing
          End If
       Catch ex As Exception
+         Return Nothing
 
       End Try
-      ' A default stock object is returned instead of Nothing, so callers can read quantity
-      ' without a null check.
+      ' When the read succeeded with no match, a default stock object is returned, so its
+      ' quantity reads as 0.
       If dResult IsNot Nothing AndAlso dResult.Any Then
          Return dResult.First
       Else
