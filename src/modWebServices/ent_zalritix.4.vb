@@ -192,7 +192,7 @@ Partial Public Class ent_zalritix
                     ' Near-date expiry comes from the product's own first lot; without lots it
                     ' falls back to the first lot of the first active child product.
                     If CType(o, modEntities.producto).lstProductoLote Is Nothing OrElse CType(o, modEntities.producto).lstProductoLote.Count = 0 Then
-                        If CType(o, modEntities.producto).vLstProductosHijosActivos.Any Then
+                        If CType(o, modEntities.producto).vLstProductosHijosActivos.Any AndAlso CType(o, modEntities.producto).vLstProductosHijosActivos.First.lstProductoLote IsNot Nothing AndAlso CType(o, modEntities.producto).vLstProductosHijosActivos.First.lstProductoLote.Any Then
                             expirationDateTimeValue = FechaHoraHastaFin(CType(o, modEntities.producto).vLstProductosHijosActivos.First.lstProductoLote.First.vencimiento)
                         End If
                     Else
