@@ -308,7 +308,7 @@ Partial Public Class ent_zalritix
 
             Dim lstErrores As New List(Of String)
 
-            If String.IsNullOrWhiteSpace(Id.Value) Then lstErrores.Add("id")
+            If Not Id.HasValue Then lstErrores.Add("id")
 
 
             strErrors = String.Join(", ", lstErrores)
@@ -466,7 +466,7 @@ Partial Public Class ent_zalritix
                             Case propiedad.VISIBILIDAD_PRODUCT_DETAIL.valor
                                 vListadoVisibilidades.Add(propiedad.VISIBILIDAD_PRODUCT_DETAIL.id)
                             Case Else
-                                vListadoVisibilidades.Add(visibilidad)
+                                If visibilidad.Trim <> "" Then vListadoVisibilidades.Add(visibilidad)
                         End Select
 
                     Next
