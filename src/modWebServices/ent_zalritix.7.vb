@@ -114,14 +114,14 @@ Partial Public Class ent_zalritix
             startOn = modFunciones.FuncUtiles.FechaHoraDesdeInicio(CType(o, modEntities.promocion).fecha_inicio)
             endOn = modFunciones.FuncUtiles.FechaHoraHastaFin(CType(o, modEntities.promocion).fecha_fin)
             Dim tipo = ""
-            Dim descuento = ""
-            Dim tope = ""
+            Dim descuento As Decimal = 0
+            Dim tope As Decimal = 0
             Dim cant_cada = ""
             Dim cant_desde = ""
             Dim cant_promocionados = ""
             Dim promocion_categoria_id = 0
             ' Only the first active line supplies the type, discount, cap, quantities and
-            ' category. If every line is deleted, the empty defaults remain and the type ends up
+            ' category. If every line is deleted, the defaults remain and the type ends up
             ' as the fixed-amount value.
             If CType(o, modEntities.promocion).lstPromocionLinea.Exists(Function(x) Not x.vDadaDeBaja) Then
                 tipo = CType(o, modEntities.promocion).lstPromocionLinea.First(Function(x) Not x.vDadaDeBaja).tipo
