@@ -1127,12 +1127,12 @@ Public Class ent_zalritix
 
                     ' For "PRONTO CONSUMO" promotions the expiration comes from the product's
                     ' first lot. A product without lots uses the first lot of its first active
-                    ' child instead. With neither lots nor active children, the date stays at
+                    ' child instead. When neither has lots, the date stays at
                     ' Date's default value while hasExpiration is still set to True.
                     If pl_promo.Promocion.tipo = "PRONTO CONSUMO" Then
                         Dim fechaExpiracion As Date = CType(Nothing, Date)
                         If CType(o, producto).lstProductoLote Is Nothing OrElse CType(o, producto).lstProductoLote.Count = 0 Then
-                            If CType(o, producto).vLstProductosHijosActivos.Any Then fechaExpiracion = FuncUtiles.FechaHoraHastaFin(CType(o, producto).vLstProductosHijosActivos.First.lstProductoLote.First.vencimiento)
+                            If CType(o, producto).vLstProductosHijosActivos.Any AndAlso CType(o, producto).vLstProductosHijosActivos.First.lstProductoLote IsNot Nothing AndAlso CType(o, producto).vLstProductosHijosActivos.First.lstProductoLote.Any Then fechaExpiracion = FuncUtiles.FechaHoraHastaFin(CType(o, producto).vLstProductosHijosActivos.First.lstProductoLote.First.vencimiento)
                         Else
                             fechaExpiracion = FuncUtiles.FechaHoraHastaFin(CType(o, producto).lstProductoLote.First.vencimiento)
                         End If
