@@ -315,7 +315,10 @@ Namespace modWebServices
                             ' Rebuilds the pre-discount price from an importe that already has the
                             ' discount applied, always reading bonificacion as a percentage.
                             ' Example: 90 with bonificacion 10 gives 90 / 0.9 = 100. A
-                            ' bonificacion of 100 divides by zero and throws.
+                            ' bonificacion of 100 cannot be reversed, so importe is shown.
+                            If vBonificacionDec = 100 Then
+                                Return vImporte
+                            End If
                             Dim vImporteSinIva2 = vImporteDec / (1 - (vBonificacionDec / 100))
                             Return String.Format("{0:C2}", vImporteSinIva2)
                         Else
