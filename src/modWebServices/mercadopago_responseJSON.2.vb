@@ -52,9 +52,9 @@ Public Class mercadopago_responseJson
     Public Property CurrencyId As String
 
     ''' <summary>
-    ''' Not nullable, so a JSON null here makes deserialization throw.
+    ''' A JSON null here is skipped, so the property keeps its default value.
     ''' </summary>
-    <JsonProperty("date_approved")>
+    <JsonProperty("date_approved", NullValueHandling:=NullValueHandling.Ignore)>
     Public Property DateApproved As DateTimeOffset
 
     <JsonProperty("date_created")>
@@ -98,7 +98,7 @@ Public Class mercadopago_responseJson
     <JsonProperty("marketplace_owner")>
     Public Property MarketplaceOwner As Object
 
-    <JsonProperty("merchant_ount_id")>
+    <JsonProperty("merchant_account_id")>
     Public Property MerchantAccountId As Object
 
     <JsonProperty("merchant_number")>
@@ -110,7 +110,7 @@ Public Class mercadopago_responseJson
     ''' <summary>
     ''' Not nullable, so a JSON null here makes deserialization throw.
     ''' </summary>
-    <JsonProperty("money_release_date")>
+    <JsonProperty("money_release_date", NullValueHandling:=NullValueHandling.Ignore)>
     Public Property MoneyReleaseDate As DateTimeOffset
 
     <JsonProperty("money_release_schema")>
