@@ -45,7 +45,7 @@ Public Class mp_pago
             Else
                 ' The message is appended to whatever strError already holds, not assigned.
                 Dim mp_mjs As mp_mjs_error = Newtonsoft.Json.JsonConvert.DeserializeObject(Of mp_mjs_error)(result.Content)
-                strError += $"Code: {mp_mjs.status}{vbCrLf}" & $"Descripción: {mp_mjs.message}"
+                strError += $"Code: {mp_mjs?.status}{vbCrLf}" & $"Descripción: {If(mp_mjs?.message, result.ErrorMessage)}"
             End If
         End If
         Return mpResponse
@@ -538,9 +538,9 @@ Public Class mp_pago
         Dim pos_idAux As String = pos_id
         Dim strError As String = ""
         Dim UrlImg = getUrlImagenQRCaja(pos_idAux, strError)
-        Dim client As New RestClient(UrlImg)
-        Dim request As New RestRequest(Method.GET)
         Try
+            Dim client As New RestClient(UrlImg)
+            Dim request As New RestRequest(Method.GET)
             ' Ejecutar la solicitud GET y obtener la respuesta
             Dim response As IRestResponse = client.Execute(request)
             If response.StatusCode = Net.HttpStatusCode.OK Then
