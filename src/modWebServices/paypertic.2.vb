@@ -23,20 +23,23 @@ Public Class paypertic
 
 
     Private Shared _token As jstoken
+    Private Shared _tokenVence As Date
 
     Public Shared Property Token As jstoken
         Get
-            ' The token is fetched once and kept in a shared field for the life of the process.
-            ' Only assigning Token replaces it. If Login yields Nothing, the field stays Nothing
+            ' The token is kept in a shared field and fetched again once its lifetime has passed.
+            ' Assigning Token also replaces it. If Login yields Nothing, the field stays Nothing
             ' and the next read logs in again.
-            If _token Is Nothing Then
+            If _token Is Nothing OrElse Date.Now >= _tokenVence Then
                 _token = New jstoken
                 _token = jstoken.Login
+                If _token IsNot Nothing Then _tokenVence = Date.Now.AddSeconds(_token.expires_in)
             End If
             Return _token
         End Get
         Set(value As jstoken)
             _token = value
+            _tokenVence = If(value Is Nothing OrElse value.expires_in <= 0, Date.MaxValue, Date.Now.AddSeconds(value.expires_in))
         End Set
     End Property
 
@@ -872,7 +875,7 @@ Public Class paypertic
         Dim _request As New RestRequest(path, Method.GET)
         _request.AddParameter("filters[0][field]", "collector_id", ParameterType.QueryString)
         _request.AddParameter("filters[0][value]", vCollectorID, ParameterType.QueryString)
-        _request.AddParameter("filters[0][Boperation]", "EQUAL", ParameterType.QueryString)
+        _request.AddParameter("filters[0][operation]", "EQUAL", ParameterType.QueryString)
 
         _request.AddParameter("page", String.Format("{0}", Pagina), ParameterType.QueryString)
         'Fechaa
@@ -901,7 +904,7 @@ Public Class paypertic
     ''' <summary>
     ''' Asks for the batch to be withdrawn to the given CBU. Both 200 and 202 count as accepted.
     ''' </summary>
-    Public Function SolicitarRetiroLote(ByRef lote As lotesJson.Row, cbuDestino As String, Optional strError As String = "") As Boolean
+    Public Function SolicitarRetiroLote(ByRef lote As lotesJson.Row, cbuDestino As String, Optional ByRef strError As String = "") As Boolean
         Dim _clientToken As New RestClient(jstoken.vPrefijoRetiroUrl)
         _clientToken.AddDefaultHeader("Authorization", String.Format("{0} {1}", Token.token_type, Token.access_token))
         Dim path As String = ""
