@@ -193,8 +193,8 @@ Partial Public Class tienda_de_puntos_json
         Public Function ObtenerAmountComoDecimal() As Decimal
             Try
                 Dim montoDecimal As Decimal
-                ' TryParse uses the current thread culture for decimal and group separators.
-                If Decimal.TryParse(Amount, montoDecimal) Then
+                ' TryParse uses the invariant culture, so a dot is the decimal separator.
+                If Decimal.TryParse(Amount, System.Globalization.NumberStyles.Number, System.Globalization.CultureInfo.InvariantCulture, montoDecimal) Then
                     Return montoDecimal
                 End If
                 Return 0
