@@ -180,10 +180,10 @@ Public Class tienda_de_puntos_json
             Try
                 Dim montoDecimal As Decimal
 
-                ' Amount comes back as text. TryParse uses the current thread culture, so the
-                ' decimal and thousands separators depend on it. Nothing, empty or unparseable
+                ' Amount comes back as text. TryParse uses the invariant culture, so a dot is the
+                ' decimal separator. Nothing, empty or unparseable
                 ' text gives 0, which cannot be told apart from a real zero.
-                If Decimal.TryParse(Amount, montoDecimal) Then
+                If Decimal.TryParse(Amount, System.Globalization.NumberStyles.Number, System.Globalization.CultureInfo.InvariantCulture, montoDecimal) Then
                     Return montoDecimal
                 Else
                     Return 0D
