@@ -455,12 +455,12 @@ Namespace modWebServices.wsImg
             Me.results = results
         End Sub
         
-        Public ReadOnly Property Result() As Boolean
+        Public ReadOnly Property Result() As String
             Get
                 ' This throws when the call failed or was cancelled, so results(0) is only read
                 ' after a successful response.
                 Me.RaiseExceptionIfNecessary
-                Return CType(Me.results(0),Boolean)
+                Return CType(Me.results(0),String)
             End Get
         End Property
     End Class
@@ -501,12 +501,12 @@ Namespace modWebServices.wsImg
             Me.results = results
         End Sub
         
-        Public ReadOnly Property Result() As Boolean
+        Public ReadOnly Property Result() As String
             Get
                 ' The same guard applies. Check Error and Cancelled first if a throw is not
                 ' wanted.
                 Me.RaiseExceptionIfNecessary
-                Return CType(Me.results(0),Boolean)
+                Return CType(Me.results(0),String)
             End Get
         End Property
     End Class
