@@ -180,7 +180,7 @@ Public Class ClsZalritix
                     Dim paisNuevo As New pais
                     With paisNuevo
                         .nombre = shippingAddress.countryName
-                        .vIdWebAdic = shippingAddress.countryId
+                        .vIdWebAdic = If(shippingAddress.countryId, "AR")
                         .Insert(ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
                         EscribirLinea($"--- Se creó el país: {.nombre}.")
                     End With
@@ -191,7 +191,7 @@ Public Class ClsZalritix
                 With nvaProv
                     .pais_id = lstPais.First.id
                     .nombre = shippingAddress.stateOrProvinceName
-                    .vIdWebAdic = shippingAddress.stateOrProvinceId
+                    .vIdWebAdic = If(shippingAddress.stateOrProvinceId, 1)
                     .Insert(ClsVariablesSesion.Instancia.getConn, ClsVariablesSesion.Instancia.getTrn)
                     EscribirLinea($"--- Se creó la provincia: {.nombre}.")
                 End With
@@ -356,12 +356,16 @@ Public Class ClsZalritix
 
         Dim lstProd = producto.FillListByWebIds((From i In Ord.orderItems Select i.productId).ToList, ClsVariablesSesion.Instancia.getConn, Nothing)
         ReenviarProductos(lstProd)
+        If Not String.IsNullOrWhiteSpace(mensajeError) Then
+            Throw New Exception($"No se pudieron revertir los tordatias de la venta Web {Ord.Id}.{vbNewLine}Detalle: {mensajeError}")
+        End If
     End Sub
 
     Private Shared Sub ReenviarProductos(lstProd As List(Of producto))
         Dim frm = FuncUtiles.CargarBarraDeProgreso("Se están actualizando los datos en la web...")
         Dim mjeErr As String = ""
         Dim mje As String = ""
+        Dim huboError As Boolean = False
 
         ' The API calls run on a worker task. The UI thread pumps messages until it finishes, so
         ' the progress form stays responsive.
@@ -371,6 +375,7 @@ Public Class ClsZalritix
                                  mje = "Se enviaron correctamente todos los productos al sistema de Venta Web."
                              Else
                                  mje = "No se pudieron subir al sistema de Venta Web los datos de uno o varios productos. Detalle: " & vbCrLf & vbCrLf & mjeErr & vbCrLf & vbCrLf
+                                 huboError = True
                              End If
 
                              For Each p In lstProd
@@ -381,6 +386,7 @@ Public Class ClsZalritix
                                      api_zalritix.SendProduct(p.PadreProducto, mjeErr)
                                      If Not String.IsNullOrWhiteSpace(mjeErr) Then
                                          mje &= $"No se pudieron subir al sistema de Venta Web los datos del Producto Padre {p.PadreProducto.descripcion}. Detalle: " & vbCrLf & vbCrLf & mjeErr
+                                         huboError = True
                                      End If
                                  End If
                              Next
@@ -398,12 +404,15 @@ Public Class ClsZalritix
         While c.Status <> TaskStatus.RanToCompletion
             Application.DoEvents()
             ' A faulted task is rethrown as its AggregateException.
-            If c.IsFaulted Then Throw c.Exception
+            If c.IsFaulted Then
+                FuncUtiles.CerrarBarraDeProgreso(frm)
+                Throw c.Exception
+            End If
         End While
         FuncUtiles.CerrarBarraDeProgreso(frm)
 
         If Not String.IsNullOrWhiteSpace(mje) Then
-            Dim iMje As MessageBoxIcon = IIf(Not String.IsNullOrWhiteSpace(mjeErr), MessageBoxIcon.Exclamation, MessageBoxIcon.Information)
+            Dim iMje As MessageBoxIcon = IIf(huboError, MessageBoxIcon.Exclamation, MessageBoxIcon.Information)
             MessageBox.Show($"{mje}.", "Atención", MessageBoxButtons.OK, iMje)
         End If
     End Sub
@@ -553,14 +562,14 @@ Public Class ClsZalritix
             strColumnas &= String.Format("{0}{1}", p.name.Replace(vbCrLf, " "), vbTab)
             strColumnas &= String.Format("{0}{1}", p.producto.detalles.Replace(vbCrLf, " "), vbTab)
             strColumnas &= String.Format("{0}/{1}{2}", api_zalritix.vPrefijoUrl, p.slug, vbTab)
-            strColumnas &= String.Format("{0} ARS{1}", p.price, vbTab)
+            strColumnas &= String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0} ARS{1}", p.price, vbTab)
 
             ' The sale price is written only when it is positive and both dates are present and
             ' cover the current time. A date that does not parse makes DateTime.Parse throw.
             ' Otherwise the column is left empty.
             If p.specialPrice > 0 AndAlso p.specialPriceStart IsNot Nothing AndAlso p.specialPriceEnd IsNot Nothing AndAlso
                 (DateTime.Parse(p.specialPriceStart) <= Now And DateTime.Parse(p.specialPriceEnd) >= Now) Then
-                strColumnas &= String.Format("{0} ARS{1}", p.specialPrice, vbTab)
+                strColumnas &= String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0} ARS{1}", p.specialPrice, vbTab)
             Else
                 strColumnas &= String.Format("{0}", vbTab)
             End If
