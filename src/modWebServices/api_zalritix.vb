@@ -318,7 +318,7 @@ Public Class api_zalritix
 
                     Dim lstFiles As New List(Of Byte())
 
-                    PostWithFiles(vPrefijoUrl, vUrlApiProducts)
+                    PostWithFiles(o, vUrlApiProducts)
                 ElseIf client.UploadValues(uri, col) IsNot Nothing Then
                     b = True
                 End If
@@ -663,6 +663,7 @@ Public Class api_zalritix
             While Not Task1.Status = System.Threading.Tasks.TaskStatus.RanToCompletion
                 Application.DoEvents()
                 If Task1.IsFaulted Then
+                    FuncUtiles.CerrarBarraDeProgreso(frmB)
                     Throw Task1.Exception
                 End If
             End While
@@ -1572,11 +1573,12 @@ Public Class api_zalritix
         )
         Task1.Start()
 
-        ' Busy-waits until the task completes. A fault rethrows the task's AggregateException from
-        ' here, before CerrarBarraDeProgreso runs.
+        ' Busy-waits until the task completes. A fault closes the progress form and rethrows the
+        ' task's AggregateException from here.
         While Not Task1.Status = System.Threading.Tasks.TaskStatus.RanToCompletion
             Application.DoEvents()
             If Task1.IsFaulted Then
+                FuncUtiles.CerrarBarraDeProgreso(frmB)
                 Throw Task1.Exception
             End If
         End While
@@ -2667,6 +2669,7 @@ Public Class api_zalritix
         While Not Task1.Status = System.Threading.Tasks.TaskStatus.RanToCompletion
             Application.DoEvents()
             If Task1.IsFaulted Then
+                FuncUtiles.CerrarBarraDeProgreso(frmB)
                 Throw Task1.Exception
             End If
         End While
@@ -2702,9 +2705,13 @@ Public Class api_zalritix
             ' An Integer used as a condition counts any nonzero id_web as present on the web.
             ' Stock checks the product by id_web, not by vIdWebAdic.
             If erpO.Producto.id_web Then
-                ' getStock returns a new empty stock when the call fails or nothing matches. The
-                ' adjustment is then computed against that object's default quantity.
+                ' getStock returns a new empty stock when nothing matches, and the adjustment is
+                ' then computed against that object's default quantity. A failed read sends none.
                 Dim stockWeb As stock = getStock(erpO.Deposito.vIdWebAdic, erpO.Producto.id_web)
+                If stockWeb Is Nothing Then
+                    strErrores &= $"No se pudo leer el stock de la Web del producto: {erpO.Producto.descripcion}."
+                    Continue For
+                End If
 
                 Dim PS As producto_sucursal = erpO.Producto.lstProductoSucursal.Find(Function(x) x.sucursal_id = erpO.Deposito.Sector.sucursal_id)
                 Dim ReservaProductoSucParaSincro As Decimal = 0
@@ -2803,12 +2810,14 @@ Public Class api_zalritix
 
             If response.StatusCode = HttpStatusCode.OK Then
                 lstRes = JsonConvert.DeserializeObject(Of List(Of stock))(response.Content)
+            Else
+                Return Nothing
             End If
         Catch ex As Exception
+            Return Nothing
         End Try
 
-        ' A failed call, a non-200 status, an empty array or a null parse all end here with a new
-        ' stock object.
+        ' An empty array or a null parse ends here with a new stock object.
         If lstRes IsNot Nothing AndAlso lstRes.Any Then
             Return lstRes.First
         Else
