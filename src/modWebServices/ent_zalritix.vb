@@ -1513,7 +1513,7 @@ Public Class ent_zalritix
 
         Function RequiredFields(ByRef strErrors As String) As Boolean Implements IWebObject.RequiredFields
             Dim CamposConError As New List(Of String)
-            If String.IsNullOrWhiteSpace(Me.Id) Then CamposConError.Add(“id”)
+            If Not Me.Id.HasValue Then CamposConError.Add(“id”)
 
 
             strErrors = String.Join(", ", CamposConError)
@@ -1646,9 +1646,8 @@ Public Class ent_zalritix
                     Dim lstStringValues As New List(Of String)
 
                     ' Each comma-separated entry is turned into its visibility id when it matches
-                    ' a known value and is kept as is otherwise. Splitting an empty string still
-                    ' yields one empty entry, so the list is never empty and esVisible comes out
-                    ' as 1 even for an empty visibilidad.
+                    ' a known value and is kept as is otherwise. Empty entries are skipped, so an
+                    ' empty visibilidad gives esVisible 0.
                     For Each s In .visibilidad.Split(“,”)
                         Select Case s.Trim
                             Case propiedad.VISIBILIDAD_HOME.valor
@@ -1656,7 +1655,7 @@ Public Class ent_zalritix
                             Case propiedad.VISIBILIDAD_PRODUCT_DETAIL.valor
                                 lstStringValues.Add(propiedad.VISIBILIDAD_PRODUCT_DETAIL.id)
                             Case Else
-                                lstStringValues.Add(s)
+                                If s.Trim <> "" Then lstStringValues.Add(s)
                         End Select
                     Next
 
@@ -3298,7 +3297,7 @@ Public Class ent_zalritix
 
         Function RequiredFields(ByRef strErrors As String) As Boolean Implements IWebObject.RequiredFields
             Dim CamposConError As New List(Of String)
-            If String.IsNullOrWhiteSpace(Me.Id.Value) Then CamposConError.Add(“id”)
+            If Not Me.Id.HasValue Then CamposConError.Add(“id”)
 
 
             strErrors = String.Join(", ", CamposConError)
