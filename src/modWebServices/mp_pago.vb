@@ -58,7 +58,7 @@ Public Class mp_pago
             Else
                 Dim jsonMj_Error As mp.mp_mjs_error = JsonConvert.DeserializeObject(Of mp.mp_mjs_error)(request_mp.Content)
                 ' Appended rather than assigned, so earlier messages in strError are kept.
-                strError += String.Format("Code: {0}{1}Descripción: {2}", jsonMj_Error.status, vbCrLf, jsonMj_Error.message)
+                strError += String.Format("Code: {0}{1}Descripción: {2}", jsonMj_Error?.status, vbCrLf, If(jsonMj_Error?.message, request_mp.ErrorMessage))
             End If
         End If
         Return response
@@ -83,7 +83,7 @@ Public Class mp_pago
                 End If
             Else
                 Dim jsonMj_Error As mp.mp_mjs_error = JsonConvert.DeserializeObject(Of mp.mp_mjs_error)(request_mp.Content)
-                strError += String.Format("Code: {0}{1}Descripción: {2}", jsonMj_Error.status, vbCrLf, jsonMj_Error.message)
+                strError += String.Format("Code: {0}{1}Descripción: {2}", jsonMj_Error?.status, vbCrLf, If(jsonMj_Error?.message, request_mp.ErrorMessage))
             End If
         End If
         Return response
