@@ -6,6 +6,7 @@ Imports modEntities.ClsEnumerados
 Namespace modWebServices
     Public Class paypertic
         Private Shared _token As jstoken
+        Private Shared _tokenVence As Date
         Public Const AdicPAGOTIC_RETIRADO As String = "PAGOTIC_RETIRADO"
         Public Const AdicPAGOTIC_LOTE_RETIRO As String = "PAGOTIC_LOTE_RETIRO"
         ''' <summary>
@@ -25,17 +26,19 @@ Namespace modWebServices
         Public Const TIPO_PAGO_ONLINE As String = "ONLINE"
         Public Shared Property Token As jstoken
             Get
-                ' The token is fetched once and then shared by every instance through the Shared
-                ' field. Assigning Nothing through the setter makes the next read sign in again.
-                ' If Login returns Nothing, the next read retries.
-                If _token Is Nothing Then
+                ' The token is shared by every instance through the Shared field and fetched again
+                ' once its lifetime has passed. Assigning Nothing through the setter makes the next
+                ' read sign in again. If Login returns Nothing, the next read retries.
+                If _token Is Nothing OrElse Date.Now >= _tokenVence Then
                     _token = New jstoken
                     _token = jstoken.Login()
+                    If _token IsNot Nothing Then _tokenVence = Date.Now.AddSeconds(_token.expires_in)
                 End If
                 Return _token
             End Get
             Set(ByVal Value As jstoken)
                 _token = Value
+                _tokenVence = If(Value Is Nothing OrElse Value.expires_in <= 0, Date.MaxValue, Date.Now.AddSeconds(Value.expires_in))
             End Set
         End Property
 
@@ -846,7 +849,7 @@ Namespace modWebServices
             Dim request As New RestRequest(strURL, Method.GET)
             request.AddParameter("filters[0][field]", "collector_id", ParameterType.QueryString)
             request.AddParameter("filters[0][value]", vCollectorID, ParameterType.QueryString)
-            request.AddParameter("filters[0][Boperation]", "EQUAL", ParameterType.QueryString)
+            request.AddParameter("filters[0][operation]", "EQUAL", ParameterType.QueryString)
             request.AddParameter("page", String.Format("{0}", Pagina), ParameterType.QueryString)
             request.AddParameter("sorts[0]creation_date", "descending", ParameterType.QueryString)
             request.AddParameter("filters[1][field]", "start_date", ParameterType.QueryString)
