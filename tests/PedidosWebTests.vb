@@ -90,6 +90,13 @@ Public Class PedidosWebTests
         Dim desconocida As New ent_zalritix.order With {.Id = 999, .orderItems = New List(Of ent_zalritix.orderItem)}
         Assert.Throws(Of Exception)(Sub() ClsZalritix.CambiarEstadoOrderPagoPendiente(desconocida, False))
         Assert.Throws(Of Exception)(Sub() ClsZalritix.CambiarEstadoOrderCancelada(desconocida, False))
+
+        ' The store refuses the points of a customer it does not know: the products are still re-sent, then the call throws.
+        Orden(4242)
+        Dim sinCliente = New ClsZalritix().CargarOrdersNuevas().Single()
+        Dim err As Exception = Nothing
+        Assert.Equal({"Atención"}, Dialogos.Responder(Sub() err = Record.Exception(Sub() ClsZalritix.CambiarEstadoOrderCancelada(sinCliente, False))))
+        Assert.StartsWith("No se pudieron revertir los tordatias", err?.Message)
         Assert.Empty(Recurso("tordatias-user"))
     End Sub
 
@@ -151,16 +158,23 @@ Public Class PedidosWebTests
         Dim marca = Fila("INSERT INTO marca (descripcion) VALUES ('Playadito')")
         Dim yerba = Fila("INSERT INTO producto (descripcion, detalles, precio_vta, marca_id) VALUES ('Yerba 1kg', 'Suave', 1500, @p0)", marca)
         Dim mate = Fila("INSERT INTO producto (descripcion, precio_vta) VALUES ('Mate', 300)")
-        Dim web = Enviar("/store/api/products", "{""name"": ""Yerba 1kg"", ""slug"": ""yerba-1kg"", ""price"": 1500, ""isPublished"": true, ""sku"": ""Y1"", ""gtin"": ""779001""}")
+        Dim web = Enviar("/store/api/products", "{""name"": ""Yerba 1kg"", ""slug"": ""yerba-1kg"", ""price"": 1234.5, ""isPublished"": true, ""sku"": ""Y1"", ""gtin"": ""779001""}")
         Adic("producto", yerba, "ID WEB", web("id"))
         Adic("producto", mate, "ID WEB", Enviar("/store/api/products", "{""name"": ""Mate""}")("id"))
         Fila("INSERT INTO producto_cantidad (producto_id, deposito_id, cantidad) VALUES (@p0, @p2, 12), (@p1, @p2, 0)", yerba, mate, dep)
 
-        ClsZalritix.GenerarArchivoMerchatCenter("")
+        ' The price keeps its decimal point under a culture that writes a comma.
+        Dim cultura = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-AR")
+        Try
+            ClsZalritix.GenerarArchivoMerchatCenter("")
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
 
         Dim filas = File.ReadAllLines($"/home/{SftpUser}/productos.txt")
         Assert.Equal("id	title	description	link	price	sale_price	availability	image_link	gtin	mpn	brand", filas(0))
-        Assert.Equal($"{web("id")}	Yerba 1kg	Suave	{Db.Stubs}/store/yerba-1kg	1500 ARS		in_stock	{Db.Stubs}/store/	779001	Y1	Playadito", filas(1))
+        Assert.Equal($"{web("id")}	Yerba 1kg	Suave	{Db.Stubs}/store/yerba-1kg	1234.5 ARS		in_stock	{Db.Stubs}/store/	779001	Y1	Playadito", filas(1))
         Assert.Equal(2, filas.Length)
     End Sub
 
@@ -201,6 +215,28 @@ Public Class PedidosWebTests
         Enviar("/store/api/users", "{""email"": ""beto@example.com"", ""address"": []}")
         ClsZalritix.ImportarClientesNuevos(errores)
         Assert.Equal("|", Db.Valor("SELECT CONCAT(e.apellido, '|', e.domicilio) FROM entidad e JOIN mail m ON m.entidad_id = e.id AND m.direccion = 'beto' JOIN cliente c ON c.entidad_id = e.id"))
+    End Sub
+
+    <Fact>
+    Public Sub S18_AddressesWithoutProvinceOrCountryShareTheOnesMadeForThem()
+        Dim suc = Fila("INSERT INTO sucursal (nombre) VALUES ('Centro')")
+        Adic("sucursal", suc, "VENTAS", "1")
+        Enviar("/store/api/users", "{""email"": ""ana@example.com"", ""defaultShippingAddressId"": 1,
+            ""address"": [{""userAddressId"": 1, ""addressLine1"": ""Belgrano 123"", ""districtId"": 600, ""districtName"": ""Funes"",
+                          ""stateOrProvinceName"": ""Santa Fe"", ""countryName"": ""Argentina"", ""isDefaultShippingAddress"": true}]}")
+        ' The second user's other address names a new province but no country.
+        Enviar("/store/api/users", "{""email"": ""beto@example.com"", ""defaultShippingAddressId"": 2,
+            ""address"": [{""userAddressId"": 2, ""addressLine1"": ""Mitre 45"", ""districtId"": 601, ""districtName"": ""Roldán"",
+                          ""stateOrProvinceName"": ""Santa Fe"", ""countryName"": ""Argentina"", ""isDefaultShippingAddress"": true},
+                         {""userAddressId"": 3, ""addressLine1"": ""Colón 8"", ""districtId"": 602, ""districtName"": ""Cosquín"",
+                          ""stateOrProvinceId"": 22, ""stateOrProvinceName"": ""Córdoba"", ""countryName"": ""Argentina"", ""isDefaultShippingAddress"": false}]}")
+        Dim errores = ""
+
+        ClsZalritix.ImportarClientesNuevos(errores)
+
+        Assert.Equal(2L, Db.Valor("SELECT COUNT(*) FROM cliente"))
+        Assert.Equal("Santa Fe|1,Córdoba|22", Db.Valor("SELECT GROUP_CONCAT(CONCAT(p.nombre, '|', IFNULL(a.valor, '')) ORDER BY p.id) FROM provincia p LEFT JOIN adicional a ON a.tabla = 'provincia' AND a.registro_id = p.id AND a.clave = 'ID WEB'"))
+        Assert.Equal("Argentina|AR", Db.Valor("SELECT GROUP_CONCAT(CONCAT(p.nombre, '|', IFNULL(a.valor, ''))) FROM pais p LEFT JOIN adicional a ON a.tabla = 'pais' AND a.registro_id = p.id AND a.clave = 'ID WEB'"))
     End Sub
 
     <Fact>
