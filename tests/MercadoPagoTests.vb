@@ -151,6 +151,33 @@ Public Class MercadoPagoTests
     End Sub
 
     <Fact>
+    Public Sub QrWindowEndsAtOnceWhenTheFirstRetryPromptOfABatchIsCancelled()
+        Dim fc = Factura("A-0003-")
+        ' Two notices without data, read in the same check.
+        Using wc As New WebClient
+            For i = 1 To 2
+                wc.UploadString($"{Db.Stubs}/notificaciones/pagos/mercadopago/{posId}", $"{{""user_id"": ""{USUARIO_MP}"", ""status"": ""pending""}}")
+            Next
+        End Using
+        Dim avisos As New HashSet(Of Form), frm As FrmPagoQR = Nothing, fin = DateTime.Now.AddSeconds(40)
+        Using reloj As New Timer With {.Interval = 200}
+            AddHandler reloj.Tick, Sub()
+                                       If DateTime.Now > fin Then Throw New TimeoutException()
+                                       frm = If(frm, Application.OpenForms.OfType(Of FrmPagoQR).FirstOrDefault)
+                                       avisos.UnionWith(Application.OpenForms.Cast(Of Form).Where(Function(f) f.Text = "Atención"))
+                                       ResponderAvisos("Atención", DialogResult.Cancel, New List(Of String))
+                                   End Sub
+            reloj.Start()
+
+            Dim respuesta = mp_pago.GenerarOrdenPago(fc, 75D)
+
+            Assert.Null(respuesta.Status)
+        End Using
+        Assert.Single(avisos)
+        Assert.Equal(DialogResult.Cancel, frm.DialogResult)
+    End Sub
+
+    <Fact>
     Public Sub PaymentOfAnotherReferenceIsLoggedAndNotTaken()
         Dim fc = Factura("A-0003-")
         Cobrar(fc, 250D)
@@ -196,6 +223,11 @@ Public Class MercadoPagoTests
         Try
             Assert.False(mp_pago.refuns(id, strError, indeterminado))
             Assert.True(indeterminado)
+
+            ' An order that gets no answer reports the connection error.
+            strError = ""
+            mp_pago.GenerarOrdenPago(fc, 80D, strError)
+            Assert.StartsWith("Code: ", strError)
         Finally
             settings("modWebServices_mp_Url") = url
         End Try

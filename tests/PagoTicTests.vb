@@ -88,13 +88,15 @@ Public Class PagoTicTests
         Dim pago As New pago With {.importe = 1500.5D}
         Dim lst As List(Of paypertic.notificacion_pago) = Nothing
         Dim codigo As Telerik.WinControls.UI.RadBarcode = Nothing
-        Dim qr As String = "", oscuros As Integer
+        Dim qr As String = "", oscuros As Integer, rechazado As Boolean
         Using vigilante = Vigia(60), reloj As New Timer With {.Interval = 200}
             AddHandler reloj.Tick, Sub()
                                        Dim frm = Application.OpenForms.OfType(Of FrmPagoPagotic).FirstOrDefault
                                        If frm Is Nothing Then Return
                                        reloj.Stop()
                                        codigo = Buscar(Of Telerik.WinControls.UI.RadBarcode)(frm, "CodigoQR")
+                                       Dim lblEstado = Buscar(Of Label)(frm, "lblEstadoPago")
+                                       AddHandler lblEstado.TextChanged, Sub() rechazado = rechazado OrElse lblEstado.Text = "Rechazado"
                                        Clic(Buscar(Of LinkLabel)(frm, "lklLinkPago"))
                                        ' Back here once the payment is approved: the window counts down to close.
                                        qr = codigo.Value
@@ -104,10 +106,15 @@ Public Class PagoTicTests
                                        End Using
                                    End Sub
             reloj.Start()
-            ' The buyer scans the QR and pays on its page.
+            ' The buyer scans the QR, is rejected first, and pays on its page once the window shows the rejection.
             Dim comprador = Task.Run(Function()
                                          Dim fin = DateTime.Now.AddSeconds(60)
                                          While (codigo Is Nothing OrElse Not codigo.Value.StartsWith("http")) AndAlso DateTime.Now < fin
+                                             Threading.Thread.Sleep(200)
+                                         End While
+                                         Post(Db.Stubs & "/notificaciones/pagos/paypertic", New JObject From {
+                                              {"id", codigo.Value.Split("/"c).Last}, {"type", "online"}, {"status", "rejected"}})
+                                         While Not rechazado AndAlso DateTime.Now < fin
                                              Threading.Thread.Sleep(200)
                                          End While
                                          Return Post(codigo.Value)("payment")
@@ -116,6 +123,7 @@ Public Class PagoTicTests
             Assert.True(paypertic.RealizarPagoDeFactura(fc, pago, lst))
 
             Dim pagado = comprador.Result
+            Assert.True(rechazado)
             Assert.Equal(CStr(pagado("form_url")), qr)
             Assert.True(oscuros > 100, "the QR is not drawn")
             Assert.Equal(CStr(pagado("id")), lst.Single.respuesta.id)
