@@ -148,6 +148,20 @@ Public Class IATests
     End Sub
 
     <Fact>
+    Public Sub UnreachableAIServiceIsReportedInStrError()
+        parametro.SetValor("URL_API_IA_ZENTANIX", "http://127.0.0.1:1", "", 0, ClsEnumerados.Acceso.ADMINISTRADOR, "API IA")
+        Try
+            Dim lectura = "", envio = "", resultado = ""
+            api_ia.ExtractDataFromFcCompra(Imagen(FACTURA), proveedor, strError:=lectura)
+            api_ia.SubmitJobExtractDataFromFcCompra(Imagen(FACTURA), proveedor, strError:=envio)
+            api_ia.GetJobResult("1", resultado)
+            Assert.All({lectura, envio, resultado}, Sub(e) Assert.StartsWith("Error de conexión", e))
+        Finally
+            parametro.SetValor("URL_API_IA_ZENTANIX", Db.Stubs & "/ia", "", 0, ClsEnumerados.Acceso.ADMINISTRADOR, "API IA")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub JobOfAnotherSuppliersInvoiceFails()
         Dim enviado = JsonConvert.DeserializeObject(Of job_fc_compra_response)(api_ia.SubmitJobExtractDataFromFcCompra(Imagen(FACTURA), otro))
 

@@ -153,6 +153,21 @@ Public Class MensajesTests
             frm.Close()
         End Using
         Assert.Equal("114555-1234:MOVIL:0,351555 0000:FIJO:1,2614123456:OTRO:1", Db.Valor(defectos))
+
+        ' A ticked phone without 10 digits is refused, even with a new number typed.
+        Dim corto As New telefono With {.entidad_id = 5, .cod_area = "11", .numero = "4555", .tipo = "FIJO"}
+        corto.Insert(conn, Nothing)
+        Using frm As New FrmTelefonoSeleccion(New List(Of telefono) From {corto}, ent)
+            frm.Show()
+            Application.DoEvents()
+            Clic(frm.dgvTelefonos, 0, "colSeleccionEnviar")
+            Buscar(Of TextBox)(frm, "txtNuevoCodArea").Text = "261"
+            Buscar(Of TextBox)(frm, "txtNuevoNro").Text = "4123457"
+            Dim titulos = Responder(Sub() Buscar(Of Button)(frm, "btnAceptar").PerformClick())
+            Assert.Null(frm.Tag)
+            Assert.Equal({"Mas Dígitos"}, titulos)
+            frm.Close()
+        End Using
     End Sub
 
     <Fact>

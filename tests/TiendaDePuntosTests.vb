@@ -45,6 +45,20 @@ Public Class TiendaDePuntosTests
     End Sub
 
     <Fact>
+    Public Sub AssignedAmountKeepsItsDecimalsUnderACommaCulture()
+        Dim cultura = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-AR")
+            Dim api As New api_tienda_de_puntos
+            Dim respuesta = api.AsignacionDirectaPuntos(api.GetRequestAsigancionDirectaPuntos("integration-add", 120.75D, NuevoEmail(), "FC-A-0001-00000012"))
+            Assert.True(respuesta.Success, respuesta.Message)
+            Assert.Equal(120.75D, respuesta.Data.Points.ObtenerAmountComoDecimal())
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub RedemptionCodeValidatesOnce()
         Dim api As New api_tienda_de_puntos
         Dim email = NuevoEmail()
@@ -67,6 +81,24 @@ Public Class TiendaDePuntosTests
         Assert.Equal(409, segunda.Status)
         Assert.False(api.ObtenerCanjeById(CInt(canje("id")), Today).Data.Single.IsActive)
         Assert.Equal(50, api.BuscarCliente(email).Client.Score)
+    End Sub
+
+    <Fact>
+    Public Sub OldestRedemptionBeyondTheFirstPageIsFound()
+        Dim api As New api_tienda_de_puntos
+        Dim email = NuevoEmail()
+        Assert.True(api.SumarPuntos(160D, email, "FC-A-0001-00000013"))
+        Dim ids As New List(Of Integer)
+        Using wc As New WebClient
+            For i = 1 To 16
+                wc.Headers("x-api-key") = CLAVE
+                ids.Add(CInt(JObject.Parse(wc.UploadString(Db.Stubs & "/tienda/prueba/canje", "{""email"": """ & email & """, ""points"": 10, ""product"": ""Taza""}"))("id")))
+            Next
+        End Using
+
+        Dim listado = api.ObtenerCanjeById(ids.First, Today.AddDays(-1))
+        Assert.True(listado.Success, listado.Message)
+        Assert.Equal(ids.First, CInt(listado.Data.Single.Id))
     End Sub
 
     <Fact>
