@@ -204,6 +204,9 @@ Public Class TiendaWebTests
         Adic("foto", imagen, "NOMBRE", "remera.png")
         Dim ficha = Fila("INSERT INTO foto (producto_id, orden, foto_real) VALUES (@p0, 2, @p1)", padre, New Byte() {5, 6, 7})
         Adic("foto", ficha, "NOMBRE", "ficha.pdf")
+        Dim promo = Fila("INSERT INTO promocion (descripcion, tipo, fecha_inicio) VALUES ('Por vencer', 'PRONTO CONSUMO', '2000-01-01')")
+        Dim linea = Fila("INSERT INTO promocion_linea (promocion_id, tipo, descuento, producto_id) VALUES (@p0, 'PORCENTAJE', 10, @p1)", promo, padre)
+        Adic("promocion_linea", linea, "PRECIO ESPECIAL", "1")
         Dim errores = ""
 
         api_zalritix.SendProduct(producto.FillListByFilter(ClsVariablesSesion.Instancia.getConn, New List(Of Integer) From {rubro}).Find(Function(x) x.id = padre), errores)
@@ -217,6 +220,9 @@ Public Class TiendaWebTests
         Assert.Equal({"Remera", "779001", "True", "True", "Algodon<br/>Talle M"},
                      {p("name"), p("sku"), p("isVisibleIndividually"), p("isPublished"), p("description")}.Select(Function(x) x.ToString))
         Assert.Equal(1000D, CDec(p("price")))
+        ' Near-date promotion: neither the product nor its variations have lots.
+        Assert.Equal(900D, CDec(p("specialPrice")))
+        Assert.True(CBool(p("hasExpiration")))
         Assert.Equal(Recurso("brands").Single()("id"), p("brandId"))
         Assert.Equal(Recurso("categories").Single()("id"), p("categoryIds")(0))
         Assert.Equal("remera.png", p("productImages").Single()("caption").ToString)
@@ -276,6 +282,7 @@ Public Class TiendaWebTests
 
         api_zalritix.SendProductAttribute(lst.Single, errores)
         Assert.Equal($"PUT /api/product-attributes/{atributo.id}", Pedidos().Last)
+        Assert.Equal(1, CInt(Recurso("product-attributes").Single()("esVisible")))
 
         ' A group sent again, with no attribute sent, is put.
         Dim talle As New propiedad With {.id = vieja}
@@ -290,6 +297,12 @@ Public Class TiendaWebTests
         api_zalritix.SendProductOption(valor, errores)
         Assert.Equal("Rojo", Recurso("product-options").Single()("name").ToString)
         Assert.Equal(Recurso("product-options").Single()("id").ToString, AdicDe("propiedad_valor", rojo, "ID WEB"))
+
+        ' An attribute with an empty visibility goes as not visible.
+        Dim ancho As New propiedad With {.id = Fila("INSERT INTO propiedad (nombre, visibilidad) VALUES ('Medidas | Ancho', '')")}
+        ancho.Refresh()
+        api_zalritix.SendProductAttribute(ancho, errores)
+        Assert.Equal(0, CInt(Recurso("product-attributes").Single(Function(a) a("name").ToString = "Ancho")("esVisible")))
     End Sub
 
     ''' <summary>A branch in La Plata with a sale sector and its web warehouse "Salon", and a store sector with "Fondo".</summary>
