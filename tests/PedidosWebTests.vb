@@ -53,7 +53,7 @@ Public Class PedidosWebTests
     End Function
 
     <Fact>
-    Public Sub S14_OrdersAreReadAndMovedToEachStateOnTheStoreAndACancellationReversesItsPoints()
+    Public Sub OrdersAreReadAndMovedToEachStateOnTheStoreAndACancellationReversesItsPoints()
         Dim usr = CInt(Enviar("/store/api/users", "{""email"": ""ana@example.com""}")("id"))
         Dim o1 = Orden(usr), o2 = Orden(usr)
 
@@ -81,7 +81,7 @@ Public Class PedidosWebTests
     End Sub
 
     <Fact>
-    Public Sub S14_OnlyNewOrdersMayChangeAndAChangeTheStoreRefusesThrows()
+    Public Sub OnlyNewOrdersMayChangeAndAChangeTheStoreRefusesThrows()
         Assert.True(ClsZalritix.OrdenTransicionPermitida("1", "20"))
         Assert.True(ClsZalritix.OrdenTransicionPermitida("1", "80"))
         Assert.False(ClsZalritix.OrdenTransicionPermitida("20", "80"))
@@ -101,7 +101,7 @@ Public Class PedidosWebTests
     End Sub
 
     <Fact>
-    Public Sub S15_ScreenListsTheOrdersOfTheStateAskedForAndTheLinesOfTheSelectedOne()
+    Public Sub ScreenListsTheOrdersOfTheStateAskedForAndTheLinesOfTheSelectedOne()
         Dim o1 = Orden(0), o2 = Orden(0, "20")
 
         Using frm As New FrmAdmCarritosZalritix("Pago Pendiente")
@@ -128,7 +128,7 @@ Public Class PedidosWebTests
     End Sub
 
     <Fact>
-    Public Sub S16_MobbexCardDataOfAPaidOrderLandsOnTheInvoiceAndItsPayment()
+    Public Sub MobbexCardDataOfAPaidOrderLandsOnTheInvoiceAndItsPayment()
         Dim f = Fila("INSERT INTO factura (tipo, nro_factura, fecha, vencimiento, pagado) VALUES ('B', '0001-00000020', '2026-12-01', '2026-12-31', 1)")
         Adic("factura", f, "id_pago_web", "Mobbex")
         Adic("factura", f, "id_web_order", "77")
@@ -148,7 +148,7 @@ Public Class PedidosWebTests
     End Sub
 
     <Fact>
-    Public Sub S17_FeedHoldsTheWebProductsInStockAndReachesTheSftpServer()
+    Public Sub FeedHoldsTheWebProductsInStockAndReachesTheSftpServer()
         parametro.SetValor("HOST_SFTP", "127.0.0.1", "", 0, ClsEnumerados.Acceso.ADMINISTRADOR, "SFTP")
         parametro.SetValor("USUARIO_SFTP", SftpUser, "", 0, ClsEnumerados.Acceso.ADMINISTRADOR, "SFTP")
         parametro.SetValor("CLAVE_SFTP", SftpPass, "", 0, ClsEnumerados.Acceso.ADMINISTRADOR, "SFTP")
@@ -189,7 +189,7 @@ Public Class PedidosWebTests
     End Function
 
     <Fact>
-    Public Sub S18_WebUserBecomesAClientWithEntityMailPhoneAndBranchesOnceOnly()
+    Public Sub WebUserBecomesAClientWithEntityMailPhoneAndBranchesOnceOnly()
         Dim suc = Fila("INSERT INTO sucursal (nombre) VALUES ('Centro')")
         Adic("sucursal", suc, "VENTAS", "1")
         Dim reparto = Fila("INSERT INTO zona (latitud_min, latitud_max, longitud_min, longitud_max) VALUES (-33, -32, -61, -60)")
@@ -218,7 +218,7 @@ Public Class PedidosWebTests
     End Sub
 
     <Fact>
-    Public Sub S18_AddressesWithoutProvinceOrCountryShareTheOnesMadeForThem()
+    Public Sub AddressesWithoutProvinceOrCountryShareTheOnesMadeForThem()
         Dim suc = Fila("INSERT INTO sucursal (nombre) VALUES ('Centro')")
         Adic("sucursal", suc, "VENTAS", "1")
         Enviar("/store/api/users", "{""email"": ""ana@example.com"", ""defaultShippingAddressId"": 1,
@@ -240,7 +240,7 @@ Public Class PedidosWebTests
     End Sub
 
     <Fact>
-    Public Sub S18_UsersWithoutASaleBranchAreSkippedAndTheImportGoesOn()
+    Public Sub UsersWithoutASaleBranchAreSkippedAndTheImportGoesOn()
         UsuarioWeb("ana@example.com")
         UsuarioWeb("beto@example.com")
         Dim errores = ""
@@ -252,7 +252,7 @@ Public Class PedidosWebTests
     End Sub
 
     <Fact>
-    Public Sub S18_EntityWithACuitAndNoAddressIsSavedWithItsTaxDataAndTheTownOfTheBranch()
+    Public Sub EntityWithACuitAndNoAddressIsSavedWithItsTaxDataAndTheTownOfTheBranch()
         ClsVariablesSesion.Instancia.Sucursal = New sucursal With {.localidad_id = 33}
 
         Dim e = ClsZalritix.CrearActualizarEntidad(New entidad, 5, "Paz", "Luz", 20123456786, "CUIT", "", "", "", "", Nothing, Nothing, Nothing, Nothing, 3)
@@ -261,7 +261,7 @@ Public Class PedidosWebTests
     End Sub
 
     <Fact>
-    Public Sub S19_ConfirmedWebPaymentBuildsItsReceipt()
+    Public Sub ConfirmedWebPaymentBuildsItsReceipt()
         Dim suc = Fila("INSERT INTO sucursal (nombre) VALUES ('Centro')")
         ClsVariablesSesion.Instancia.Sucursal = New sucursal With {.id = suc}
         Dim fiscal = Fila("INSERT INTO pto_vta (sucursal_id, nro, orden, conciliado, es_fiscal) VALUES (@p0, '0002', 1, 1, 1)", suc)
@@ -298,7 +298,7 @@ Public Class PedidosWebTests
     End Sub
 
     <Fact>
-    Public Sub S20_AdminMailsReachTheSinkWithTheTemplateTheTextAndTheAttachment()
+    Public Sub AdminMailsReachTheSinkWithTheTemplateTheTextAndTheAttachment()
         Dim m = Fila("INSERT INTO mail (direccion, dominio) VALUES ('avisos', 'example.com')")
         Adic("mail", m, "SERVIDOR SMTP", "127.0.0.1")
         Adic("mail", m, "PUERTO", SmtpPort)

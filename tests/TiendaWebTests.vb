@@ -36,7 +36,7 @@ Public Class TiendaWebTests
     End Function
 
     <Fact>
-    Public Sub S1_TokenIsRenewedInPlaceAndABadPasswordThrows()
+    Public Sub TokenIsRenewedInPlaceAndABadPasswordThrows()
         Dim t As New api_zalritix.jsToken
         Assert.False(t.isValid)
         api_zalritix.jsToken.RenewToken(t)
@@ -54,7 +54,7 @@ Public Class TiendaWebTests
     End Sub
 
     <Fact>
-    Public Sub S2_CategorySendsItsParentFirstThenUpdatesByPut()
+    Public Sub CategorySendsItsParentFirstThenUpdatesByPut()
         Dim padre = Fila("INSERT INTO rubro (descripcion, orden) VALUES ('Almacen', 1)")
         Dim hijo = Fila("INSERT INTO rubro (descripcion, orden, rubro_padre_id) VALUES ('Bebidas', 2, @p0)", padre)
         Adic("rubro", hijo, "EN MENU WEB", "1")
@@ -78,7 +78,7 @@ Public Class TiendaWebTests
     End Sub
 
     <Fact>
-    Public Sub S3_BrandIsPostedThenPutAndAFailedPutLeavesTheRowAndReportsIt()
+    Public Sub BrandIsPostedThenPutAndAFailedPutLeavesTheRowAndReportsIt()
         Dim id = Fila("INSERT INTO marca (descripcion) VALUES ('Gran Marca')")
         Fila("INSERT INTO marca (descripcion, baja) VALUES ('Vieja', 1)")
         Dim errores = ""
@@ -106,7 +106,7 @@ Public Class TiendaWebTests
     End Sub
 
     <Fact>
-    Public Sub S4_CouponLinesOfOneCodeGoAsOneCartRule()
+    Public Sub CouponLinesOfOneCodeGoAsOneCartRule()
         Dim ent = Fila("INSERT INTO entidad (apellido, nombre) VALUES ('Perez', 'Ana')")
         Adic("entidad", ent, "ID WEB", 77)
         Dim prod = Fila("INSERT INTO producto (descripcion) VALUES ('Yerba')")
@@ -135,7 +135,7 @@ Public Class TiendaWebTests
     End Sub
 
     <Fact>
-    Public Sub S5_DistrictSendsItsProvinceAndCountryFirst()
+    Public Sub DistrictSendsItsProvinceAndCountryFirst()
         Dim pa = Fila("INSERT INTO pais (nombre) VALUES ('Argentina')")
         Dim pr = Fila("INSERT INTO provincia (nombre, pais_id) VALUES ('Buenos Aires', @p0)", pa)
         Dim lo = Fila("INSERT INTO localidad (nombre, cp, provincia_id) VALUES ('La Plata', '1900', @p0)", pr)
@@ -163,7 +163,7 @@ Public Class TiendaWebTests
     End Sub
 
     <Fact>
-    Public Sub S6_OnlineUserIsPostedOnceThenPutAndReadBack()
+    Public Sub OnlineUserIsPostedOnceThenPutAndReadBack()
         Dim ent = Fila("INSERT INTO entidad (apellido, nombre, iva) VALUES ('Gomez', 'Luis', 'MONOTRIBUTISTA')")
         Fila("INSERT INTO mail (entidad_id, direccion, dominio) VALUES (@p0, 'luis', 'example.com')", ent)
         Fila("INSERT INTO telefono (entidad_id, cod_area, numero) VALUES (@p0, '221', '4567890')", ent)
@@ -188,7 +188,7 @@ Public Class TiendaWebTests
     End Sub
 
     <Fact>
-    Public Sub S7_ProductGoesWithBrandCategoryPhotosOptionsVariationsAndAttributes()
+    Public Sub ProductGoesWithBrandCategoryPhotosOptionsVariationsAndAttributes()
         Dim marca = Fila("INSERT INTO marca (descripcion) VALUES ('Acme')")
         Dim rubro = Fila("INSERT INTO rubro (descripcion) VALUES ('Ropa')")
         Dim variacion = Fila("INSERT INTO propiedad (nombre) VALUES ('VARIACION')")
@@ -243,7 +243,7 @@ Public Class TiendaWebTests
     End Sub
 
     <Fact>
-    Public Sub S8_PricesGoInOnePutWithEachProductOnceAndNewProductsFirst()
+    Public Sub PricesGoInOnePutWithEachProductOnceAndNewProductsFirst()
         Fila("INSERT INTO producto (descripcion, cod_bar, precio_vta) VALUES ('Yerba', '1', 1000)")
         Fila("INSERT INTO producto (descripcion, cod_bar, precio_vta) VALUES ('Mate', '2', 300)")
         Dim lst = producto.FillListByFilter(ClsVariablesSesion.Instancia.getConn, New List(Of Integer) From {0})
@@ -263,7 +263,7 @@ Public Class TiendaWebTests
     End Sub
 
     <Fact>
-    Public Sub S9_AttributeSendsItsGroupFirstAndOptionsGoAlone()
+    Public Sub AttributeSendsItsGroupFirstAndOptionsGoAlone()
         Dim alto = Fila("INSERT INTO propiedad (nombre, visibilidad) VALUES ('Medidas | Alto', 'HOME')")
         Fila("INSERT INTO propiedad (nombre) VALUES ('Color')")
         Dim vieja = Fila("INSERT INTO propiedad (nombre, activo) VALUES ('Vieja | Talle', 0)")
@@ -320,7 +320,7 @@ Public Class TiendaWebTests
     End Function
 
     <Fact>
-    Public Sub S10_WarehouseSendsItsDistrictFirstAndGetsItsProducts()
+    Public Sub WarehouseSendsItsDistrictFirstAndGetsItsProducts()
         Dim dep As Integer
         Sucursal(dep)
         Dim prod = Fila("INSERT INTO producto (descripcion, cod_bar, precio_vta) VALUES ('Yerba', '1', 1000)")
@@ -346,7 +346,7 @@ Public Class TiendaWebTests
     End Sub
 
     <Fact>
-    Public Sub S11_StockSendsItsWarehouseFirstThenTheDifferenceLessTheReserve()
+    Public Sub StockSendsItsWarehouseFirstThenTheDifferenceLessTheReserve()
         Dim dep As Integer
         Dim suc = Sucursal(dep)
         Dim prod = Fila("INSERT INTO producto (descripcion, cod_bar, precio_vta) VALUES ('Yerba', '1', 1000)")
@@ -369,7 +369,7 @@ Public Class TiendaWebTests
     End Sub
 
     <Fact>
-    Public Sub S11_ProductSendsItsItemStockAndTheCombosItsItemsCanMake()
+    Public Sub ProductSendsItsItemStockAndTheCombosItsItemsCanMake()
         Dim dep As Integer
         ClsVariablesSesion.Instancia.Sucursal = New sucursal With {.id = Sucursal(dep)}
         parametro.SetValor("STOCK_DE_COMBOS_AUTOMATICO", "1", "", 0, ClsEnumerados.Acceso.ADMINISTRADOR, "WEB")
@@ -405,7 +405,7 @@ Public Class TiendaWebTests
     End Sub
 
     <Fact>
-    Public Sub S11_AllStockSendsTheProductsOfTheSaleWarehousesAndWritesItsReport()
+    Public Sub AllStockSendsTheProductsOfTheSaleWarehousesAndWritesItsReport()
         Dim dep As Integer
         Sucursal(dep)
         Dim prod = Fila("INSERT INTO producto (descripcion, cod_bar, precio_vta) VALUES ('Yerba', '1', 1000)")
@@ -421,7 +421,7 @@ Public Class TiendaWebTests
     End Sub
 
     <Fact>
-    Public Sub S12_PromotionGoesWithItsSentCategoryThenByPut()
+    Public Sub PromotionGoesWithItsSentCategoryThenByPut()
         Dim cat = Fila("INSERT INTO promocion_categoria (descripcion) VALUES ('Ofertas de Verano')")
         Dim prod = Fila("INSERT INTO producto (descripcion, precio_vta) VALUES ('Yerba', 1000)")
         Adic("producto", prod, "ID WEB", 55)
@@ -456,7 +456,7 @@ Public Class TiendaWebTests
     End Sub
 
     <Fact>
-    Public Sub S13_PointsOfAnOrderAreReadAndMovedAndProductsMailed()
+    Public Sub PointsOfAnOrderAreReadAndMovedAndProductsMailed()
         Dim ent = Fila("INSERT INTO entidad (apellido, nombre) VALUES ('Gomez', 'Luis')")
         Fila("INSERT INTO mail (entidad_id, direccion, dominio) VALUES (@p0, 'luis', 'example.com')", ent)
         Fila("INSERT INTO usuario (sistema, activo, entidad_id) VALUES ('VENTA ONLINE', 1, @p0)", ent)
@@ -485,7 +485,7 @@ Public Class TiendaWebTests
     End Sub
 
     <Fact>
-    Public Sub S14_CartIsSentToTheStatusChangeOfItsOrder()
+    Public Sub CartIsSentToTheStatusChangeOfItsOrder()
         Dim orden = NuevaOrden("{}")
         Adic("carrito", 1, "ID WEB", CInt(orden("id")))
         Dim errores = ""
