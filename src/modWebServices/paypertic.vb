@@ -30,7 +30,6 @@ Namespace modWebServices
                 ' once its lifetime has passed. Assigning Nothing through the setter makes the next
                 ' read sign in again. If Login returns Nothing, the next read retries.
                 If _token Is Nothing OrElse Date.Now >= _tokenVence Then
-                    _token = New jstoken
                     _token = jstoken.Login()
                     If _token IsNot Nothing Then _tokenVence = Date.Now.AddSeconds(_token.expires_in)
                 End If
