@@ -421,15 +421,15 @@ Public Class api_tienda_de_puntos
         Dim hasta = ClsVariablesSesion.Instancia.FechaHoy
         ' Pages of 15 results are searched in turn until the redemption is found or a page with
         ' fewer than 15 results is reached.
-        Dim pagina As Integer = 1
-        Dim response As tienda_de_puntos_json.ObtenerCanjesResponse = ObtenerDatosCanjes(desde, hasta, pagina, 15, 15, "DESC")
+        Dim pagina As Integer = 0
+        Dim response As tienda_de_puntos_json.ObtenerCanjesResponse
         Dim canje As tienda_de_puntos_json.CanjeItem = Nothing
-        Do While response.Success AndAlso response.Data IsNot Nothing
-            canje = response.Data.FirstOrDefault(Function(c) c.Id = idCanje)
-            If canje IsNot Nothing OrElse response.Data.Count() < 15 Then Exit Do
+        Do
             pagina += 1
             response = ObtenerDatosCanjes(desde, hasta, pagina, 15, 15, "DESC")
-        Loop
+            If Not response.Success OrElse response.Data Is Nothing Then Exit Do
+            canje = response.Data.FirstOrDefault(Function(c) c.Id = idCanje)
+        Loop Until canje IsNot Nothing OrElse response.Data.Count() < 15
 
         ' A failed listing is passed through unchanged, so its Status reflects the listing call,
         ' not the lookup.

@@ -1132,7 +1132,7 @@ Public Class ent_zalritix
                     If pl_promo.Promocion.tipo = "PRONTO CONSUMO" Then
                         Dim fechaExpiracion As Date = CType(Nothing, Date)
                         If CType(o, producto).lstProductoLote Is Nothing OrElse CType(o, producto).lstProductoLote.Count = 0 Then
-                            If CType(o, producto).vLstProductosHijosActivos.Any AndAlso CType(o, producto).vLstProductosHijosActivos.First.lstProductoLote IsNot Nothing AndAlso CType(o, producto).vLstProductosHijosActivos.First.lstProductoLote.Any Then fechaExpiracion = FuncUtiles.FechaHoraHastaFin(CType(o, producto).vLstProductosHijosActivos.First.lstProductoLote.First.vencimiento)
+                            If CType(o, producto).vLstProductosHijosActivos.FirstOrDefault?.lstProductoLote.Any Then fechaExpiracion = FuncUtiles.FechaHoraHastaFin(CType(o, producto).vLstProductosHijosActivos.First.lstProductoLote.First.vencimiento)
                         Else
                             fechaExpiracion = FuncUtiles.FechaHoraHastaFin(CType(o, producto).lstProductoLote.First.vencimiento)
                         End If
