@@ -266,7 +266,7 @@ Partial Public Class ent_zalritix
                 If specialPrice IsNot Nothing Then hActualizables.Add("Product.specialPrice", specialPrice)
                 If specialPriceStart IsNot Nothing Then hActualizables.Add("Product.specialPriceStart", specialPriceStart)
                 If specialPriceEnd IsNot Nothing Then hActualizables.Add("Product.specialPriceEnd", specialPriceEnd)
-                If isVisibleIndividually IsNot Nothing Then hActualizables.Add("Producto.isVisibleIndividually", isVisibleIndividually)
+                If isVisibleIndividually IsNot Nothing Then hActualizables.Add("Product.isVisibleIndividually", isVisibleIndividually)
                 If isCallForPricing IsNot Nothing Then hActualizables.Add("Product.isCallForPricing", isCallForPricing)
                 If isAllowToOrder IsNot Nothing Then hActualizables.Add("Product.IsAllowToOrder", isAllowToOrder)
                 If name IsNot Nothing Then hActualizables.Add("Product.Name", name)
