@@ -160,6 +160,12 @@ Public Class TiendaWebTests
         Assert.Equal($"PUT /api/districts/{lo}", Pedidos().Last)
         Assert.Equal("Ciudad de La Plata", Recurso("districts").Single()("name").ToString)
         Assert.Equal("", errores)
+
+        ' A country without a name is reported as such, and one of two letters keeps them as codes.
+        Assert.Contains("Se crearon 0 de 1", api_zalritix.SendCountry(New pais With {.id = Fila("INSERT INTO pais (nombre) VALUES ('')"), .nombre = ""}, errores))
+        Assert.Contains("nombre", errores)
+        api_zalritix.SendCountry(New pais With {.id = Fila("INSERT INTO pais (nombre) VALUES ('Uy')"), .nombre = "Uy"}, errores)
+        Assert.Equal({"UY", "UY"}, {Recurso("countries").Last()("code"), Recurso("countries").Last()("code3")}.Select(Function(x) x.ToString))
     End Sub
 
     <Fact>

@@ -279,9 +279,9 @@ Partial Public Class ent_zalritix
             If o.GetType Is GetType(pais) Then
                 Pais = o
                 Id = CType(o, pais).id
-                CountryId = CType(o, pais).nombre.Substring(0, 2).ToUpper()
+                CountryId = Left(CType(o, pais).nombre, 2).ToUpper()
                 Name = CType(o, pais).nombre
-                code3 = CType(o, pais).nombre.Substring(0, 3).ToUpper()
+                code3 = Left(CType(o, pais).nombre, 3).ToUpper()
                 ' All five flags are always True, but GetWebObject does not send them.
                 isBillingEnabled = True
                 isShippingEnabled = True

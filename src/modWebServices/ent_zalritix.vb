@@ -3001,11 +3001,10 @@ Public Class ent_zalritix
 
                 Me.Id = CType(o, pais).id
                 ' Both codes are cut from the start of the name: "Argentina" gives "AR" and "ARG".
-                ' A name shorter than three characters makes Substring throw
-                ' ArgumentOutOfRangeException.
-                Me.CountryId = CType(o, pais).nombre.Substring(0, 2).ToUpper
+                ' A shorter name gives shorter codes, and an empty one is left to RequiredFields.
+                Me.CountryId = Left(CType(o, pais).nombre, 2).ToUpper
                 Me.Name = CType(o, pais).nombre
-                Me.code3 = CType(o, pais).nombre.Substring(0, 3).ToUpper
+                Me.code3 = Left(CType(o, pais).nombre, 3).ToUpper
                 Me.isBillingEnabled = True
                 Me.isShippingEnabled = True
                 Me.isCityEnabled = True
