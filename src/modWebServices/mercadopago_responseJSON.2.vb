@@ -174,7 +174,7 @@ Public Class mercadopago_responseJson
     Public Property TransactionAmount As Double
 
     <JsonProperty("transaction_amount_refunded")>
-    Public Property TransactionAmountRefunded As Long
+    Public Property TransactionAmountRefunded As Double
 
     <JsonProperty("transaction_details")>
     Public Property TransactionDetails As TransactionDetails

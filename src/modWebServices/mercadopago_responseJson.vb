@@ -136,7 +136,7 @@ Public Class mercadopago_responseJson
 
     Private _TransactionAmount As Double
 
-    Private _TransactionAmountRefunded As Long
+    Private _TransactionAmountRefunded As Double
 
     Private _TransactionDetails As TransactionDetails
 
@@ -680,7 +680,7 @@ Public Class mercadopago_responseJson
     End Property
 
     ''' <summary>
-    ''' This is the only amount typed Double. The coupon, shipping, taxes and refunded amounts are
+    ''' This and the refunded amount are typed Double. The coupon, shipping and taxes amounts are
     ''' Long and hold whole numbers only. Double has no exact form for values like 0.1, so compare
     ''' totals with a tolerance or convert to Decimal first.
     ''' </summary>
@@ -695,11 +695,11 @@ Public Class mercadopago_responseJson
     End Property
 
     <JsonProperty("transaction_amount_refunded")>
-    Public Property TransactionAmountRefunded() As Long
+    Public Property TransactionAmountRefunded() As Double
         Get
             Return Me._TransactionAmountRefunded
         End Get
-        Set(value As Long)
+        Set(value As Double)
             Me._TransactionAmountRefunded = value
         End Set
     End Property
