@@ -93,6 +93,7 @@ Public Class sms_zentanix
 
             DatosMsj.cod_cli = CodCli
             DatosMsj.puerto = Puerto
+            DatosMsj.flag = "RECIBIDOS"
             Dim respserver As String = ZentanixWs.ConsultarSMSEnv("<SMS_USUARIO>", "<SMS_CLAVE>", DatosMsj)
 
             Return respserver
