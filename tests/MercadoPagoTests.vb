@@ -315,6 +315,18 @@ Public Class MercadoPagoTests
         strError = ""
         Assert.False(mp_pago.DatosCuentaMPValidos(fc.Pto_vta, strError))
         Assert.Contains("invalid_grant", strError)
+
+        ' A renewal that gets no answer reports the connection error.
+        Dim settings = CType(GetType(ClsMain).Assembly.GetType("My.MySettings").GetProperty("Default").GetValue(Nothing), ApplicationSettingsBase)
+        Dim url = settings("modWebServices_mp_Url")
+        settings("modWebServices_mp_Url") = "http://127.0.0.1:1"
+        Try
+            strError = ""
+            Assert.False(mp_pago.DatosCuentaMPValidos(fc.Pto_vta, strError))
+            Assert.Contains("renovar el token", strError)
+        Finally
+            settings("modWebServices_mp_Url") = url
+        End Try
     End Sub
 
 End Class

@@ -269,7 +269,7 @@ Public Class mp_pago
                 End If
             Else
                 Dim mp_mjs As mp_mjs_error = Newtonsoft.Json.JsonConvert.DeserializeObject(Of mp_mjs_error)(result.Content)
-                strError += $" - Ocurrio un error al intentar renovar el token de acceso de la cuenta de mercado pago:{vbCrLf}" & $"Code: {mp_mjs.status}{vbCrLf}" & $"Descripción: {mp_mjs.message}"
+                strError += $" - Ocurrio un error al intentar renovar el token de acceso de la cuenta de mercado pago:{vbCrLf}" & $"Code: {mp_mjs?.status}{vbCrLf}" & $"Descripción: {If(mp_mjs?.message, result.ErrorMessage)}"
             End If
         End If
     End Sub

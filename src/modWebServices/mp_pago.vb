@@ -309,7 +309,7 @@ Public Class mp_pago
                 End If
             Else
                 Dim responseDJson As mp.mp_mjs_error = JsonConvert.DeserializeObject(Of mp.mp_mjs_error)(response.Content)
-                strError += String.Format(" - Ocurrio un error al intentar renovar el token de acceso de la cuenta de mercado pago:{0}Code: {1}{2}Descripción: {3}", vbCrLf, responseDJson.status, vbCrLf, responseDJson.message)
+                strError += String.Format(" - Ocurrio un error al intentar renovar el token de acceso de la cuenta de mercado pago:{0}Code: {1}{2}Descripción: {3}", vbCrLf, responseDJson?.status, vbCrLf, If(responseDJson?.message, response.ErrorMessage))
             End If
         End If
     End Sub
