@@ -298,5 +298,17 @@ Public Class PagoTicTests
         Assert.Contains("WIT-001", strError)
         Assert.NotNull(pt.RetirosLotes(DateTime.Today.AddDays(-1), DateTime.Today.AddDays(1)).rows.Single(Function(r) r.id = lote.id).withdrawal_id)
         Assert.Equal(0D, CDec(JObject.Parse(pt.GetMontoARetirar(lote))("total")))
+
+        ' A login that gets no answer leaves the listing empty.
+        Dim urlToken = GetType(paypertic.jstoken).GetField("_vPrefijoUrlToken", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Dim anterior = urlToken.GetValue(Nothing)
+        urlToken.SetValue(Nothing, "http://127.0.0.1:1")
+        paypertic.Token = Nothing
+        Try
+            Assert.Null(pt.RetirosLotes(DateTime.Today.AddDays(-1), DateTime.Today.AddDays(1)).rows)
+        Finally
+            urlToken.SetValue(Nothing, anterior)
+            paypertic.Token = Nothing
+        End Try
     End Sub
 End Class

@@ -28,8 +28,8 @@ Public Class paypertic
     Public Shared Property Token As jstoken
         Get
             ' The token is kept in a shared field and fetched again once its lifetime has passed.
-            ' Assigning Token also replaces it. If Login yields Nothing, the field stays Nothing
-            ' and the next read logs in again.
+            ' Assigning Token also replaces it. A failed login gives a token of no lifetime, so the
+            ' next read logs in again.
             If _token Is Nothing OrElse Date.Now >= _tokenVence Then
                 _token = New jstoken
                 _token = jstoken.Login
@@ -142,7 +142,8 @@ Public Class paypertic
 
             Dim _jstokenParseado As jstoken = Newtonsoft.Json.JsonConvert.DeserializeObject(Of jstoken)(_rta.Content)
 
-            Return _jstokenParseado
+            ' No body gives an empty token, so the call that reads it is refused and reports that.
+            Return If(_jstokenParseado, New jstoken)
 
         End Function
 

@@ -28,7 +28,8 @@ Namespace modWebServices
             Get
                 ' The token is shared by every instance through the Shared field and fetched again
                 ' once its lifetime has passed. Assigning Nothing through the setter makes the next
-                ' read sign in again. If Login returns Nothing, the next read retries.
+                ' read sign in again. A failed login gives a token of no lifetime, so the next read
+                ' retries.
                 If _token Is Nothing OrElse Date.Now >= _tokenVence Then
                     _token = jstoken.Login()
                     If _token IsNot Nothing Then _tokenVence = Date.Now.AddSeconds(_token.expires_in)
@@ -630,9 +631,10 @@ Namespace modWebServices
                 Dim response As IRestResponse = client.Execute(request)
 
                 ' The status code is not checked. Whatever body comes back is deserialized and
-                ' handed to the Token getter.
+                ' handed to the Token getter. No body gives an empty token, so the call that reads
+                ' it is refused and reports that.
                 Dim JsonToken = JsonConvert.DeserializeObject(Of jstoken)(response.Content)
-                Return JsonToken
+                Return If(JsonToken, New jstoken)
 
             End Function
             Public Shared ReadOnly Property vUrlApiPago As String
