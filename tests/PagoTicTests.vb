@@ -310,5 +310,11 @@ Public Class PagoTicTests
             urlToken.SetValue(Nothing, anterior)
             paypertic.Token = Nothing
         End Try
+
+        ' A refused login is not kept: with the password right again the listing comes back.
+        parametro.SetValor("PAGOTIC_CLAVE", "", "", 0, ClsEnumerados.Acceso.ADMINISTRADOR, "PAYPERTIC")
+        Assert.Null(pt.RetirosLotes(DateTime.Today.AddDays(-1), DateTime.Today.AddDays(1)).rows)
+        parametro.SetValor("PAGOTIC_CLAVE", "pagotic_clave", "", 0, ClsEnumerados.Acceso.ADMINISTRADOR, "PAYPERTIC")
+        Assert.NotEmpty(pt.RetirosLotes(DateTime.Today.AddDays(-1), DateTime.Today.AddDays(1)).rows)
     End Sub
 End Class
