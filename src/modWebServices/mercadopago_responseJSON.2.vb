@@ -108,7 +108,7 @@ Public Class mercadopago_responseJson
     Public Property Metadata As Metadata
 
     ''' <summary>
-    ''' Not nullable, so a JSON null here makes deserialization throw.
+    ''' A JSON null here is skipped, so the property keeps its default value.
     ''' </summary>
     <JsonProperty("money_release_date", NullValueHandling:=NullValueHandling.Ignore)>
     Public Property MoneyReleaseDate As DateTimeOffset
