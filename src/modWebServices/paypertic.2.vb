@@ -33,7 +33,7 @@ Public Class paypertic
             If _token Is Nothing OrElse Date.Now >= _tokenVence Then
                 _token = New jstoken
                 _token = jstoken.Login
-                If _token IsNot Nothing Then _tokenVence = Date.Now.AddSeconds(_token.expires_in)
+                _tokenVence = Date.Now.AddSeconds(_token.expires_in)
             End If
             Return _token
         End Get

@@ -32,7 +32,7 @@ Namespace modWebServices
                 ' retries.
                 If _token Is Nothing OrElse Date.Now >= _tokenVence Then
                     _token = jstoken.Login()
-                    If _token IsNot Nothing Then _tokenVence = Date.Now.AddSeconds(_token.expires_in)
+                    _tokenVence = Date.Now.AddSeconds(_token.expires_in)
                 End If
                 Return _token
             End Get
