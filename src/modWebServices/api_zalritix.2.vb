@@ -276,7 +276,7 @@ Public Class api_zalritix
                Dim lstFields As New List(Of String)
                lstFields.Add("ThumbnailImage")
                Dim lstValues As New List(Of Byte())
-               PostWithFiles(o, vUrlApiProducts)
+               If Not PostWithFiles(o, vUrlApiProducts) Then dResult = False
             Else
                Dim v As Byte() = wclient.UploadValues(url, nvcParams)
                If v IsNot Nothing Then

@@ -318,7 +318,7 @@ Public Class api_zalritix
 
                     Dim lstFiles As New List(Of Byte())
 
-                    PostWithFiles(o, vUrlApiProducts)
+                    If Not PostWithFiles(o, vUrlApiProducts) Then b = False
                 ElseIf client.UploadValues(uri, col) IsNot Nothing Then
                     b = True
                 End If
