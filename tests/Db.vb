@@ -15,12 +15,14 @@ Public Module Db
     ''' database and to the stand-ins on another port.
     ''' </summary>
     Sub New()
-        Dim settings = CType(GetType(ClsMain).Assembly.GetType("My.MySettings").GetProperty("Default").GetValue(Nothing), ApplicationSettingsBase)
-        For Each p As SettingsProperty In settings.Properties
-            If TypeOf settings(p.Name) Is String Then settings(p.Name) = CStr(settings(p.Name)).Replace("http://127.0.0.1:18080", Stubs)
+        For Each p As SettingsProperty In Settings.Properties
+            If TypeOf Settings(p.Name) Is String Then Settings(p.Name) = CStr(Settings(p.Name)).Replace("http://127.0.0.1:18080", Stubs)
         Next
-        If Environment.GetEnvironmentVariable("ERP_DB") <> "" Then settings("db") = Environment.GetEnvironmentVariable("ERP_DB")
+        If Environment.GetEnvironmentVariable("ERP_DB") <> "" Then Settings("db") = Environment.GetEnvironmentVariable("ERP_DB")
     End Sub
+
+    ''' <summary>The library's App.config settings, which a test may point elsewhere for a while.</summary>
+    Public ReadOnly Property Settings As ApplicationSettingsBase = CType(GetType(ClsMain).Assembly.GetType("My.MySettings").GetProperty("Default").GetValue(Nothing), ApplicationSettingsBase)
 
     ''' <summary>Where the stand-ins of stubs/ answer (stubs/run.sh).</summary>
     Public ReadOnly Property Stubs As String = "http://127.0.0.1:" & If(Environment.GetEnvironmentVariable("STUBS_PORT"), "18080")

@@ -1,4 +1,3 @@
-Imports System.Configuration
 Imports System.Net
 Imports System.Windows.Forms
 Imports modEntities
@@ -217,9 +216,8 @@ Public Class MercadoPagoTests
         Assert.False(indeterminado)
         Assert.Contains("can not be refunded", strError)
 
-        Dim settings = CType(GetType(ClsMain).Assembly.GetType("My.MySettings").GetProperty("Default").GetValue(Nothing), ApplicationSettingsBase)
-        Dim url = settings("modWebServices_mp_Url")
-        settings("modWebServices_mp_Url") = "http://127.0.0.1:1"
+        Dim url = Settings("modWebServices_mp_Url")
+        Settings("modWebServices_mp_Url") = "http://127.0.0.1:1"
         Try
             Assert.False(mp_pago.refuns(id, strError, indeterminado))
             Assert.True(indeterminado)
@@ -229,7 +227,7 @@ Public Class MercadoPagoTests
             mp_pago.GenerarOrdenPago(fc, 80D, strError)
             Assert.StartsWith("Code: ", strError)
         Finally
-            settings("modWebServices_mp_Url") = url
+            Settings("modWebServices_mp_Url") = url
         End Try
     End Sub
 
@@ -317,15 +315,14 @@ Public Class MercadoPagoTests
         Assert.Contains("invalid_grant", strError)
 
         ' A renewal that gets no answer reports the connection error.
-        Dim settings = CType(GetType(ClsMain).Assembly.GetType("My.MySettings").GetProperty("Default").GetValue(Nothing), ApplicationSettingsBase)
-        Dim url = settings("modWebServices_mp_Url")
-        settings("modWebServices_mp_Url") = "http://127.0.0.1:1"
+        Dim url = Settings("modWebServices_mp_Url")
+        Settings("modWebServices_mp_Url") = "http://127.0.0.1:1"
         Try
             strError = ""
             Assert.False(mp_pago.DatosCuentaMPValidos(fc.Pto_vta, strError))
             Assert.Contains("renovar el token", strError)
         Finally
-            settings("modWebServices_mp_Url") = url
+            Settings("modWebServices_mp_Url") = url
         End Try
     End Sub
 
